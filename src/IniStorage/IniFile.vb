@@ -28,7 +28,30 @@ Namespace IniStorage
         ''' </summary>
         Private Declare Auto Function GetPrivateProfileString Lib "Kernel32" (ByVal section As String, ByVal key As String, ByVal defaultValue As String, ByVal retVal As StringBuilder, ByVal size As Integer, ByVal filePath As String) As Integer
         Private Declare Auto Function WritePrivateProfileString Lib "Kernel32" (ByVal section As String, ByVal key As String, ByVal value As String, ByVal filePath As String) As Integer
+
+        ''' <summary>
+        ''' Reads the raw text of a key, or the default when the key is missing.
+        ''' </summary>
+        Public Function GetIniString(ByVal key As String, ByVal section As String, ByVal value As String) As String
+            Dim buffer As New StringBuilder(2048)
+            GetPrivateProfileString(section, key, value, buffer, buffer.Capacity, CStr(saveLocation))
+            Return buffer.ToString()
+        End Function
+
+        ''' <summary>
+        ''' Writes the raw text of a key, creating the section and key when missing.
+        ''' </summary>
+        Public Sub WriteIniString(ByVal key As String, ByVal section As String, ByVal value As String)
+            WritePrivateProfileString(section, key, value, CStr(saveLocation))
+        End Sub
 #End Region
+
+        ''' <summary>
+        ''' Writes a color as "A;R;G;B", the form ReadColor expects.
+        ''' </summary>
+        Public Sub WriteIniColor(ByVal key As String, ByVal section As String, ByVal value As Color)
+            WriteIniString(key, section, value.A & ";" & value.R & ";" & value.G & ";" & value.B)
+        End Sub
 
         ''' <summary>
         ''' Opens the ini at the given path, or at the default location.
