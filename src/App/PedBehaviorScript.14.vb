@@ -126,13 +126,13 @@ Partial Public Class PedBehaviorScript
     Private Sub UpdateState()
         If ActionCheck.Test(ArchiveHandle, ActionCheck.IsDisabled) OrElse ActionCheck.Test(ArchiveHandle, ActionCheck.IsHandled) OrElse CType(ArchiveHandle, PedContext).IsEnabled Then Return
         EntityCleanup.Run(CType(ArchiveHandle, PedContext).Handle, EntityCleanup.Release)
-        Dim pending As Boolean = CType(CType(ArchiveHandle, PedContext).Handle, Game.PedAnimations.ActorData).IsDirty
+        Dim pending As Boolean = CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).IsDirty
         ' The flag is cleared as soon as it is read, so each change triggers one reset and refresh
         ' only.
-        CType(CType(ArchiveHandle, PedContext).Handle, Game.PedAnimations.ActorData).IsDirty = False
-        If CType(CType(ArchiveHandle, PedContext).Handle, Game.PedAnimations.ActorData).IsShown Then
+        CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).IsDirty = False
+        If CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).IsShown Then
             ' Closing takes precedence, so a pending change is not refreshed while closing.
-            If CType(CType(ArchiveHandle, PedContext).Handle, Game.PedAnimations.ActorData).IsClosing Then
+            If CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).IsClosing Then
                 MessageSender.Send(Me, MessageSender.Close)
             ElseIf pending Then
                 EntityMarker.Mark(ArchiveHandle, EntityMarker.Reset)
@@ -141,8 +141,8 @@ Partial Public Class PedBehaviorScript
         End If
         ' Stats are written back when the handle has finished or a change was pending.
         If ActionCheck.Test(CType(ArchiveHandle, PedContext).Handle, ActionCheck.IsFinished) OrElse pending Then
-            If CType(CType(ArchiveHandle, PedContext).Handle, Game.PedAnimations.ActorData).Stats IsNot Nothing Then
-                ValueWriter.Write(ArchiveHandle, CType(CType(CType(ArchiveHandle, PedContext).Handle, Game.PedAnimations.ActorData).Stats, Game.PedAnimations.ActorData.ActorStats).Value, ValueWriter.Setter)
+            If CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).Stats IsNot Nothing Then
+                ValueWriter.Write(ArchiveHandle, CType(CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).Stats, Game.Animation.ActorData.ActorStats).Value, ValueWriter.Setter)
             End If
         End If
     End Sub

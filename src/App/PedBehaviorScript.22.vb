@@ -18,7 +18,7 @@ Namespace App
                     If EntityChecker.iio(CType(Ped, GTA.Entity), EntityChecker.iie) Then
                         AnimationControl.irf(Ped, False, AnimationControl.iqo)
                         AnimationPlayer2.jea(BoneLookup.iwy(Ped, BoneLookup.iwx), AnimationPlayer2.jdu)
-                        PedRagdoll.jge(CType(Ped, GTA.Ped), 2000, 2000, p.bo.TRagdollType.try_toStand, True, True, False, PedRagdoll.jgd)
+                        PedRagdoll.jge(CType(Ped, GTA.Ped), 2000, 2000, Game.Animation.TRagdollType.try_toStand, True, True, False, PedRagdoll.jgd)
                         EntityActions.izr(Ped, FloatMath.isf(CType(_attacker, PedContext).Destination, 5.0F, FloatMath.ise), EntityActions.izm)
                     End If
                     Throw New Exception(TextTable.iaj(50636, TextTable.iag))
@@ -110,7 +110,7 @@ Namespace App
                             _lastChecked = ClockHelper.iat(ClockHelper.ias)
                         End If
                     End If
-                    PedAnimator.iyf(CType(Ped, GTA.Ped), TextTable.iaj(13304, TextTable.iag), TextTable.iaj(50662, TextTable.iag), 8.0, p.bo.animFlags.unk2_air, False, 1.0, _pedSpeed, True, "", -8.0, -1, False, PedAnimator.iye)
+                    PedAnimator.iyf(CType(Ped, GTA.Ped), TextTable.iaj(13304, TextTable.iag), TextTable.iaj(50662, TextTable.iag), 8.0, Game.Animation.animFlags.unk2_air, False, 1.0, _pedSpeed, True, "", -8.0, -1, False, PedAnimator.iye)
                 Else
                     ' This stamps the cooldown, takes the health baseline and marks the member
                     ' engaged. The next tick compares health against this baseline.

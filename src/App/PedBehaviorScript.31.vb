@@ -43,7 +43,7 @@ Partial Public Class PedBehaviorScript
         Private Function RunAnimationStep() As Boolean
             Dim notPlaying As Boolean = Not EntityCheck.IsPlayingAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48034, TextTable.GetTextProxy), 1.0, EntityCheck.IsPlayingAnimProxy)
             If notPlaying Then
-                PedAnimator.PlayAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48034, TextTable.GetTextProxy), 2.0, p.bo.animFlags.unk2_air, False, 1.0, 0.0928097349405289, True, "", -8.0, -1, False, PedAnimator.PlayAnimProxy)
+                PedAnimator.PlayAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48034, TextTable.GetTextProxy), 2.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.0928097349405289, True, "", -8.0, -1, False, PedAnimator.PlayAnimProxy)
                 Return False
             End If
             EntityAnimator.SetAnimValue(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48034, TextTable.GetTextProxy), 0.0, EntityAnimator.TimeProxy)
@@ -52,7 +52,7 @@ Partial Public Class PedBehaviorScript
         Private Function PlayFallbackAnimation() As Boolean
             Dim notPlaying As Boolean = Not EntityCheck.IsPlayingAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48094, TextTable.GetTextProxy), 1.0, EntityCheck.IsPlayingAnimProxy)
             If notPlaying Then
-                PedAnimator.PlayAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48094, TextTable.GetTextProxy), 2.0, p.bo.animFlags.unk2_air, False, 1.0, 0.202793335169554, True, "", -8.0, -1, False, PedAnimator.PlayAnimProxy)
+                PedAnimator.PlayAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48094, TextTable.GetTextProxy), 2.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.202793335169554, True, "", -8.0, -1, False, PedAnimator.PlayAnimProxy)
                 Return False
             End If
             EntityAnimator.SetAnimValue(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48094, TextTable.GetTextProxy), 0.0, EntityAnimator.TimeProxy)
@@ -66,7 +66,7 @@ Partial Public Class PedBehaviorScript
             If notPlaying Then
                 ' The same 0.49213... value is used as the start argument here and as the speed
                 ' value below, so changing one alone alters how the two match.
-                PedAnimator.PlayAnim(Target, TextTable.GetText(13256, TextTable.GetTextProxy), TextTable.GetText(51972, TextTable.GetTextProxy), 2.0, p.bo.animFlags.unk2_air, False, 1.0, 0.49213250875473, True, "", -8.0, -1, False, PedAnimator.PlayAnimProxy)
+                PedAnimator.PlayAnim(Target, TextTable.GetText(13256, TextTable.GetTextProxy), TextTable.GetText(51972, TextTable.GetTextProxy), 2.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.49213250875473, True, "", -8.0, -1, False, PedAnimator.PlayAnimProxy)
                 Return False
             End If
             EntityAnimator.SetAnimValue(Target, TextTable.GetText(13256, TextTable.GetTextProxy), TextTable.GetText(51972, TextTable.GetTextProxy), 0.49213250875473, EntityAnimator.SpeedProxy)

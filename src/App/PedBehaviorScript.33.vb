@@ -19,13 +19,13 @@ Namespace App
                 Dim stamp As Date
                 Dim elapsed As TimeSpan
                 Dim cancelState, dataInactive, belowThree, withinWindow, hitWhileOut, noPriority, intCountElapsed, needsPrimaryEffect, strikeOverdue, hasSecondaryEffect, shouldAttachEffect, shouldStart, levelIsOne, timerSet, combatActive, cancelCopy, notMatched, primaryNotPlaying As Boolean
-                Dim primaryFlags As p.bo.animFlags
+                Dim primaryFlags As Game.Animation.animFlags
                 Dim primarySpeed As Double
                 Dim activeForPrimary, primaryCondition, textAnimNotPlaying As Boolean
                 Dim textSpeed As Double
-                Dim textFlags As p.bo.animFlags
+                Dim textFlags As Game.Animation.animFlags
                 Dim textCondition, secondAnimNotPlaying, activeForFirst, firstAnimNotPlaying, thirdAnimNotPlaying As Boolean
-                Dim thirdFlags As p.bo.animFlags
+                Dim thirdFlags As Game.Animation.animFlags
                 Dim thirdSpeed As Double
                 Dim activeForThird, thirdCondition, fourthAnimNotPlaying, levelIsTwo, cancelCopy2 As Boolean
                 Dim heading As Double
@@ -36,14 +36,14 @@ Namespace App
                 Dim footPoint As Vector3
                 Dim footNearGround As Boolean
                 Dim footDecalSize As Double
-                Dim footDecals As List(Of p.bo.TDecalTypes)
+                Dim footDecals As List(Of Game.Animation.TDecalTypes)
                 Dim footEffects As List(Of String)
                 Dim hasNextFoot, activeCopy, notPaused, activeForStrike, offsetAboveGravity, firstNotAtMark, firstNotAtLateMark, offsetBelowGravity, timerSet2 As Boolean
                 Dim elapsedMs As Double
                 Dim longElapsed, thirdAnimNotPlaying2, thirdNotAtStart, isLongScanTick As Boolean
                 Dim impactPoint As Vector3
                 Dim impactDecalSize As Double
-                Dim impactDecals As List(Of p.bo.TDecalTypes)
+                Dim impactDecals As List(Of Game.Animation.TDecalTypes)
                 Dim offset As Vector3
                 Dim modelLoaded As Boolean
                 Dim impactEffects As List(Of String)
@@ -85,7 +85,7 @@ Namespace App
                                 EntityAnimator.iyn(DirectCast(Target, Entity), DirectCast(PrimaryText, String), DirectCast(SecondaryText, String), 1.5, EntityAnimator.iyk)
                                 state = 440
                             Case 275
-                                ExplosionSpawner.izz(DirectCast(p.bo.cxf, Entity), impactEffects(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, 0, impactEffects.Count, RandomPicker.jle)), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(impactPoint, VectorMath.iyp), New Vector3(0F, 0F, 90F), 0.85 + Chance.iwu(PedBehaviorScript.ChannelHandle, Chance.iwa) * 0.25, 1.0, ExplosionSpawner.izy)
+                                ExplosionSpawner.izz(DirectCast(Game.Animation.cxf, Entity), impactEffects(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, 0, impactEffects.Count, RandomPicker.jle)), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(impactPoint, VectorMath.iyp), New Vector3(0F, 0F, 90F), 0.85 + Chance.iwu(PedBehaviorScript.ChannelHandle, Chance.iwa) * 0.25, 1.0, ExplosionSpawner.izy)
                                 state = 102
                                 If GetCurrent() IsNot Nothing Then Continue While
                             Case 411
@@ -384,7 +384,7 @@ Namespace App
                                     If GetCurrent() Is Nothing Then state = 371
                                 End If
                             Case 189
-                                impactDecals.Add(p.bo.TDecalTypes.bang_concrete_bang)
+                                impactDecals.Add(Game.Animation.TDecalTypes.bang_concrete_bang)
                                 state = 434
                             Case 237
                                 ActionInvoker.itl(Me, False, False, ActionInvoker.ith)
@@ -474,7 +474,7 @@ Namespace App
                                 If GetCurrent() IsNot Nothing Then Continue While
                             Case 129
                                 ' The raw flag value 48 is also passed at 742 and set at 1252.
-                                textFlags = CType(48, p.bo.animFlags)
+                                textFlags = CType(48, Game.Animation.animFlags)
                                 state = 319
                             Case 25
                                 ' When alertedOrLate is false, the run ends here without touching
@@ -562,7 +562,7 @@ Namespace App
                                 resumeState = 342
                                 Continue While
                             Case 230
-                                impactDecals = New List(Of p.bo.TDecalTypes)()
+                                impactDecals = New List(Of Game.Animation.TDecalTypes)()
                                 state = 136
                                 If HasNoCurrent() Then state = 189
                             Case 336
@@ -650,7 +650,7 @@ Namespace App
                                 End If
                                 state = 264
                             Case 251
-                                impactDecals.Add(p.bo.TDecalTypes.bang_glass)
+                                impactDecals.Add(Game.Animation.TDecalTypes.bang_glass)
                                 state = 276
                             Case 388
                                 If Not withinWindow Then
@@ -690,21 +690,21 @@ Namespace App
                                             ' jump to resumeStep lands in Case Else and advances
                                             ' the enumerator.
                                             Case 1
-                                                footDecals = New List(Of p.bo.TDecalTypes)()
+                                                footDecals = New List(Of Game.Animation.TDecalTypes)()
                                                 innerState = 1
                                                 If GetCurrent() Is Nothing Then innerState = 15
                                             Case 12
                                                 DecalEmitter.juf(footPoint, footDecals(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, 0, GetDecalCount(footDecals), RandomPicker.jle)), 1.0 + footDecalSize, 1.0 + footDecalSize, 20.0, 1.0, 0.1, 0.1, 0.1, DecalEmitter.jue)
                                                 innerState = 0
                                             Case 15
-                                                footDecals.Add(p.bo.TDecalTypes.bang_concrete_bang)
+                                                footDecals.Add(Game.Animation.TDecalTypes.bang_concrete_bang)
                                                 innerState = 19
                                             Case 14
-                                                ExplosionSpawner.izz(DirectCast(p.bo.cxf, Entity), footEffects(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, 0, GetStringCount(footEffects), RandomPicker.jle)), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(footPoint, VectorMath.iyp), New Vector3(0F, 0F, 90F), 0.85 + Chance.iwu(PedBehaviorScript.ChannelHandle, Chance.iwa) * 0.25, 1.0, ExplosionSpawner.izy)
+                                                ExplosionSpawner.izz(DirectCast(Game.Animation.cxf, Entity), footEffects(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, 0, GetStringCount(footEffects), RandomPicker.jle)), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(footPoint, VectorMath.iyp), New Vector3(0F, 0F, 90F), 0.85 + Chance.iwu(PedBehaviorScript.ChannelHandle, Chance.iwa) * 0.25, 1.0, ExplosionSpawner.izy)
                                                 innerState = 17
                                                 If GetCurrent() IsNot Nothing Then innerState = 14
                                             Case 19
-                                                footDecals.Add(p.bo.TDecalTypes.bang_concrete_bang2)
+                                                footDecals.Add(Game.Animation.TDecalTypes.bang_concrete_bang2)
                                                 innerState = 4
                                                 If HasNoCurrent() Then innerState = 6
                                             Case 11
@@ -717,7 +717,7 @@ Namespace App
                                                 innerState = 1
                                                 If GetCurrent() IsNot Nothing Then innerState = resumeStep
                                             Case 6
-                                                footDecals.Add(p.bo.TDecalTypes.bang_glass)
+                                                footDecals.Add(Game.Animation.TDecalTypes.bang_glass)
                                                 innerState = 18
                                             Case 13
                                                 footEffects = New List(Of String)()
@@ -743,7 +743,7 @@ Namespace App
                                                 footNearGround = PositionReader.iib(Target, PositionReader.iht).Z - footPoint.Z < 2.0F
                                                 innerState = 3
                                             Case 18
-                                                footDecals.Add(p.bo.TDecalTypes.bang_glass2)
+                                                footDecals.Add(Game.Animation.TDecalTypes.bang_glass2)
                                                 resumeStep = 12
                                                 innerState = resumeStep
                                             Case 7
@@ -769,7 +769,7 @@ Namespace App
                                     footEnumerator.Dispose()
                                 End Try
                             Case 238
-                                primaryFlags = p.bo.animFlags.unk2_air
+                                primaryFlags = Game.Animation.animFlags.unk2_air
                                 state = 214
                             Case 262
                                 If Not needsCacheRefresh Then state = 1133 Else state = 134
@@ -787,7 +787,7 @@ Namespace App
                             Case 327
                                 If Not hasHit Then state = 1026 Else state = 67
                             Case 434
-                                impactDecals.Add(p.bo.TDecalTypes.bang_concrete_bang2)
+                                impactDecals.Add(Game.Animation.TDecalTypes.bang_concrete_bang2)
                                 state = 251
                             Case 298
                                 state = 294
@@ -815,7 +815,7 @@ Namespace App
                             Case 232
                                 If levelIsOne Then state = 1018 Else state = 293
                             Case 69
-                                PedAnimator.iyf(DirectCast(Target, Ped), TextTable.iaj(13424, TextTable.iag), TextTable.iaj(52344, TextTable.iag), 4.0, CType(48, p.bo.animFlags), False, 1.0, 0.0, True, "", -8.0, -1, False, PedAnimator.iye)
+                                PedAnimator.iyf(DirectCast(Target, Ped), TextTable.iaj(13424, TextTable.iag), TextTable.iaj(52344, TextTable.iag), 4.0, CType(48, Game.Animation.animFlags), False, 1.0, 0.0, True, "", -8.0, -1, False, PedAnimator.iye)
                                 state = 5
                             Case 396
                                 Attempts = 1
@@ -1035,7 +1035,7 @@ Namespace App
                                     If GetCurrent() IsNot Nothing Then Continue While
                                 End If
                             Case 276
-                                impactDecals.Add(p.bo.TDecalTypes.bang_glass2)
+                                impactDecals.Add(Game.Animation.TDecalTypes.bang_glass2)
                                 state = 205
                             Case 117
                                 If Not scaleBelowMax Then state = 1192 Else state = 257
@@ -1043,7 +1043,7 @@ Namespace App
                                 ' This animation starts at ratio 0.123382063806057. The mark
                                 ' tested at 1074 is 0.313382063806057, exactly 0.19 further, and
                                 ' the mark tested at 1025 is 0.272138873338699.
-                                PedAnimator.iyf(DirectCast(Target, Ped), TextTable.iaj(13128, TextTable.iag), TextTable.iaj(52256, TextTable.iag), 8.0, p.bo.animFlags.unk2_air, False, 1.0, 0.123382063806057, True, "", -8.0, -1, False, PedAnimator.iye)
+                                PedAnimator.iyf(DirectCast(Target, Ped), TextTable.iaj(13128, TextTable.iag), TextTable.iaj(52256, TextTable.iag), 8.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.123382063806057, True, "", -8.0, -1, False, PedAnimator.iye)
                                 resumeState = 219
                                 Continue While
                             Case 101
@@ -1071,7 +1071,7 @@ Namespace App
                             Case 401
                                 ' This start ratio, 0.151914815604687, is the same value set at
                                 ' 483 and must stay equal to it.
-                                PedAnimator.iyf(DirectCast(Target, Ped), TextTable.iaj(13128, TextTable.iag), TextTable.iaj(48094, TextTable.iag), 3.0, p.bo.animFlags.unk2_air, False, 1.0, 0.151914815604687, True, "", -8.0, -1, False, PedAnimator.iye)
+                                PedAnimator.iyf(DirectCast(Target, Ped), TextTable.iaj(13128, TextTable.iag), TextTable.iaj(48094, TextTable.iag), 3.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.151914815604687, True, "", -8.0, -1, False, PedAnimator.iye)
                                 state = 418
                             Case 382
                                 ActionInvoker.itl(Me, False, False, ActionInvoker.ith)
@@ -1102,7 +1102,7 @@ Namespace App
                             Case 263
                                 ' Both numeric arguments are 1000, the same values 1050 passes for
                                 ' the Target. This runs before the damage call at 288.
-                                PedRagdoll.jge(DirectCast(hitEntity, Ped), 1000, 1000, p.bo.TRagdollType.arms_windMill, True, True, False, PedRagdoll.jgd)
+                                PedRagdoll.jge(DirectCast(hitEntity, Ped), 1000, 1000, Game.Animation.TRagdollType.arms_windMill, True, True, False, PedRagdoll.jgd)
                                 state = 325
                                 If GetCurrent() IsNot Nothing Then Continue While
                             Case 27
@@ -1153,7 +1153,7 @@ Namespace App
                                 lookPoint.Z = Destination.Z
                                 state = 324
                             Case 60
-                                PedRagdoll.jge(DirectCast(Target, Ped), 1000, 1000, CType(-666, p.bo.TRagdollType), True, True, False, PedRagdoll.jgd)
+                                PedRagdoll.jge(DirectCast(Target, Ped), 1000, 1000, CType(-666, Game.Animation.TRagdollType), True, True, False, PedRagdoll.jgd)
                                 state = 21
                             Case 399
                                 levelIsZero = (Level = 0)
@@ -1184,7 +1184,7 @@ Namespace App
                                 ' Each of these explosions is placed 5.0 along VectorFactory.ilt
                                 ' from the Target's position. 1213 and 1451 differ from 1078 and
                                 ' 1402 only by 0.5 in the fourth argument.
-                                nc.jad(VectorOps.isl(PositionReader.iib(Target, PositionReader.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 5.0F, FloatMath.ise), VectorOps.isj), p.bo.TExplosionType.Bike, 0.0, 0.0, False, False, Nothing, nc.jac)
+                                nc.jad(VectorOps.isl(PositionReader.iib(Target, PositionReader.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 5.0F, FloatMath.ise), VectorOps.isj), Game.Animation.TExplosionType.Bike, 0.0, 0.0, False, False, Nothing, nc.jac)
                                 resumeState = 358
                                 Continue While
                             Case 270, 1011
@@ -1200,7 +1200,7 @@ Namespace App
                                 resumeState = 173
                                 Continue While
                             Case 63, 75, 1014
-                                yy.kqs(DirectCast(_secondaryEffect, p.bo.br), yy.kqr)
+                                yy.kqs(DirectCast(_secondaryEffect, Game.Animation.br), yy.kqr)
                                 state = 202
                                 If Not HasNoCurrent() Then state = 184
                             Case 278, 1017
@@ -1334,7 +1334,7 @@ Namespace App
                                 thirdAnimNotPlaying = Not EntityCheck.iyd(DirectCast(Target, Entity), TextTable.iaj(13398, TextTable.iag), TextTable.iaj(52320, TextTable.iag), 1.0, EntityCheck.iyb)
                                 state = 103
                             Case 226, 108
-                                nc.jad(VectorOps.isl(PositionReader.iib(Target, PositionReader.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 5.0F, FloatMath.ise), VectorOps.isj), p.bo.TExplosionType.Bike, 0.0, 0.5, False, False, Nothing, nc.jac)
+                                nc.jad(VectorOps.isl(PositionReader.iib(Target, PositionReader.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 5.0F, FloatMath.ise), VectorOps.isj), Game.Animation.TExplosionType.Bike, 0.0, 0.5, False, False, Nothing, nc.jac)
                                 state = 313
                                 If GetCurrent() IsNot Nothing Then Continue While
                             Case 285, 1074
@@ -1355,7 +1355,7 @@ Namespace App
                                 state = 299
                                 If GetCurrent() Is Nothing Then state = 311
                             Case 11, 200
-                                notKnown = Not zb.krb(DirectCast(PedBehaviorScript.SharedBuffer, p.bo.dv).flc, EntityKeys.jcr(hitEntity, EntityKeys.jbx), zb.kra)
+                                notKnown = Not zb.krb(DirectCast(PedBehaviorScript.SharedBuffer, Game.Animation.dv).flc, EntityKeys.jcr(hitEntity, EntityKeys.jbx), zb.kra)
                                 state = 437
                             Case 426, 379
                                 ' Foot points are collected only when ScanCounter is a multiple of
@@ -1379,7 +1379,7 @@ Namespace App
                                 bik = True
                                 state = 337
                             Case 160, 1086
-                                thirdFlags = CType(48, p.bo.animFlags)
+                                thirdFlags = CType(48, Game.Animation.animFlags)
                                 state = 389
                             Case 100, 48
                                 engineStalled = IsEngineStalled
@@ -1555,7 +1555,7 @@ Namespace App
                                 state = 65
                                 If GetCurrent() IsNot Nothing Then state = 0
                             Case 395, 2
-                                nc.jad(VectorOps.isl(PositionReader.iib(Target, PositionReader.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 5.0F, FloatMath.ise), VectorOps.isj), p.bo.TExplosionType.Bike, 0.0, 0.0, False, False, Nothing, nc.jac)
+                                nc.jad(VectorOps.isl(PositionReader.iib(Target, PositionReader.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 5.0F, FloatMath.ise), VectorOps.isj), Game.Animation.TExplosionType.Bike, 0.0, 0.0, False, False, Nothing, nc.jac)
                                 resumeState = 453
                                 Continue While
                             Case 170, 1162
@@ -1608,11 +1608,11 @@ Namespace App
                                     If Not HasNoCurrent() Then Continue While
                                 End If
                             Case 255, 1177
-                                thirdFlags = p.bo.animFlags.unk2_air
+                                thirdFlags = Game.Animation.animFlags.unk2_air
                                 state = 410
                                 If Not HasNoCurrent() Then Continue While
                             Case 456, 302
-                                nc.jad(VectorOps.isl(PositionReader.iib(Target, PositionReader.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 5.0F, FloatMath.ise), VectorOps.isj), p.bo.TExplosionType.Bike, 0.0, 0.5, False, False, Nothing, nc.jac)
+                                nc.jad(VectorOps.isl(PositionReader.iib(Target, PositionReader.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 5.0F, FloatMath.ise), VectorOps.isj), Game.Animation.TExplosionType.Bike, 0.0, 0.5, False, False, Nothing, nc.jac)
                                 state = 46
                                 If Not HasNoCurrent() Then Continue While
                             Case 130, 1181

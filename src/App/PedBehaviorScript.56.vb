@@ -176,7 +176,7 @@ Partial Public Class PedBehaviorScript
         End Function
 
         Friend Shared Function GetDecalCount(pList As Object) As Integer
-            Return DirectCast(pList, List(Of Game.PedAnimations.TDecalTypes)).Count
+            Return DirectCast(pList, List(Of Game.Animation.TDecalTypes)).Count
         End Function
 
         Friend Shared Sub ClearWaypoints(pList As Object)

@@ -91,9 +91,9 @@ Namespace App
                             ' IsGrounded starts it at phase 0.025 instead of 0.1289, and fleeing
                             ' blends at 8 rather than 4, both scaled by AnimBlendScale.
                             If Not EntityCheck.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 1.0, EntityCheck.Slot1) Then
-                                Dim flags As Game.PedAnimations.animFlags = Game.PedAnimations.animFlags.unk2_air
+                                Dim flags As Game.Animation.animFlags = Game.Animation.animFlags.unk2_air
                                 If CType(Context, PedContext).IsActive2 Then
-                                    flags = CType(48, Game.PedAnimations.animFlags)
+                                    flags = CType(48, Game.Animation.animFlags)
                                 End If
                                 If Not IsFleeing Then
                                     Dim startPhase As Double = 0.128944628089666
@@ -226,7 +226,7 @@ Namespace App
                             ' The animation is started at 0.2152 until the check passes. Then the
                             ' same value goes through Slot2 and Level 8 begins.
                             If Not EntityCheck.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(13334, TextTable.Slot1), TextTable.Invoke(97244, TextTable.Slot1), 1.0, EntityCheck.Slot1) Then
-                                PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(13334, TextTable.Slot1), TextTable.Invoke(97244, TextTable.Slot1), 2.0, Game.PedAnimations.animFlags.unk2_air, False, 1.0, 0.215203835964203, True, "", -8.0, -1, False, PedAnimator.Slot1)
+                                PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(13334, TextTable.Slot1), TextTable.Invoke(97244, TextTable.Slot1), 2.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.215203835964203, True, "", -8.0, -1, False, PedAnimator.Slot1)
                             Else
                                 Level = 8
                                 EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(13334, TextTable.Slot1), TextTable.Invoke(97244, TextTable.Slot1), 0.215203835964203, EntityAnimator.Slot2)
@@ -266,11 +266,11 @@ Namespace App
                             ' The second animation is started only after the first is running, and
                             ' it is slowed to 0.1. Level 10 begins once both are running.
                             If Not EntityCheck.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14464, TextTable.Slot1), TextTable.Invoke(52344, TextTable.Slot1), 1.0, EntityCheck.Slot1) Then
-                                PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(14464, TextTable.Slot1), TextTable.Invoke(52344, TextTable.Slot1), 8.0, CType(48, Game.PedAnimations.animFlags), False, 1.0, 0.21811197757721, True, "", -8.0, -1, False, PedAnimator.Slot1)
+                                PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(14464, TextTable.Slot1), TextTable.Invoke(52344, TextTable.Slot1), 8.0, CType(48, Game.Animation.animFlags), False, 1.0, 0.21811197757721, True, "", -8.0, -1, False, PedAnimator.Slot1)
                             Else
                                 EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14464, TextTable.Slot1), TextTable.Invoke(52344, TextTable.Slot1), 0.1, EntityAnimator.Slot1)
                                 If Not EntityCheck.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(13334, TextTable.Slot1), TextTable.Invoke(97310, TextTable.Slot1), 1.0, EntityCheck.Slot1) Then
-                                    PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(13334, TextTable.Slot1), TextTable.Invoke(97310, TextTable.Slot1), 8.0, Game.PedAnimations.animFlags.unk2_air, False, 1.0, 0.201817327141762, True, "", -8.0, -1, False, PedAnimator.Slot1)
+                                    PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(13334, TextTable.Slot1), TextTable.Invoke(97310, TextTable.Slot1), 8.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.201817327141762, True, "", -8.0, -1, False, PedAnimator.Slot1)
                                 Else
                                     Level = 10
                                     EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(13334, TextTable.Slot1), TextTable.Invoke(97310, TextTable.Slot1), 0.1, EntityAnimator.Slot1)
@@ -379,11 +379,11 @@ Namespace App
                                 velocity.Z = 0.0F
                                 EntityActions.Invoke(_ped, FloatMath.Invoke(velocity, 0.98F, FloatMath.Slot1), EntityActions.Slot1)
                                 If Not EntityCheck.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(13916, TextTable.Slot1), TextTable.Invoke(97372, TextTable.Slot1), 1.0, EntityCheck.Slot1) Then
-                                    PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(13916, TextTable.Slot1), TextTable.Invoke(97372, TextTable.Slot1), 2.0, CType(48, Game.PedAnimations.animFlags), False, 1.0, 0.909, True, "", -8.0, -1, False, PedAnimator.Slot1)
+                                    PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(13916, TextTable.Slot1), TextTable.Invoke(97372, TextTable.Slot1), 2.0, CType(48, Game.Animation.animFlags), False, 1.0, 0.909, True, "", -8.0, -1, False, PedAnimator.Slot1)
                                 Else
                                     EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(13916, TextTable.Slot1), TextTable.Invoke(97372, TextTable.Slot1), 0.909, EntityAnimator.Slot2)
                                     If Not EntityCheck.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14284, TextTable.Slot1), TextTable.Invoke(53536, TextTable.Slot1), 1.0, EntityCheck.Slot1) Then
-                                        PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(14284, TextTable.Slot1), TextTable.Invoke(53536, TextTable.Slot1), 1.0, Game.PedAnimations.animFlags.unk2_air, False, 1.0, 0.0, True, "", -8.0, -1, False, PedAnimator.Slot1)
+                                        PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(14284, TextTable.Slot1), TextTable.Invoke(53536, TextTable.Slot1), 1.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.0, True, "", -8.0, -1, False, PedAnimator.Slot1)
                                     Else
                                         EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14284, TextTable.Slot1), TextTable.Invoke(53536, TextTable.Slot1), 1.0, EntityAnimator.Slot1)
                                     End If

@@ -84,10 +84,10 @@ Namespace App
 
                         Case 2
                             If Not EntityCheck.iyd(DirectCast(_pendingTarget, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 1.0, EntityCheck.iyb) Then
-                                Dim flags As p.bo.animFlags = p.bo.animFlags.unk2_air
+                                Dim flags As Game.Animation.animFlags = Game.Animation.animFlags.unk2_air
                                 If DirectCast(Context, PedContext).IsActive2 Then
                                     ' When IsActive2 is set, this replaces the default flags.
-                                    flags = CType(48, p.bo.animFlags)
+                                    flags = CType(48, Game.Animation.animFlags)
                                 End If
                                 If Not IsFleeing Then
                                     ' The clip restarts whenever the check fails. Fleeing uses
