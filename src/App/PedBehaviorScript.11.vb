@@ -26,15 +26,15 @@ Namespace App
             Next
 
             ' The player's railgun effects are active only while the HUD is visible.
-            Dim playerArmed As Boolean = IsHudVisible AndAlso Game.Player.Character.Weapons.Current.Hash = WeaponHash.Railgun
+            Dim playerArmed As Boolean = IsHudVisible AndAlso GTA.Game.Player.Character.Weapons.Current.Hash = WeaponHash.Railgun
 
             If playerArmed Then
-                If Not ContainsHandle(NearbyPeds, Game.Player.Character.Handle) Then
-                    NearbyPeds.Add(Game.Player.Character)
+                If Not ContainsHandle(NearbyPeds, GTA.Game.Player.Character.Handle) Then
+                    NearbyPeds.Add(GTA.Game.Player.Character)
                 End If
             Else
-                If ContainsHandle(NearbyPeds, Game.Player.Character.Handle) Then
-                    NearbyPeds.Remove(Game.Player.Character)
+                If ContainsHandle(NearbyPeds, GTA.Game.Player.Character.Handle) Then
+                    NearbyPeds.Remove(GTA.Game.Player.Character)
                 End If
 
                 ' Once the player stops holding the railgun, the tracked glow particles are
@@ -58,7 +58,7 @@ Namespace App
                 Try
                     If member.Exists() AndAlso member.IsAlive Then
                         If member.Weapons.Current.Hash = WeaponHash.Railgun Then
-                            Dim isPlayer As Boolean = member = Game.Player.Character
+                            Dim isPlayer As Boolean = member = GTA.Game.Player.Character
 
                             If fire Then
                                 ' DamagedIds is refilled on every pulse, so the blood is cleared
@@ -89,7 +89,7 @@ Namespace App
                             World.DrawLightWithRange(member.GetBoneCoord(Bone.SKEL_R_Hand, New Vector3(0.7F, 0.02F, 0.08F)), Color.Lime, 1.0F, 5.0F)
 
                             If isPlayer Then
-                                Game.Player.Character.Weapons.Current.AmmoInClip = 1
+                                GTA.Game.Player.Character.Weapons.Current.AmmoInClip = 1
                             End If
 
                             ' The player's shots are spaced 500 ms apart. All other peds share one
@@ -135,7 +135,7 @@ Namespace App
 
             If ArchiveHandle Is Nothing Then Return
 
-            If Not IsDebugMode OrElse Game.Player.WantedLevel < RetryLimit Then Return
+            If Not IsDebugMode OrElse GTA.Game.Player.WantedLevel < RetryLimit Then Return
 
             ' The cleanup and the scan run only on ticks where ScanCounter is a multiple of 500,
             ' including zero.
@@ -169,7 +169,7 @@ Namespace App
                     If CountPeds(NearbyPeds) < PedLimit Then
                         For Each candidate As Ped In World.GetNearbyPeds(GameplayCamera.Position, 100.0F)
                             Try
-                                If candidate.Exists() AndAlso candidate.IsAlive AndAlso Not candidate.IsPlayer AndAlso candidate.IsInCombatAgainst(Game.Player.Character) AndAlso candidate.Weapons.Current.Hash <> WeaponHash.Unarmed AndAlso candidate.IsOnScreen AndAlso Not ContainsHandle(NearbyPeds, candidate.Handle) Then
+                                If candidate.Exists() AndAlso candidate.IsAlive AndAlso Not candidate.IsPlayer AndAlso candidate.IsInCombatAgainst(GTA.Game.Player.Character) AndAlso candidate.Weapons.Current.Hash <> WeaponHash.Unarmed AndAlso candidate.IsOnScreen AndAlso Not ContainsHandle(NearbyPeds, candidate.Handle) Then
                                     ' Count is checked again because each add grows it. Return
                                     ' ends the whole method, not just this loop.
                                     If CountPeds(NearbyPeds) < PedLimit Then

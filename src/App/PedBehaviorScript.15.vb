@@ -32,7 +32,7 @@ Namespace App
                 Exit Sub
             End If
 
-            If Not (Game.Player.Character.Weapons.Current.Hash = WeaponHash.Unarmed) Then
+            If Not (GTA.Game.Player.Character.Weapons.Current.Hash = WeaponHash.Unarmed) Then
                 Exit Sub
             End If
 
@@ -128,7 +128,7 @@ Namespace App
 
                         ' Clamped to 0.3–1. For example, a target 20 units from the player gives
                         ' 0.6, and anything 35 or more units away gives 0.3.
-                        distanceScale = Math.Max(0.3, Math.Min(1.0F, 1.0F - target.Position.DistanceTo(Game.Player.Character.Position) / 50.0F))
+                        distanceScale = Math.Max(0.3, Math.Min(1.0F, 1.0F - target.Position.DistanceTo(GTA.Game.Player.Character.Position) / 50.0F))
                         markerColor = Color.FromArgb(200, 255, 0, 0)
 
                         If TeamMode AndAlso Not CType(ArchiveHandle, PedContext).IsFriendly(target) Then
@@ -154,7 +154,7 @@ Namespace App
             Dim foundTarget As Entity
             Dim targetVehicle As Vehicle
 
-            PedScanner.Scan(Game.Player.Character, 100.0, True, False, 100, -1.0, True)
+            PedScanner.Scan(GTA.Game.Player.Character, 100.0, True, False, 100, -1.0, True)
 
             currentTime = DateTime.Now
             elapsed = currentTime.Subtract(OverlayTime)
@@ -167,18 +167,18 @@ Namespace App
 
             OverlayTime = DateTime.Now
 
-            hitResult = World.Raycast(GameplayCamera.Position, GameplayCamera.Position + GameplayCamera.Direction * 550.0F, IntersectOptions.Everything, Game.Player.Character)
+            hitResult = World.Raycast(GameplayCamera.Position, GameplayCamera.Position + GameplayCamera.Direction * 550.0F, IntersectOptions.Everything, GTA.Game.Player.Character)
 
             With CType(ArchiveHandle, PedContext)
                 .HasAimHit = False
 
                 ' Hits on the player character are not counted. Without a hit, the base is 20
                 ' units ahead of the player along the camera direction, with HasAimHit False.
-                If hitResult.DitHitAnything AndAlso (Not hitResult.DitHitEntity OrElse Not hitResult.HitEntity.Equals(Game.Player.Character)) Then
+                If hitResult.DitHitAnything AndAlso (Not hitResult.DitHitEntity OrElse Not hitResult.HitEntity.Equals(GTA.Game.Player.Character)) Then
                     .BasePosition2 = hitResult.HitCoords
                     .HasAimHit = True
                 Else
-                    .BasePosition2 = Game.Player.Character.Position + GameplayCamera.Direction * 20.0F
+                    .BasePosition2 = GTA.Game.Player.Character.Position + GameplayCamera.Direction * 20.0F
                 End If
 
                 If Not .IsIdle OrElse .IsAttacking OrElse .IsGrabbing OrElse .IsThrowing Then
