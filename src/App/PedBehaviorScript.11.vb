@@ -9,7 +9,7 @@ Namespace App
         Inherits Script
 
         <MethodImpl(MethodImplOptions.NoInlining)>
-        Private Sub ManagePedGuards()
+        Friend Sub ManagePedGuards()
             ' Walk backwards so RemoveAt does not skip the record that slides into the freed slot.
             For index As Integer = ScanResults.Count - 1 To 0 Step -1
                 Try

@@ -12,7 +12,7 @@ Namespace App
         ''' overlay and all value edits for that frame.
         ''' </summary>
         <MethodImpl(MethodImplOptions.NoInlining)>
-        Private Sub ProcessKeyInput()
+        Friend Sub ProcessKeyInput()
             If Not IsPedLocked Then Return
 
             ' Without an active entry, or when the check fails, the script is handed back with

@@ -11,12 +11,12 @@ Namespace App
         ''' With notify False only the lock is cleared. With True, ActiveEntry must hold a
         ''' PedContext, and its entry's LastUpdate is stamped with the current time.
         ''' </summary>
-        Private Sub ResetCarry(ByVal notify As Boolean)
+        Friend Sub ResetCarry(ByVal notify As Boolean)
             IsPedLocked = False
             If notify Then
                 MessageSender.Send(Me, MessageSender.ScriptTarget)
-                MessageSender.Send(HandleResolver.Resolve(DirectCast(ActiveEntry, PedContext).Handle, HandleResolver.DefaultTarget), MessageSender.EntityTarget)
-                HandleResolver.Resolve(DirectCast(ActiveEntry, PedContext).Handle, HandleResolver.DefaultTarget).LastUpdate = ClockHelper.GetNow(ClockHelper.NowTarget)
+                MessageSender.Send(HandleResolver.Resolve(DirectCast(ActiveEntry, PedContext).ban, HandleResolver.DefaultTarget), MessageSender.EntityTarget)
+                HandleResolver.Resolve(DirectCast(ActiveEntry, PedContext).ban, HandleResolver.DefaultTarget).LastUpdated = ClockHelper.GetNow(ClockHelper.NowTarget)
                 If ArchiveHandle IsNot Nothing AndAlso DirectCast(DirectCast(DirectCast(ArchiveHandle, PedContext)._followTarget, ModManager.ModEntry).FilePath, String) = DirectCast(DirectCast(DirectCast(ActiveEntry, PedContext)._followTarget, ModManager.ModEntry).FilePath, String) Then
                     EntityMarker.Update(DirectCast(ArchiveHandle, PedContext).Config, EntityMarker.ResetTarget)
                 End If
@@ -181,16 +181,16 @@ Namespace App
         ''' </summary>
         Private Sub ApplyGrabAnimation(ByRef context As PedContext)
             If DirectCast(SelectionReader.GetSelection(SaveHandle, SelectionReader.DefaultTarget).Caption, String) = TextTable.GetText(1726, TextTable.TextTarget) Then
-                EntityNatives.GetItem(context.Handle, TextTable.GetText(22222, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = GrabController.GrabAnimator.TGrabAnim.oneHand
+                EntityNatives.GetItem(context.ban, TextTable.GetText(22222, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = GrabController.GrabAnimator.TGrabAnim.oneHand
             ElseIf DirectCast(SelectionReader.GetSelection(SaveHandle, SelectionReader.DefaultTarget).Caption, String) = TextTable.GetText(1784, TextTable.TextTarget) Then
-                EntityNatives.GetItem(context.Handle, TextTable.GetText(22222, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = GrabController.GrabAnimator.TGrabAnim.oneHandOnRightSide
+                EntityNatives.GetItem(context.ban, TextTable.GetText(22222, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = GrabController.GrabAnimator.TGrabAnim.oneHandOnRightSide
             ElseIf DirectCast(SelectionReader.GetSelection(SaveHandle, SelectionReader.DefaultTarget).Caption, String) = TextTable.GetText(1838, TextTable.TextTarget) Then
-                EntityNatives.GetItem(context.Handle, TextTable.GetText(22222, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = GrabController.GrabAnimator.TGrabAnim.twoHands
+                EntityNatives.GetItem(context.ban, TextTable.GetText(22222, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = GrabController.GrabAnimator.TGrabAnim.twoHands
             End If
 
-            EntityCleanup.Refresh(context.Handle, EntityCleanup.DefaultTarget)
+            EntityCleanup.Refresh(context.ban, EntityCleanup.DefaultTarget)
             EntityMarker.Update(context, EntityMarker.ActivateTarget)
-            ItemLookup.Find(HandleResolver.Resolve(context.Handle, HandleResolver.DefaultTarget), TextTable.GetText(17676, TextTable.TextTarget), ItemLookup.DefaultTarget).Detail = TextTable.GetText(CInt(DirectCast(context.Config, PedSettings).GrabAnimation), TextTable.NumberTarget)
+            ItemLookup.Find(HandleResolver.Resolve(context.ban, HandleResolver.DefaultTarget), TextTable.GetText(17676, TextTable.TextTarget), ItemLookup.DefaultTarget).Value = TextTable.GetText(CInt(DirectCast(context.Config, PedSettings).GrabAnimation), TextTable.NumberTarget)
             AnimationSync.Apply(DirectCast(context.Data, GrabController).Actor, DirectCast(context.Config, PedSettings).GrabAnimation, DirectCast(context.Config, PedSettings).IsGrabbing, AnimationSync.DefaultTarget)
 
             ' An archive entry sharing the mod file path is reset and re-synced so it matches the
@@ -207,22 +207,22 @@ Namespace App
         ''' </summary>
         Private Sub ApplyCarryMode(ByRef context As PedContext)
             If DirectCast(SelectionReader.GetSelection(LoadHandle, SelectionReader.DefaultTarget).Caption, String) = TextTable.GetText(1960, TextTable.TextTarget) Then
-                EntityNatives.GetItem(context.Handle, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.ripOff
+                EntityNatives.GetItem(context.ban, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.ripOff
             ElseIf DirectCast(SelectionReader.GetSelection(LoadHandle, SelectionReader.DefaultTarget).Caption, String) = TextTable.GetText(2040, TextTable.TextTarget) Then
-                EntityNatives.GetItem(context.Handle, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.carry
+                EntityNatives.GetItem(context.ban, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.carry
             ElseIf DirectCast(SelectionReader.GetSelection(LoadHandle, SelectionReader.DefaultTarget).Caption, String) = TextTable.GetText(2002, TextTable.TextTarget) Then
-                EntityNatives.GetItem(context.Handle, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.grab
+                EntityNatives.GetItem(context.ban, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.grab
             ElseIf DirectCast(SelectionReader.GetSelection(LoadHandle, SelectionReader.DefaultTarget).Caption, String) = TextTable.GetText(2082, TextTable.TextTarget) Then
-                EntityNatives.GetItem(context.Handle, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.enterVeh
+                EntityNatives.GetItem(context.ban, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.enterVeh
             ElseIf DirectCast(SelectionReader.GetSelection(LoadHandle, SelectionReader.DefaultTarget).Caption, String) = TextTable.GetText(2144, TextTable.TextTarget) Then
-                EntityNatives.GetItem(context.Handle, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.normalEnterVeh
+                EntityNatives.GetItem(context.ban, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.normalEnterVeh
             ElseIf DirectCast(SelectionReader.GetSelection(LoadHandle, SelectionReader.DefaultTarget).Caption, String) = TextTable.GetText(2208, TextTable.TextTarget) Then
-                EntityNatives.GetItem(context.Handle, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.none
+                EntityNatives.GetItem(context.ban, TextTable.GetText(22254, TextTable.TextTarget), "", "", EntityNatives.DefaultTarget).Value = PedContext.BlipTarget.TMode.none
             End If
 
-            EntityCleanup.Refresh(context.Handle, EntityCleanup.DefaultTarget)
+            EntityCleanup.Refresh(context.ban, EntityCleanup.DefaultTarget)
             EntityMarker.Update(context, EntityMarker.ActivateTarget)
-            ItemLookup.Find(HandleResolver.Resolve(context.Handle, HandleResolver.DefaultTarget), TextTable.GetText(17722, TextTable.TextTarget), ItemLookup.DefaultTarget).Detail = TextTable.GetText(CInt(DirectCast(context.Config, PedSettings).MovementMode), TextTable.NumberTarget)
+            ItemLookup.Find(HandleResolver.Resolve(context.ban, HandleResolver.DefaultTarget), TextTable.GetText(17722, TextTable.TextTarget), ItemLookup.DefaultTarget).Value = TextTable.GetText(CInt(DirectCast(context.Config, PedSettings).MovementMode), TextTable.NumberTarget)
 
             If ArchiveHandle IsNot Nothing AndAlso DirectCast(DirectCast(DirectCast(ArchiveHandle, PedContext)._followTarget, ModManager.ModEntry).FilePath, String) = DirectCast(DirectCast(context._followTarget, ModManager.ModEntry).FilePath, String) Then
                 EntityMarker.Update(DirectCast(ArchiveHandle, PedContext).Config, EntityMarker.ResetTarget)

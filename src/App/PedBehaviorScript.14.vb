@@ -11,7 +11,7 @@ Partial Public Class PedBehaviorScript
         For Each item As PedContext In ArchivedItems
             ' Entities are matched by handle. Only downed or stunned entries whose target still
             ' exists count.
-            If (item.IsDowned OrElse item.IsStunned) AndAlso EntityChecker.Test(CType(item.Target, Entity), EntityChecker.Exists) AndAlso EntityKeys.ReadInt(item.Target, EntityKeys.Handle) = EntityKeys.ReadInt(entity, EntityKeys.Handle) Then
+            If (item.IsDowned OrElse item.IsStunned) AndAlso EntityChecker.Test(CType(item.Target, Entity), EntityChecker.ExistsCheck) AndAlso EntityKeys.ReadInt(item.Target, EntityKeys.Handle) = EntityKeys.ReadInt(entity, EntityKeys.Handle) Then
                 Return True
             End If
         Next
@@ -20,7 +20,7 @@ Partial Public Class PedBehaviorScript
 
     Private Shared Function IsTargetNearby(entity As Object) As Boolean
         For Each item As PedContext In ArchivedItems
-            If item.IsArmed2 AndAlso EntityChecker.Test(CType(item.Target, Entity), EntityChecker.Exists) AndAlso EntityKeys.ReadInt(item.Target, EntityKeys.Handle) = EntityKeys.ReadInt(entity, EntityKeys.Handle) Then
+            If item.IsArmed2 AndAlso EntityChecker.Test(CType(item.Target, Entity), EntityChecker.ExistsCheck) AndAlso EntityKeys.ReadInt(item.Target, EntityKeys.Handle) = EntityKeys.ReadInt(entity, EntityKeys.Handle) Then
                 Return True
             End If
         Next
@@ -52,7 +52,7 @@ Partial Public Class PedBehaviorScript
             ' The base size is 0.0979 × 0.25, about 0.0245. Near the target it grows by 1.35, to
             ' about 0.033.
             Dim spriteSize As Vector2 = Vector2Math.Scale(New Vector2(0.0979F, 0.0979F), 0.25F, Vector2Math.Multiply)
-            Dim nearPoint As Vector3 = VectorOps.Combine(VectorFactory.GetVector(VectorFactory.Origin), FloatMath.Scale(VectorFactory.GetVector(VectorFactory.Axis), DistanceCalc.Measure(VectorFactory.GetVector(VectorFactory.Origin), target, DistanceCalc.Between), FloatMath.Multiplier), VectorOps.Add)
+            Dim nearPoint As Vector3 = VectorOps.Combine(VectorFactory.GetVector(VectorFactory.Origin), FloatMath.Scale(VectorFactory.GetVector(VectorFactory.ForwardVector), DistanceCalc.Measure(VectorFactory.GetVector(VectorFactory.Origin), target, DistanceCalc.Between), FloatMath.Multiplier), VectorOps.Add)
             Dim tint As Color = ColorBuilder.FromArgb(255, 255, 200, 0, ColorBuilder.Builder)
             Dim speed As Double = 0.25
             ' The aim counts as near when the point at the target's distance along the axis lies
@@ -76,10 +76,10 @@ Partial Public Class PedBehaviorScript
         If ArchiveHandle Is Nothing Then Return
         If Not ActionCheck.Test(ModelLookup.Get(GameWorld.Get(GameWorld.Player), ModelLookup.Character), ActionCheck.IsVisible) Then Return
         If IsPedLocked Then Return
-        Dim blocked As Boolean = ActionCheck.Test(CType(ArchiveHandle, PedContext).Target, ActionCheck.IsDead) OrElse EntityChecker.Test(EntityLookup.Get(CType(ArchiveHandle, PedContext).Target, EntityLookup.Owner), EntityChecker.Exists) OrElse EntityChecker.Test(EntityLookup.Get(CType(ArchiveHandle, PedContext).Target, EntityLookup.Driver), EntityChecker.Exists)
+        Dim blocked As Boolean = ActionCheck.Test(CType(ArchiveHandle, PedContext).Target, ActionCheck.DeadOp) OrElse EntityChecker.Test(EntityLookup.Get(CType(ArchiveHandle, PedContext).Target, EntityLookup.Owner), EntityChecker.ExistsCheck) OrElse EntityChecker.Test(EntityLookup.Get(CType(ArchiveHandle, PedContext).Target, EntityLookup.Driver), EntityChecker.ExistsCheck)
         If blocked Then Return
-        EntityCleanup.Run(Me, EntityCleanup.Prepare)
-        EntityCleanup.Run(Me, EntityCleanup.Refresh)
+        EntityCleanup.Run(Me, EntityCleanup.PrepareSlot)
+        EntityCleanup.Run(Me, EntityCleanup.RefreshSlot)
         ' Cleanup runs before this check, so it also happens on frames where nothing is drawn.
         If Not IsSlowMotion OrElse IsVehicleMode Then Return
 
@@ -125,24 +125,24 @@ Partial Public Class PedBehaviorScript
 
     Private Sub UpdateState()
         If ActionCheck.Test(ArchiveHandle, ActionCheck.IsDisabled) OrElse ActionCheck.Test(ArchiveHandle, ActionCheck.IsHandled) OrElse CType(ArchiveHandle, PedContext).IsEnabled Then Return
-        EntityCleanup.Run(CType(ArchiveHandle, PedContext).Handle, EntityCleanup.Release)
-        Dim pending As Boolean = CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).IsDirty
+        EntityCleanup.Run(CType(ArchiveHandle, PedContext).Handle, EntityCleanup.ReleaseTarget)
+        Dim pending As Boolean = CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.AttackProfile).IsDirty
         ' The flag is cleared as soon as it is read, so each change triggers one reset and refresh
         ' only.
-        CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).IsDirty = False
-        If CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).IsShown Then
+        CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.AttackProfile).IsDirty = False
+        If CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.AttackProfile).IsShown Then
             ' Closing takes precedence, so a pending change is not refreshed while closing.
-            If CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).IsClosing Then
+            If CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.AttackProfile).IsClosing Then
                 MessageSender.Send(Me, MessageSender.Close)
             ElseIf pending Then
-                EntityMarker.Mark(ArchiveHandle, EntityMarker.Reset)
+                EntityMarker.Mark(ArchiveHandle, EntityMarker.ResetArchive)
                 MessageSender.Send(MenuHandle, MessageSender.Refresh)
             End If
         End If
         ' Stats are written back when the handle has finished or a change was pending.
         If ActionCheck.Test(CType(ArchiveHandle, PedContext).Handle, ActionCheck.IsFinished) OrElse pending Then
-            If CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).Stats IsNot Nothing Then
-                ValueWriter.Write(ArchiveHandle, CType(CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.ActorData).Stats, Game.Animation.ActorData.ActorStats).Value, ValueWriter.Setter)
+            If CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.AttackProfile).Stats IsNot Nothing Then
+                ValueWriter.Write(ArchiveHandle, CType(CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.AttackProfile).Stats, Game.Animation.AttackProfile.ActorStats).Value, ValueWriter.Setter)
             End If
         End If
     End Sub

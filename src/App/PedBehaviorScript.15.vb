@@ -9,7 +9,7 @@ Namespace App
 
         Private TeamMode As Boolean
 
-        Private Sub DrawTargetMarkers()
+        Friend Sub DrawTargetMarkers()
             Dim rightVector As Vector3
             Dim forwardVector As Vector3
             Dim screenTarget As Vector2
@@ -24,15 +24,15 @@ Namespace App
             Dim markerColor As Color
             Dim distanceScale As Double
 
-            If CType(CType(ArchiveHandle, PedContext).Handle, ActorData).IsPaused Then
+            If CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.AttackProfile).IsPaused Then
                 Exit Sub
             End If
 
-            If RandomChance.OneIn(200) Then
+            If RandomChance.Invoke(200, RandomChance.OneIn) Then
                 Exit Sub
             End If
 
-            If Not (GTA.Game.Player.Character.Weapons.Current.Hash = WeaponHash.Unarmed) Then
+            If Not (GTA.Game.Player.Character.Weapons.Current.Hash = GTA.Native.WeaponHash.Unarmed) Then
                 Exit Sub
             End If
 
@@ -78,7 +78,7 @@ Namespace App
 
             ' Clamped to 0.25–1. For example, a distance of 10 gives 0.6. At about 100 units out,
             ' 1 - d/25 is negative, so this normally clamps to 0.25.
-            markerScale = Math.Max(0.25, Math.Min(1.0F, 1.0F - aimPoint.DistanceTo(GameplayCamera.Position) / 25.0F))
+            markerScale = System.Math.Max(0.25, System.Math.Min(1.0F, 1.0F - aimPoint.DistanceTo(GameplayCamera.Position) / 25.0F))
             markerSize = New Vector2(0.0979F, 0.0979F) * CSng(markerScale)
 
             If IsOverlayVisible Then
@@ -128,7 +128,7 @@ Namespace App
 
                         ' Clamped to 0.3–1. For example, a target 20 units from the player gives
                         ' 0.6, and anything 35 or more units away gives 0.3.
-                        distanceScale = Math.Max(0.3, Math.Min(1.0F, 1.0F - target.Position.DistanceTo(GTA.Game.Player.Character.Position) / 50.0F))
+                        distanceScale = System.Math.Max(0.3, System.Math.Min(1.0F, 1.0F - target.Position.DistanceTo(GTA.Game.Player.Character.Position) / 50.0F))
                         markerColor = Color.FromArgb(200, 255, 0, 0)
 
                         If TeamMode AndAlso Not CType(ArchiveHandle, PedContext).IsFriendly(target) Then
@@ -144,7 +144,7 @@ Namespace App
             Next
         End Sub
 
-        Private Sub HandleGroundPunch()
+        Friend Sub HandleGroundPunch()
             Dim currentTime As DateTime
             Dim elapsed As TimeSpan
             Dim hitResult As RaycastResult
@@ -186,17 +186,17 @@ Namespace App
 
                     ' Entities the player holds, grabs or carries are excluded so the search
                     ' cannot return them.
-                    For Each part As PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment In CType(CachedModelRef, PedTracking.PedSystem.LimbState.PedBodyParts).Records
-                        If Entity.Exists(CType(part.ParentEntity, Entity)) Then
-                            ignoredHandles.Add(CType(part.ParentEntity, Entity).Handle)
+                    For Each part As Menu.ScriptHost.Incidents.PedEffects.BodyHit In CType(CachedModelRef, Menu.ScriptHost.Incidents.PedEffects).Hits
+                        If Entity.Exists(CType(part.Host, Entity)) Then
+                            ignoredHandles.Add(CType(part.Host, Entity).Handle)
                         End If
                     Next
 
-                    If CType(.MapKey, PedContext.AimTask).IsHolding AndAlso Entity.Exists(CType(CType(CType(.MapKey, PedContext.AimTask).HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ParentEntity, Entity)) Then
-                        ignoredHandles.Add(CType(CType(CType(.MapKey, PedContext.AimTask).HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ParentEntity, Entity).Handle)
+                    If CType(.MapKey, PedContext.AimTask).IsHolding AndAlso Entity.Exists(CType(CType(CType(.MapKey, PedContext.AimTask).HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Host, Entity)) Then
+                        ignoredHandles.Add(CType(CType(CType(.MapKey, PedContext.AimTask).HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Host, Entity).Handle)
                     End If
 
-                    If Not CType(.Data, Grabbing.GrabController).IsEmpty Then
+                    If Not CType(.Data, Grabbing.GrabController).IsIdle Then
                         ' When the controller is not empty, its target is added without an
                         ' existence check.
                         ignoredHandles.Add(CType(CType(.Data, Grabbing.GrabController).Target, Entity).Handle)

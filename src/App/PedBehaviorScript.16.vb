@@ -14,7 +14,7 @@ Namespace App
             Return False
         End Function
 
-        Private Class SavedTarget
+        Friend Class SavedTarget
             Private _position As Vector3 = New Vector3()
             Private _velocity As Vector3 = New Vector3()
             Private _startTime As DateTime
@@ -23,7 +23,7 @@ Namespace App
             Public Sub New(position As Vector3, velocity As Vector3)
                 _position = position
                 _velocity = velocity
-                _effectHandle = ParticleStarter.Invoke(Game.Animation.ActivePed, HashLookup.GetText(50080, HashLookup.Source), HashLookup.GetText(50148, HashLookup.Source), VectorMath.Invoke(_position, VectorMath.Target), New Vector3(0.0F, 0.0F, 0.0F), 0.3, 0.11, False, -1, Nothing, -1.0, -1.0, True, ParticleStarter.Target)
+                _effectHandle = ParticleStarter.Invoke(Game.Animation.EffectAnchor, HashLookup.GetText(50080, HashLookup.Source), HashLookup.GetText(50148, HashLookup.Source), VectorMath.Invoke(_position, VectorMath.Target), New Vector3(0.0F, 0.0F, 0.0F), 0.3, 0.11, False, -1, Nothing, -1.0, -1.0, True, ParticleStarter.Target)
                 _startTime = DateTime.Now
             End Sub
 
@@ -32,7 +32,7 @@ Namespace App
                 ' -2 gives 250 + 500 = 750 ms. An upward or zero Z keeps 250 ms.
                 Dim duration As Integer = 250
                 If _velocity.Z < 0.0F Then
-                    duration = CInt(duration + 250.0F * (Math.Abs(_velocity.Z) / 1.0F))
+                    duration = CInt(duration + 250.0F * (System.Math.Abs(_velocity.Z) / 1.0F))
                 End If
                 Dim progress As Double = DateTime.Now.Subtract(_startTime).TotalMilliseconds / duration
                 If progress >= 1.0 Then
@@ -50,7 +50,7 @@ Namespace App
                 ParticleMover.Invoke(_effectHandle, VectorMath.Invoke(_position, VectorMath.Target), New Vector3(), ParticleMover.Target)
                 ' The passed value falls from 0.3 toward a floor of 0.02; at a progress of 0.5 it
                 ' is 0.15.
-                CameraShake.Invoke(_effectHandle, Math.Max(0.02, 0.3 * (1.0 - progress)), CameraShake.Target)
+                CameraShake.Invoke(_effectHandle, System.Math.Max(0.02, 0.3 * (1.0 - progress)), CameraShake.Target)
             End Sub
 
             Public Sub cleanup()
@@ -61,7 +61,7 @@ Namespace App
             End Sub
         End Class
 
-        Private Class RouteWaypoint
+        Friend Class RouteWaypoint
             Private _source As Game.Animation.EntityHolder
             Private _target As Game.Animation.EntityHolder
             Private _lastCheck As DateTime
@@ -103,7 +103,7 @@ Namespace App
             End Sub
         End Class
 
-        Private Class GroupSlot
+        Friend Class GroupSlot
             Private _owner As PedContext
             Private _extra As Object
             Private _startTime As DateTime
@@ -141,7 +141,7 @@ Namespace App
                     ' built.
                     _velocity = GeometryHelper.Invoke(heading + 15.0 * Chance.Invoke(ChannelHandle, Chance.Target), GeometryHelper.Target)
                     _velocity.Z = CSng(Chance.Invoke(ChannelHandle, Chance.Target) * 0.35)
-                    _effectHandle = ParticleStarter.Invoke(Game.Animation.ActivePed, HashLookup.GetText(50182, HashLookup.Source), HashLookup.GetText(20754, HashLookup.Source), VectorMath.Invoke(_position, VectorMath.Target), New Vector3(), 1.0, 1.0, False, _parent._duration - 50, _parent._owner.Target, -1.0, 1.0, True, ParticleStarter.Target)
+                    _effectHandle = ParticleStarter.Invoke(Game.Animation.EffectAnchor, HashLookup.GetText(50182, HashLookup.Source), HashLookup.GetText(20754, HashLookup.Source), VectorMath.Invoke(_position, VectorMath.Target), New Vector3(), 1.0, 1.0, False, _parent._duration - 50, _parent._owner.Target, -1.0, 1.0, True, ParticleStarter.Target)
                 End Sub
 
                 Public Sub logic()
@@ -154,7 +154,7 @@ Namespace App
             End Class
         End Class
 
-        Partial Private Class InteractionModes
+        Partial Friend Class InteractionModes
             Private _wasSeated As Boolean
             Private _startTime As DateTime
             Private _lastTime As DateTime

@@ -3,7 +3,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class InteractionModes
+        Partial Friend Class InteractionModes
 
             ''' <summary>
             ''' Per-tick driver. It ticks every recorded controller, keeps the player ragdolled,
@@ -208,6 +208,17 @@ Namespace App
                 Private _originY As Double
                 Private _owner As Object
                 Private _expiresAt As Date
+
+                ''' <summary>A bystander visit in mode: the ped gets a blip and walks to the player (stage 1).</summary>
+                Public Sub New(modes As InteractionModes, target As GTA.Ped, mode As TpedInteractMode)
+                    _pageInfo = modes
+                    _target = target
+                    _mode = mode
+                    _stage = 1
+                    _startTime = DateTime.Now
+                    _expiresAt = DateTime.Now
+                    _blip = target.AddBlip()
+                End Sub
 
             End Class
 

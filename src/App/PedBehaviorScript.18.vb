@@ -7,7 +7,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class InteractionModes
+    Partial Friend Class InteractionModes
 
         Partial Friend Class InteractionController
 
@@ -89,7 +89,7 @@ Partial Public Class PedBehaviorScript
             End Sub
 
             <MethodImpl(MethodImplOptions.NoInlining)>
-            Private Sub ProcessStages()
+            Friend Sub ProcessStages()
                 Dim facePlayer As Boolean
                 Dim direction As Vector3
                 Dim offset As Vector3
@@ -150,7 +150,7 @@ Partial Public Class PedBehaviorScript
                     ' The animation is started on every call until the check reports it at 1.0.
                     ' Only then does the stage advance.
                     If Not EntityCheck.iyd(DirectCast(Me._target, Entity), TextTable.iaj(95522, TextTable.iag), TextTable.iaj(53508, TextTable.iag), 1.0, EntityCheck.iyb) Then
-                        PedAnimator.iyf(DirectCast(Me._target, Ped), TextTable.iaj(95522, TextTable.iag), TextTable.iaj(53508, TextTable.iag), 4.0, p.PedAnimations.animFlags.unk2_air, False, 1.0, 0.0, True, "", -8.0, -1, False, PedAnimator.iye)
+                        PedAnimator.iyf(DirectCast(Me._target, Ped), TextTable.iaj(95522, TextTable.iag), TextTable.iaj(53508, TextTable.iag), 4.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.0, True, "", -8.0, -1, False, PedAnimator.iye)
                     Else
                         EntityAnimator.iyn(DirectCast(Me._target, Entity), TextTable.iaj(95522, TextTable.iag), TextTable.iaj(53508, TextTable.iag), 1.0, EntityAnimator.iyk)
                         ' The bias lowers the stage 4 threshold. A Chance.iwu result of 0.5 gives
@@ -179,7 +179,7 @@ Partial Public Class PedBehaviorScript
                     If Not EntityCheck.iyd(DirectCast(Me._target, Entity), TextTable.iaj(95588, TextTable.iag), TextTable.iaj(95650, TextTable.iag), 1.0, EntityCheck.iyb) Then
                         ' This starts at 0.2647, and stage 6 ends at 0.8047, so 0.54 of the
                         ' animation plays (0.8047 - 0.2647).
-                        PedAnimator.iyf(DirectCast(Me._target, Ped), TextTable.iaj(95588, TextTable.iag), TextTable.iaj(95650, TextTable.iag), 4.0, p.PedAnimations.animFlags.unk2_air, False, 1.0, 0.264666596889496, True, "", -8.0, -1, False, PedAnimator.iye)
+                        PedAnimator.iyf(DirectCast(Me._target, Ped), TextTable.iaj(95588, TextTable.iag), TextTable.iaj(95650, TextTable.iag), 4.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.264666596889496, True, "", -8.0, -1, False, PedAnimator.iye)
                     Else
                         EntityAnimator.iyn(DirectCast(Me._target, Entity), TextTable.iaj(95588, TextTable.iag), TextTable.iaj(95650, TextTable.iag), 1.0, EntityAnimator.iyk)
                         Me._stage = 6

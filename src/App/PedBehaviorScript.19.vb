@@ -6,7 +6,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class InteractionModes
+        Partial Friend Class InteractionModes
             '************************************************************************************************
             Partial Friend Class InteractionController
 
@@ -14,7 +14,7 @@ Namespace App
                 Private Shared _currentState As Object
 #End Region
 
-                Private Sub RunInteractionLoop()
+                Friend Sub RunInteractionLoop()
                     ' Only stages 2 to 6 re-place and re-aim the ped on every tick. Stage 1 moves
                     ' it by its own orders, and stages 7 and 8 leave it where it stands.
                     Dim isMoving As Boolean = _stage > 1 AndAlso _stage < 7
@@ -109,8 +109,8 @@ Namespace App
                                     ' A charge happens only when awd is positive and not below
                                     ' awc. With awc = 10 and awd = 50, the bounds passed are 10
                                     ' and 51.
-                                    If CType(_pageInfo, InteractionModes).awd >= CType(_pageInfo, InteractionModes).awc AndAlso CType(_pageInfo, InteractionModes).awd > 0 Then
-                                        Holder17.lqr(Holder16.lqp(-1, Holder16.Holder16Slot01) - RandomPicker.jlf(ChannelHandle, CType(_pageInfo, InteractionModes).awc, CType(_pageInfo, InteractionModes).awd + 1, RandomPicker.jle), -1, Holder17.Holder17Slot01)
+                                    If CType(_pageInfo, InteractionModes).averageFractionTime >= CType(_pageInfo, InteractionModes).cleanerCheck AndAlso CType(_pageInfo, InteractionModes).averageFractionTime > 0 Then
+                                        Holder17.lqr(Holder16.lqp(-1, Holder16.Holder16Slot01) - RandomPicker.jlf(ChannelHandle, CType(_pageInfo, InteractionModes).cleanerCheck, CType(_pageInfo, InteractionModes).averageFractionTime + 1, RandomPicker.jle), -1, Holder17.Holder17Slot01)
                                     End If
                                 End If
                             End If
@@ -143,7 +143,7 @@ Namespace App
                 ''' <summary>
                 ''' Nothing happens unless both entity checks pass.
                 ''' </summary>
-                Private Sub ApplyInteractionEffects()
+                Friend Sub ApplyInteractionEffects()
                     Dim canAct As Boolean = EntityChecker.iio(CType(_target, Entity), EntityChecker.iie) AndAlso ActionCheck.jev(_target, ActionCheck.jee)
                     If canAct Then
                         EntityCleanup.jjg(BoneLookup.iwy(_target, BoneLookup.iwx), EntityCleanup.jiu)
@@ -171,7 +171,7 @@ Namespace App
                 ''' This sub always ends by throwing. Callers must expect the exception even after
                 ''' the stage reset and the blip removal.
                 ''' </summary>
-                Private Sub ClearBlipAndStop()
+                Friend Sub ClearBlipAndStop()
                     If _stage > 0 Then
                         _stage = 0
                     End If
@@ -230,7 +230,7 @@ Namespace App
             End Function
         End Class
 
-        Partial Private Class PedRecord
+        Partial Friend Class PedRecord
             Private Origin As Vector3
             Private Offset As Vector3
             Private [Handles] As List(Of Integer)
@@ -241,12 +241,41 @@ Namespace App
             Private IsPending As Boolean
             Private Shared _currentSweep As Object
 
-            Private Function ResolveProp() As Prop
+            ''' <summary>A railgun shot of ped; it waits for Fire unless pending is set.</summary>
+            Public Sub New(ped As Ped, pending As Boolean)
+                Target = ped
+                _cachedProp = ped
+                IsPending = pending
+                [Handles] = New List(Of Integer)
+            End Sub
+
+            ''' <summary>The beam prop, once the request has spawned it.</summary>
+            Private ReadOnly Property Actor As Prop
+                Get
+                    Return ResolveProp()
+                End Get
+            End Property
+
+            ''' <summary>
+            ''' Requests the beam prop at the shooter's muzzle point; RunSequence sets it up once it
+            ''' exists and then moves it along the shot.
+            ''' </summary>
+            Public Sub Fire(impact As Vector3, withExplosion As Boolean, isPlayer As Boolean)
+                Origin = DirectCast(Target, Ped).GetBoneCoord(Bone.SKEL_R_Hand, New Vector3(0.7F, 0.02F, 0.08F))
+                PendingRequest = New Global.Game.Animation.EntityHolder(Global.Game.Animation.PropModel, Global.Game.Animation.EntityHolder.TEntType.Props, Origin, Vector3.Zero, False)
+                IsPending = True
+            End Sub
+
+            Public Sub Update()
+                RunSequence()
+            End Sub
+
+            Friend Function ResolveProp() As Prop
                 ' The result is Nothing when no request is pending. Otherwise fqr must hold a
                 ' Prop, or the cast throws.
                 Dim hasRequest As Boolean = (PendingRequest IsNot Nothing)
                 If hasRequest Then
-                    Return CType(CType(PendingRequest, Global.Game.Animation.EntityHolder).fqr, Prop)
+                    Return CType(CType(PendingRequest, Global.Game.Animation.EntityHolder).HeldEntity, Prop)
                 End If
                 Return Nothing
             End Function

@@ -7,7 +7,7 @@ Namespace App
         ''' Shows one help message, then adds the help lines in call order, so reordering these
         ''' calls reorders the lines.
         ''' </summary>
-        Private Sub RunSequence()
+        Friend Sub RunSequence()
 
             HelpMessenger.Show(TextTable.GetText(12488, TextTable.Data), HelpMessenger.ShowRoute)
             HelpLines.Add(TextTable.GetText(12994, TextTable.Data), False, True, HelpLines.AddRoute)
@@ -74,7 +74,7 @@ Namespace App
         ''' Returns True on every path, including the Catch, so callers cannot use the result to
         ''' detect a failed startup. ToBool does not affect the result.
         ''' </summary>
-        Private Shared Function TryStartup(Optional ByVal ToBool As Boolean = True) As Boolean
+        Friend Shared Function TryStartup(Optional ByVal ToBool As Boolean = True) As Boolean
 
             Try
                 Return True
@@ -87,7 +87,7 @@ Namespace App
         ''' SessionHandle, MenuHandle, SaveHandle and LoadHandle are sent without a Nothing check.
         ''' The other handles are sent only when set.
         ''' </summary>
-        Private Sub RefreshHandles()
+        Friend Sub RefreshHandles()
 
             MessageSender.Send(SessionHandle, MessageSender.PrimaryRoute)
 
@@ -124,7 +124,7 @@ Namespace App
         ''' Keys.None is ignored. Every other key is dispatched only while the selection is not
         ''' dirty, but the Ctrl lookup below runs regardless of that flag.
         ''' </summary>
-        Private Sub HandleKeyPress(ByVal key As Keys)
+        Friend Sub HandleKeyPress(ByVal key As Keys)
 
             If key = Keys.None Then
                 Exit Sub

@@ -14,7 +14,7 @@ Partial Public Class PedBehaviorScript
 	Inherits Script
 
 
-	Partial Private Class PedRecord
+	Partial Friend Class PedRecord
 
 
 
@@ -24,20 +24,20 @@ Partial Public Class PedBehaviorScript
 
 				If s Then
 
-					Dim dead As Boolean = Actor.IsDead
+					Dim dead As Boolean = Entity.Exists(Actor)
 
 					If dead Then
 						IsPending = False
 						Actor.FreezePosition = False
-						Actor.AttachTo(Global.Game.Animation.Anchor, 0, Global.Game.Animation.Anchor.GetOffsetFromWorldCoords(Origin), Vector3.Zero)
+						Actor.AttachTo(Global.Game.Animation.EffectAnchor, 0, Global.Game.Animation.EffectAnchor.GetOffsetFromWorldCoords(Origin), Vector3.Zero)
 
 						' Example: a rotated direction of (0,1,0) becomes (-2.8,1,3), which
 						' normalizes to about (-0.66,0.24,0.71).
 						Dim by As Vector3 = NativeLerp.Rotate((DirectCast(Target, Entity).GetOffsetInWorldCoords(Vector3.RelativeFront) - DirectCast(Target, Entity).GetOffsetInWorldCoords(Vector3.Zero)).Normalized, 0) + New Vector3(-2.8F, 0F, 3F)
 						Offset = Vector3.Normalize(by)
 
-						[Handles].Add(ParticleRenderer.StartLooped(Actor, "", "", Vector3.Zero, Vector3.Zero, 0.0001, 5, False, 1500, GTA.Game.Player.Character, -1, -1, True))
-						[Handles].Add(ParticleRenderer.StartLooped(Actor, "", "", Vector3.Zero, Vector3.Zero, 0.35, 0.5, False, 1500, GTA.Game.Player.Character, -1, -1, True))
+						[Handles].Add(ya.klo(Actor, "", "", Vector3.Zero, Vector3.Zero, 0.0001, 5, False, 1500, GTA.Game.Player.Character, -1, -1, True, ya.kln))
+						[Handles].Add(ya.klo(Actor, "", "", Vector3.Zero, Vector3.Zero, 0.35, 0.5, False, 1500, GTA.Game.Player.Character, -1, -1, True, ya.kln))
 
 						' Indices 0 and 1 refer to these effects only when Handles was empty
 						' before setup.
@@ -69,7 +69,7 @@ Partial Public Class PedBehaviorScript
 
 				' Offset has unit length, so each call moves Origin 2.0 units.
 				Origin = Origin + Offset * 2.0F
-				Actor.AttachTo(Global.Game.Animation.Anchor, 0, Global.Game.Animation.Anchor.GetOffsetFromWorldCoords(Origin), Vector3.Zero)
+				Actor.AttachTo(Global.Game.Animation.EffectAnchor, 0, Global.Game.Animation.EffectAnchor.GetOffsetFromWorldCoords(Origin), Vector3.Zero)
 
 				Dim ct = World.Raycast(Origin, Origin + Offset * 0.3F, IntersectOptions.Everything, DirectCast(Target, Entity))
 
@@ -100,22 +100,22 @@ Partial Public Class PedBehaviorScript
 				End If
 
 				For Each i As Vector3 In add
-					MarkPoint(i, True, False)
+					ApplySweep(i, True, False)
 				Next
 
 				If GetPointCount(add) > 0 Then Throw New Exception("")
 
 			Catch ex As Exception
 
-				If Actor.IsDead Then
+				If Entity.Exists(Actor) Then
 					If PendingRequest IsNot Nothing Then ObjectRecords.Add(DirectCast(PendingRequest, Global.Game.Animation.EntityHolder))
 					Actor.FreezePosition = False
-					Actor.AttachTo(Global.Game.Animation.Anchor, 0)
+					Actor.AttachTo(Global.Game.Animation.EffectAnchor, 0)
 				End If
 
 				' Handles equal to -1 are skipped.
 				For Each handle As Integer In [Handles]
-					If handle <> -1 Then ParticleRenderer.Remove(handle)
+					If handle <> -1 Then Global.Game.Animation.RemoveEffect(handle)
 				Next
 
 				' Only the message is carried over.

@@ -6,7 +6,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedRecord
+        Partial Friend Class PedRecord
 
             ''' <summary>
             ''' Targets come from two sources: peds found within 1.1 of the position, and archived
@@ -117,11 +117,11 @@ Namespace App
                 ' and 1.0, and the third gets 20 in the following argument with 200 in place of
                 ' 2000. Each call is followed by the same jfk call.
                 If MaxBlendFactor > 0.0 Then
-                    ya.klo(CType(Global.Game.Animation.cxf, Entity), HashLookup.iaj(50434, HashLookup.iag), HashLookup.iaj(12516, HashLookup.iag), VectorMath.iyt(position, VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 0.4 * MaxBlendFactor, 1.0, False, 2000, ModelLookup.iha(GameWorld.igv(GameWorld.igu), ModelLookup.igw), -1.0, -1.0, True, ya.kln)
+                    ya.klo(CType(Global.Game.Animation.EffectAnchor, Entity), HashLookup.iaj(50434, HashLookup.iag), HashLookup.iaj(12516, HashLookup.iag), VectorMath.iyt(position, VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 0.4 * MaxBlendFactor, 1.0, False, 2000, ModelLookup.iha(GameWorld.igv(GameWorld.igu), ModelLookup.igw), -1.0, -1.0, True, ya.kln)
                     ParticleRenderer.jfk(HandleFactory.jfi(HandleFactory.jfe), 50.0, 255.0, 50.0, ParticleRenderer.jfj)
-                    ya.klo(CType(Global.Game.Animation.cxf, Entity), HashLookup.iaj(50458, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(position, VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 0.5 * MaxBlendFactor, 1.0, False, 2000, ModelLookup.iha(GameWorld.igv(GameWorld.igu), ModelLookup.igw), -1.0, -1.0, True, ya.kln)
+                    ya.klo(CType(Global.Game.Animation.EffectAnchor, Entity), HashLookup.iaj(50458, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(position, VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 0.5 * MaxBlendFactor, 1.0, False, 2000, ModelLookup.iha(GameWorld.igv(GameWorld.igu), ModelLookup.igw), -1.0, -1.0, True, ya.kln)
                     ParticleRenderer.jfk(HandleFactory.jfi(HandleFactory.jfe), 50.0, 255.0, 50.0, ParticleRenderer.jfj)
-                    ya.klo(CType(Global.Game.Animation.cxf, Entity), HashLookup.iaj(50494, HashLookup.iag), HashLookup.iaj(50542, HashLookup.iag), VectorMath.iyt(position, VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 0.0001, 10.0 * MaxBlendFactor, False, 200, ModelLookup.iha(GameWorld.igv(GameWorld.igu), ModelLookup.igw), -1.0, -1.0, True, ya.kln)
+                    ya.klo(CType(Global.Game.Animation.EffectAnchor, Entity), HashLookup.iaj(50494, HashLookup.iag), HashLookup.iaj(50542, HashLookup.iag), VectorMath.iyt(position, VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 0.0001, 10.0 * MaxBlendFactor, False, 200, ModelLookup.iha(GameWorld.igv(GameWorld.igu), ModelLookup.igw), -1.0, -1.0, True, ya.kln)
                     ParticleRenderer.jfk(HandleFactory.jfi(HandleFactory.jfe), 50.0, 255.0, 50.0, ParticleRenderer.jfj)
                 End If
             End Sub
@@ -138,7 +138,7 @@ Namespace App
                             ObjectRecords.Add(CType(PendingRequest, Global.Game.Animation.EntityHolder))
                         End If
                         AnimationControl.irf(ye.klw(Me, ye.klv), False, AnimationControl.iqq)
-                        qn.jpq(ye.klw(Me, ye.klv), CType(Global.Game.Animation.cxf, Entity), 0, qn.jpp)
+                        qn.jpq(ye.klw(Me, ye.klv), CType(Global.Game.Animation.EffectAnchor, Entity), 0, qn.jpp)
                     End If
                 Catch ex As Exception
                     ErrorLogger.iit(ex, ErrorLogger.iis)
@@ -175,7 +175,7 @@ Namespace App
 
         End Class
 
-        Private Class LightPulse
+        Friend Class LightPulse
 
             Private _targetPed As Object
 
@@ -218,7 +218,7 @@ Namespace App
 
         End Class
 
-        Partial Private Class ConvoyMember
+        Partial Friend Class ConvoyMember
 
             Private _attacker As Object
 
@@ -277,6 +277,14 @@ Namespace App
                         Diagnostics2.iad(Diagnostics2.hzn)
                     End Try
                 End If
+            End Sub
+
+            ''' <summary>
+            ''' Lets the victim go: the next tick ends this member, and Run then stops its pose.
+            ''' </summary>
+            Public Sub Release()
+                _shouldStop = True
+                _isFinished = True
             End Sub
 
         End Class

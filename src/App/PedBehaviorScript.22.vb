@@ -2,7 +2,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class ConvoyMember
+        Partial Friend Class ConvoyMember
 
             Public Sub RunStateMachine()
                 ' Once finished, every later call throws, so callers must stop ticking this

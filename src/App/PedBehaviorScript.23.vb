@@ -5,7 +5,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class ConvoyMember
+        Partial Friend Class ConvoyMember
 
             Private Sub BuildWounds()
                 Dim wound As PedRecord2
@@ -147,7 +147,7 @@ Namespace App
             End Function
         End Class
 
-        Partial Private Class PedRecord2
+        Partial Friend Class PedRecord2
 
             Private _parentSet As Object
             Private _targetPed As Object
@@ -159,6 +159,20 @@ Namespace App
             Private _stageStartTime As Date
             Private _particles As List(Of InstanceHolder)
             Public _isVisible As Boolean
+
+            ''' <summary>A wound of parent; its effect prop is requested at once and used from stage 1 on.</summary>
+            Public Sub New(parent As ConvoyMember)
+                _parentSet = parent
+                _particles = New List(Of InstanceHolder)
+                _targetPed = New Global.Game.Animation.EntityHolder(Global.Game.Animation.PropModel, Global.Game.Animation.EntityHolder.TEntType.Props, New Vector3(), New Vector3(), False)
+                _stage = 0
+            End Sub
+
+            ''' <summary>Starts the wound: stage 1 waits _lifetimeSeconds before the first burst.</summary>
+            Public Sub Start()
+                _stage = 1
+                _stageStartTime = ClockHelper.GetNow(ClockHelper.GetNowHandle)
+            End Sub
 
             Public Sub UpdateStage()
                 Dim currentTime As Date
@@ -179,12 +193,12 @@ Namespace App
                     If TimeSpanMath.GetTotalMilliseconds(elapsed, TimeSpanMath.GetTotalMillisecondsHandle) > _lifetimeSeconds Then
                         ' If the target entity does not exist, the stage stays at 1 and the check
                         ' repeats on every call. No effects spawn until the entity exists.
-                        If EntityChecker.Exists(DirectCast(DirectCast(_targetPed, Global.Game.Animation.EntityHolder).Target, Entity), EntityChecker.ExistsHandle) Then
+                        If EntityChecker.Exists(DirectCast(DirectCast(_targetPed, Global.Game.Animation.EntityHolder).HeldEntity, Entity), EntityChecker.ExistsHandle) Then
                             _stage = 2
                             _stageStartTime = ClockHelper.GetNow(ClockHelper.GetNowHandle)
                             Dim bonePosition As Vector3 = BoneReader.GetBonePosition(DirectCast(_parentSet, ConvoyMember).Ped, _bone, BoneReader.GetBonePositionHandle)
-                            ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectHost, Entity), TextTable.GetText(50768, TextTable.GetTextHandle), TextTable.GetText(12888, TextTable.GetTextHandle), VectorMath.Adjust(bonePosition, VectorMath.RaiseHandle), New Vector3(), 0.55, 1.0, ExplosionSpawner.SpawnHandle)
-                            ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectHost, Entity), TextTable.GetText(50826, TextTable.GetTextHandle), TextTable.GetText(50846, TextTable.GetTextHandle), VectorMath.Adjust(bonePosition, VectorMath.RaiseHandle), New Vector3(), 1.0, 1.0, ExplosionSpawner.SpawnHandle)
+                            ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectAnchor, Entity), TextTable.GetText(50768, TextTable.GetTextHandle), TextTable.GetText(12888, TextTable.GetTextHandle), VectorMath.Adjust(bonePosition, VectorMath.RaiseHandle), New Vector3(), 0.55, 1.0, ExplosionSpawner.SpawnHandle)
+                            ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectAnchor, Entity), TextTable.GetText(50826, TextTable.GetTextHandle), TextTable.GetText(50846, TextTable.GetTextHandle), VectorMath.Adjust(bonePosition, VectorMath.RaiseHandle), New Vector3(), 1.0, 1.0, ExplosionSpawner.SpawnHandle)
                             Dim groundPosition As Vector3 = VectorMath.Adjust(bonePosition, VectorMath.GroundHandle)
                             ' A splatter is only placed when the ground is less than 1 unit below
                             ' the bone. A ped high above the ground gets no decal.
@@ -206,11 +220,11 @@ Namespace App
                         _stageStartTime = ClockHelper.GetNow(ClockHelper.GetNowHandle)
                         ' The target is attached to the ped at the wound's bone, offset and
                         ' rotation, so the effect started next follows that bone.
-                        EntityLinker.Attach(DirectCast(DirectCast(_targetPed, Global.Game.Animation.EntityHolder).Target, Entity), DirectCast(DirectCast(_parentSet, ConvoyMember).Ped, Entity), 0,
+                        EntityLinker.Attach(DirectCast(DirectCast(_targetPed, Global.Game.Animation.EntityHolder).HeldEntity, Entity), DirectCast(DirectCast(_parentSet, ConvoyMember).Ped, Entity), 0,
                                             BoneIndexer.GetIndex(DirectCast(_parentSet, ConvoyMember).Ped, _bone, BoneIndexer.GetIndexHandle), _offset, _rotation,
                                             False, False, False, True, True, False, EntityLinker.AttachHandle)
-                        ParticleTimer.Schedule(ParticleFactory.StartOnEntity(DirectCast(DirectCast(_targetPed, Global.Game.Animation.EntityHolder).Target, Entity), TextTable.GetText(50868, TextTable.GetTextHandle), TextTable.GetText(12928, TextTable.GetTextHandle), New Vector3(0, 0, 0), New Vector3(0, 0, 0), 1.0, 1.0, False, -1, Nothing, -1.0, -1.0, True, ParticleFactory.StartOnEntityHandle),
-                                               DirectCast(DirectCast(_targetPed, Global.Game.Animation.EntityHolder).Target, Entity), 10000, -1.0, -1.0, True, ParticleTimer.ScheduleHandle)
+                        ParticleTimer.Run(ParticleFactory.StartOnEntity(DirectCast(DirectCast(_targetPed, Global.Game.Animation.EntityHolder).HeldEntity, Entity), TextTable.GetText(50868, TextTable.GetTextHandle), TextTable.GetText(12928, TextTable.GetTextHandle), New Vector3(0, 0, 0), New Vector3(0, 0, 0), 1.0, 1.0, False, -1, Nothing, -1.0, -1.0, True, ParticleFactory.StartOnEntityHandle),
+                                               DirectCast(DirectCast(_targetPed, Global.Game.Animation.EntityHolder).HeldEntity, Entity), 10000, -1.0, -1.0, True, ParticleTimer.ScheduleHandle)
                     End If
                 ElseIf _stage = 3 Then
                     currentTime = ClockHelper.GetNow(ClockHelper.GetNowHandle)
@@ -251,8 +265,8 @@ Namespace App
                 ' The ground splatter is placed whether or not this check passes. Only the two
                 ' spawned effects depend on it.
                 If ModelLoader.IsReady(ModelLoader.IsReadyHandle) Then
-                    ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectHost, Entity), TextTable.GetText(50768, TextTable.GetTextHandle), TextTable.GetText(12888, TextTable.GetTextHandle), VectorMath.Adjust(BoneReader.GetBonePosition(DirectCast(_parentSet, ConvoyMember).Ped, _bone, BoneReader.GetBonePositionHandle), VectorMath.RaiseHandle), New Vector3(), 0.35, 1.0, ExplosionSpawner.SpawnHandle)
-                    ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectHost, Entity), TextTable.GetText(50826, TextTable.GetTextHandle), TextTable.GetText(50846, TextTable.GetTextHandle), VectorMath.Adjust(BoneReader.GetBonePosition(DirectCast(_parentSet, ConvoyMember).Ped, _bone, BoneReader.GetBonePositionHandle), VectorMath.RaiseHandle), New Vector3(), 1.0, 1.0, ExplosionSpawner.SpawnHandle)
+                    ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectAnchor, Entity), TextTable.GetText(50768, TextTable.GetTextHandle), TextTable.GetText(12888, TextTable.GetTextHandle), VectorMath.Adjust(BoneReader.GetBonePosition(DirectCast(_parentSet, ConvoyMember).Ped, _bone, BoneReader.GetBonePositionHandle), VectorMath.RaiseHandle), New Vector3(), 0.35, 1.0, ExplosionSpawner.SpawnHandle)
+                    ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectAnchor, Entity), TextTable.GetText(50826, TextTable.GetTextHandle), TextTable.GetText(50846, TextTable.GetTextHandle), VectorMath.Adjust(BoneReader.GetBonePosition(DirectCast(_parentSet, ConvoyMember).Ped, _bone, BoneReader.GetBonePositionHandle), VectorMath.RaiseHandle), New Vector3(), 1.0, 1.0, ExplosionSpawner.SpawnHandle)
                 End If
             End Sub
 
@@ -268,7 +282,8 @@ Namespace App
                     ' The handle holds 0 until StartOnEntity returns.
                     _particleHandle = 0
                     _position = position
-                    _particleHandle = ParticleFactory.StartOnEntity(DirectCast(Global.Game.Animation.EffectHost, Entity), TextTable.GetText(95818, TextTable.GetTextHandle), TextTable.GetText(12952, TextTable.GetTextHandle), _position, New Vector3(), 1.0, 0.15, False, -1, Nothing, -1.0, -1.0, True, ParticleFactory.StartOnEntityHandle)
+                    _startTime = ClockHelper.GetNow(ClockHelper.GetNowHandle)
+                    _particleHandle = ParticleFactory.StartOnEntity(DirectCast(Global.Game.Animation.EffectAnchor, Entity), TextTable.GetText(95818, TextTable.GetTextHandle), TextTable.GetText(12952, TextTable.GetTextHandle), _position, New Vector3(), 1.0, 0.15, False, -1, Nothing, -1.0, -1.0, True, ParticleFactory.StartOnEntityHandle)
                 End Sub
 
                 Public Sub UpdateParticle()
@@ -279,7 +294,7 @@ Namespace App
                     Dim progress As Double = TimeSpanMath.GetTotalMilliseconds(elapsed, TimeSpanMath.GetTotalMillisecondsHandle) / 1000
 
                     If progress >= 1 Then
-                        ParticleTimer.Schedule(_particleHandle, ModelLookup.GetCharacter(GameWorld.GetPlayer(GameWorld.GetPlayerHandle), ModelLookup.GetCharacterHandle), 500, -1.0, 0.15, True, ParticleTimer.ScheduleHandle)
+                        ParticleTimer.Run(_particleHandle, ModelLookup.GetCharacter(GameWorld.GetPlayer(GameWorld.GetPlayerHandle), ModelLookup.GetCharacterHandle), 500, -1.0, 0.15, True, ParticleTimer.ScheduleHandle)
                         ' This throw signals expiry to the loop in UpdateStage, which catches it
                         ' and drops this holder. Removal is scheduled first so the effect still
                         ' gets cleaned up after the holder is gone.

@@ -6,7 +6,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
             Public Config As Object
             Public _followTarget As Object
             Public Handle As Object
@@ -108,7 +108,7 @@ Namespace App
             Public IsActive2 As Boolean
             Public Offset2 As Vector3
             Public TargetPosition As Vector3
-            Private Velocity As Vector3
+            Friend Velocity As Vector3
             Private StartTime3 As DateTime
             Private LastCheck As DateTime
             Private IsEngineStalled As Boolean
@@ -163,7 +163,7 @@ Namespace App
             Private NextCheckTime As DateTime
             Private EntityRef As Object
             Private LastTick As DateTime
-            Private IsStunned As Boolean
+            Friend IsStunned As Boolean
             Private IsStarted As Boolean
             Private StartTime4 As DateTime
             Private Anchor As Object
@@ -178,7 +178,7 @@ Namespace App
             Public IsBlended As Boolean
             Public IsFinished2 As Boolean
             Public ClimbRate As Double
-            Private _hoverRate As Double
+            Private HoverRate As Double
             Public DescentRate As Double
             Public HeightAboveGround As Double
             Public LastPitchChangeTime As DateTime
@@ -292,7 +292,7 @@ Namespace App
             Private ElapsedTime As Double
             Private IsAnimating As Boolean
             Private _animStart As DateTime
-            Private IsDone As Boolean
+            Friend IsDone As Boolean
             Private _doneTime As DateTime
             Private _groundPoint As Vector3
             Private _groundHeight As Double
@@ -303,13 +303,13 @@ Namespace App
             Private _bankTime As DateTime
             Private IsHeld As Boolean
             Private BankKey As Object
-            Private _beacons As List(Of Beacon)
+            Private Beacons As List(Of Beacon)
             Public VisionMode As TVisionMode
             Private IsToggled As Boolean
             Private TrackedEntities As List(Of Entity)
             Private IgnoredEntities As List(Of Entity)
             Public Handle3 As Object
-            Private _prop As Object
+            Friend _prop As Object
             Private _propAngle As Double
             Private _propHeight As Double
             Private Candidate As Object
@@ -379,6 +379,113 @@ Namespace App
             Private Offset4 As Vector3
             Private Queued As Boolean
 
+            ' Fields the constructor (25) and the per-tick work (28-30) use under these names.
+            Private _specialAttackTarget As Object
+            Public FollowDistance As Double
+            Public FieldOfView As Double
+            Public AllowMove As Boolean
+            Public AllowAttack As Boolean
+            Public AllowRun As Boolean
+            Public AllowJump As Boolean
+            Public DamageScale As Double
+            Public DistanceScale As Double
+            Private _isLocked As Boolean
+            Public MaxHealth As Integer
+            Public CrowdMember As Object
+            Private _isRegistered As Boolean
+            Private _tickCount As Integer
+            Private _isClearing As Boolean
+            Private _canReset As Boolean
+            Private _lastVelocity As Vector3
+            Private _moveCount As Integer
+            Public Watcher As Object
+            Private _isWatching As Boolean
+            Private _isWatched As Boolean
+            Public BlendTarget As Double
+            Private _effectHandles As List(Of Integer)
+            Private _hasText As Boolean
+            Public ClimbStart As Vector3
+            Public ClimbEnd As Vector3
+            Public ClimbTarget As Vector3
+            Private _isScaled As Boolean
+            Public LevelTarget As Vector3
+            Public LevelingLimit As Double
+            Public LandingPoint As Vector3
+            Private _landingStart As Double
+            Private _landingEnd As Double
+            Private _yaw As Double
+            Private _poseClip As Object
+            Private _poseDict As Object
+            Private _animOrigin As Vector3
+            Private _animProgress As Double
+            Private _reachMin As Double
+            Private _reachMax As Double
+            Private _nearbyEntities As List(Of Entity)
+            Private _currentTarget As Object
+            Public Alpha As Byte
+            Private _lockTime As DateTime
+            Private _lockPosition As Vector3
+            Private IsResetPending As Boolean
+            Friend ResetTime As DateTime
+            Private LastValue As Integer
+            Private HitFlag As Boolean
+            Public ActiveEffect As Object
+            Public EffectStartTime As DateTime
+            Public Entities As New List(Of Entity)
+            Private LastNativeCall As DateTime
+            Private IsStumbling As Boolean
+            Private IsSpeaking As Boolean
+            Public PushPending As Boolean
+            Public HasAimHit As Boolean
+            Public IsDowned As Boolean
+            Public EntityHandle As Object
+            Public SettingsChanged As Boolean
+            ' The character's settings table (PedTracking Entity2): its menu is drawn each tick (30),
+            ' the grab and movement menu choices write its items (13), PedSettings stores into it (94).
+            Public ban As Object
+            Public ChangedAt As DateTime
+
+            ' Readable names that the HUD and the target finder (14, 15) use for the state above.
+            Public ReadOnly Property CurrentAction As StateBase
+                Get
+                    Return CType(If(LastAnchor, Candidate), StateBase)
+                End Get
+            End Property
+
+            Public ReadOnly Property IsIdle As Boolean
+                Get
+                    Return Not IsCombatActive
+                End Get
+            End Property
+
+            Public ReadOnly Property IsAttacking As Boolean
+                Get
+                    Return IsAiming
+                End Get
+            End Property
+
+            Public ReadOnly Property IsGrabbing As Boolean
+                Get
+                    Return IsGrabActive()
+                End Get
+            End Property
+
+            Public ReadOnly Property IsThrowing As Boolean
+                Get
+                    Return Entity.Exists(CType(Target2, Entity))
+                End Get
+            End Property
+
+            Public ReadOnly Property SpecialAttack As TSpecialAttack
+                Get
+                    Return _activeSpecialAttack
+                End Get
+            End Property
+
+            Public Function IsFriendly(other As Entity) As Boolean
+                Return Not IsValidTarget(other)
+            End Function
+
             Public Sub UpdateIdle()
                 ControlUtil.Run(Config, ControlUtil.ConfigCall)
             End Sub
@@ -388,7 +495,7 @@ Namespace App
             ''' check, so a missing one is skipped. The toggle runs only while the entity is
             ''' attached and always before the Set call.
             ''' </summary>
-            Private Sub UpdateGuardPosition()
+            Friend Sub UpdateGuardPosition()
                 If EntityChecker.Check(_primaryEntity, EntityChecker.ExistsCall) Then
                     If ObjectChecks.Check(_primaryEntity, ObjectChecks.AttachedCall) Then
                         AnimationControl.Toggle(_primaryEntity, False, AnimationControl.PrimaryToggle)
@@ -465,7 +572,7 @@ Namespace App
             ''' for both entities only while _blockingFlag is set. The flag is cleared first, so a
             ''' second call does nothing more than the Run.
             ''' </summary>
-            Private Sub ReleaseProp()
+            Friend Sub ReleaseProp()
                 ControlUtil.Run(Me, ControlUtil.ContextCall)
                 If _blockingFlag Then
                     _blockingFlag = False

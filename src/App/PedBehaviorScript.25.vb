@@ -5,7 +5,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
         ''' <summary>
         ''' Resets every piece of state to its default, then binds the context to the given ped.
         ''' Setup differs by whether that ped is the player's character: only the player's character
@@ -46,7 +46,7 @@ Partial Public Class PedBehaviorScript
             Data = Nothing
             _trackedEntities = New List(Of Entity)
             IsArmed2 = False
-            _isTracking = False
+            IsTracking = False
             _isLocked = False
             MaxHealth = 200
             CrowdMember = Nothing
@@ -63,7 +63,7 @@ Partial Public Class PedBehaviorScript
             _trackedHandles = New List(Of Integer)
             _trackedEntries = New List(Of PedRecord)
             Distance3 = 1.0
-            _isMoving = False
+            IsMoving = False
             _moveCount = 0
             Target2 = Nothing
             Intensity = 1.0
@@ -170,9 +170,9 @@ Partial Public Class PedBehaviorScript
             LevelTarget = VectorFactory.Invoke(VectorFactory.ZeroGetter)
             IsAutoLevel = False
             IsCalm = False
-            _isLeveling = False
-            _pitch = 0.0
-            _roll = 0.0
+            IsLeveling = False
+            Pitch = 0.0
+            Roll = 0.0
             _yaw = 0.0
             LevelingSpeed = 0.0
             LevelingLimit = 4.0
@@ -211,7 +211,7 @@ Partial Public Class PedBehaviorScript
             _isDetached = False
             CachedEntity = Nothing
             BasePosition2 = New Vector3()
-            _isHovering = False
+            IsHovering = False
             IsHeliMode = False
             _intensity = 0.0
             IsEnabled = False
@@ -309,8 +309,8 @@ Partial Public Class PedBehaviorScript
             PedTasks.Run(SelectedModel, EntityPosition.Get(Target, EntityPosition.PositionGetter), 1.2, Nothing, PedTasks.Runner)
             ActionRunner.Run(Me, ActionRunner.Runner)
 
-            _attackTask = New PedTracking.PedSystem.LimbState()
-            _attackTask.Collider = LookupHashFour
+            _attackTask = New Global.Menu.ScriptHost.Incidents()
+            DirectCast(_attackTask, Global.Menu.ScriptHost.Incidents)._effectName = LookupHashFour
             If IsActive Then
                 ' Non-player characters are never registered, so CrowdMember stays Nothing for
                 ' them.
@@ -321,8 +321,8 @@ Partial Public Class PedBehaviorScript
             ' while the second and third steps see it set.
             ControlUtil.Apply(Me, ControlUtil.FirstStep)
             Config = New PedSettings(Me)
-            _attackTask.HeaderText = LookupHashOne
-            _attackTask.Durability = 200
+            DirectCast(_attackTask, Global.Menu.ScriptHost.Incidents)._logPath = LookupHashOne
+            DirectCast(_attackTask, Global.Menu.ScriptHost.Incidents)._bleedRate = 200
             ' The player's character is bound to FlightMode, and any other character to
             ' FlightPhase.
             If IsActive Then
@@ -338,10 +338,10 @@ Partial Public Class PedBehaviorScript
 
             ' Gets the same header text, durability of 200 and collider as _attackTask. Keep the
             ' two in step when either changes.
-            Handle2 = New PedTracking.PedSystem.LimbState()
-            Handle2.HeaderText = LookupHashOne
-            Handle2.Durability = 200
-            Handle2.Collider = LookupHashFour
+            Handle2 = New Global.Menu.ScriptHost.Incidents()
+            DirectCast(Handle2, Global.Menu.ScriptHost.Incidents)._logPath = LookupHashOne
+            DirectCast(Handle2, Global.Menu.ScriptHost.Incidents)._bleedRate = 200
+            DirectCast(Handle2, Global.Menu.ScriptHost.Incidents)._effectName = LookupHashFour
             NativeInvoker.Invoke(CType(15865156897723921451UL, Hash), New InputArgument() {NativeArgs.Convert(Target, NativeArgs.Converter), NativeArgs2.Convert(100.0, NativeArgs2.Converter)}, NativeInvoker.Invoker)
             HotkeyBinder.Bind(Target, EntityKeys.Get(Target, EntityKeys.KeyGetter), HotkeyBinder.KeyBinder)
 
@@ -355,7 +355,7 @@ Partial Public Class PedBehaviorScript
             If Not IsActive Then
                 Data.CanAttack = False
             End If
-            GrabAnimator.Play(Data.Actor, Config.GrabAnimation, Config.IsGrabbing, GrabAnimator.Player)
+            AnimationSync.Apply(Data.Actor, Config.GrabAnimation, Config.IsGrabbing, AnimationSync.DefaultTarget)
 
             ' The profile load sits between the second and third steps, so it runs after the grab
             ' controller exists, and the third step runs after the profile is applied.

@@ -2,9 +2,9 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
-            Private Sub RefreshComponents()
+            Friend Sub RefreshComponents()
                 ' All setup below runs only when GetMarkerCount(Candidates) is 0; otherwise the
                 ' call changes nothing.
                 If GetMarkerCount(Candidates) = 0 Then
@@ -90,7 +90,7 @@ Namespace App
                 End If
             End Sub
 
-            Private Sub ApplyProfile(ByVal profile As Game.Animation.AttackProfile)
+            Friend Sub ApplyProfile(ByVal profile As Game.Animation.AttackProfile)
                 ' Each call replaces Handle with a new profile, so the previous one is no longer
                 ' referenced from here.
                 Handle = New Game.Animation.AttackProfile("")
@@ -100,13 +100,13 @@ Namespace App
                 CType(Handle, Game.Animation.AttackProfile).Width = 2.08
                 CType(Handle, Game.Animation.AttackProfile).Height = 1.45
                 CType(Handle, Game.Animation.AttackProfile).AutoSize = False
-                CType(Handle, Game.Animation.AttackProfile).ForeColor = ColorBuilder.Invoke(225, 255, 255, 255, ColorBuilder.FromArgb)
+                CType(Handle, Game.Animation.AttackProfile).ForeColor = ColorBuilder.Invoke(225, 255, 255, 255, ColorBuilder.ijs)
                 CType(Handle, Game.Animation.AttackProfile).Enabled = False
                 CType(Handle, Game.Animation.AttackProfile).Opacity = 1.0
-                CType(Handle, Game.Animation.AttackProfile).PrimaryTexture = BlipFactory.Invoke(HashBuilder.Invoke(HashBuilder.Compute), TextTable.GetText(51778, TextTable.Decoder), BlipFactory.Create)
+                CType(Handle, Game.Animation.AttackProfile).PrimaryTexture = BlipFactory.Invoke(HashBuilder.Invoke(HashBuilder.Compute), TextTable.GetText(51778, TextTable.Decoder), BlipFactory.CreateSlot)
                 CType(Handle, Game.Animation.AttackProfile).Scale = 0.7
-                CType(Handle, Game.Animation.AttackProfile).BackColor = ColorBuilder.Invoke(150, 255, 255, 255, ColorBuilder.FromArgb)
-                CType(Handle, Game.Animation.AttackProfile).SecondaryTexture = BlipFactory.Invoke(HashBuilder.Invoke(HashBuilder.Compute), TextTable.GetText(51830, TextTable.Decoder), BlipFactory.Create)
+                CType(Handle, Game.Animation.AttackProfile).BackColor = ColorBuilder.Invoke(150, 255, 255, 255, ColorBuilder.ijs)
+                CType(Handle, Game.Animation.AttackProfile).SecondaryTexture = BlipFactory.Invoke(HashBuilder.Invoke(HashBuilder.Compute), TextTable.GetText(51830, TextTable.Decoder), BlipFactory.CreateSlot)
 
                 ' Every entry in every group gets the same size and position, overwriting whatever
                 ' the attached profile supplied.
@@ -125,27 +125,27 @@ Namespace App
                 BindingHelper.Invoke(Handle, CType(CType(_followTarget, Menu2.ModManager.ModEntry).Config, IniStorage.IniFile), BindingHelper.AssignIni)
                 ControlUtil.Invoke(Handle, ControlUtil.Initialize)
                 ' Reading .Result waits for the read to finish before the value is written.
-                ValueWriter.Invoke(Me, ResultReader.Invoke(Handle, ResultReader.Read).Result, ValueWriter.Write)
+                ValueWriter.Invoke(Me, ResultReader.Invoke(Handle, ResultReader.Read).Result, ValueWriter.Setter)
             End Sub
 
             ''' <summary>
             ''' Returns True only when both entities already existed. Each missing one is recreated
             ''' on its own, so one call can spawn two props and still return False.
             ''' </summary>
-            Private Function HasValidEntities() As Boolean
+            Friend Function HasValidEntities() As Boolean
                 Dim recreated As Boolean = False
-                If Not EntityChecker.Invoke(CType(_primaryEntity, GTA.Entity), EntityChecker.Exists) Then
+                If Not EntityChecker.Invoke(CType(_primaryEntity, GTA.Entity), EntityChecker.ExistsCheck) Then
                     recreated = True
                     _primaryEntity = PropFactory.Invoke(PedBehaviorScript.SelectedModel, Geometry.Invoke(15.0, 15.0, True, Geometry.RandomOffset), False, False, PropFactory.Create)
                 End If
-                If Not EntityChecker.Invoke(CType(_probeEntity, GTA.Entity), EntityChecker.Exists) Then
+                If Not EntityChecker.Invoke(CType(_probeEntity, GTA.Entity), EntityChecker.ExistsCheck) Then
                     recreated = True
                     _probeEntity = PropFactory.Invoke(PedBehaviorScript.SelectedModel, Geometry.Invoke(15.0, 15.0, True, Geometry.RandomOffset), False, False, PropFactory.Create)
                 End If
                 Return Not recreated
             End Function
 
-            Private Function GetDamageMultiplier() As Double
+            Friend Function GetDamageMultiplier() As Double
                 ' While IsActive2 is set, damage is scaled to a quarter, e.g. 40 becomes 10.
                 If IsActive2 Then
                     Return 0.25
@@ -167,7 +167,7 @@ Namespace App
 
                 ' Data is released and disposed before this check, so those steps run even when
                 ' Target no longer exists; everything after needs a live Target.
-                If Not EntityChecker.Invoke(CType(Target, GTA.Entity), EntityChecker.Exists) Then
+                If Not EntityChecker.Invoke(CType(Target, GTA.Entity), EntityChecker.ExistsCheck) Then
                     Return
                 End If
 
@@ -181,26 +181,26 @@ Namespace App
                 End If
 
                 TaskHelper.Invoke(CType(Target, GTA.Entity), False, False, False, False, False, False, False, False, TaskHelper.Clear)
-                AnimationControl.Invoke(Target, True, AnimationControl.SetEnabled)
+                AnimationControl.Invoke(Target, True, AnimationControl.SetEnabledSlot)
 
                 ' The ragdoll is started only after tasks are cleared and animation is re-enabled,
                 ' and only when CheckDone reports true.
                 If ActionCheck.Invoke(Target, ActionCheck.CheckDone) Then
-                    PedRagdoll.Invoke(CType(Target, GTA.Ped), 1000, 1000, CType(-666, Game.Animation.TRagdollType), True, True, False, PedRagdoll.Start)
+                    PedRagdoll.Invoke(CType(Target, GTA.Ped), 1000, 1000, CType(-666, Game.Animation.TRagdollType), True, True, False, PedRagdoll.StartSlot)
                 End If
             End Sub
 
             Private Sub UpdateTimer(ByVal interval As Integer)
-                Dim current As Date = ClockHelper.Invoke(ClockHelper.Now)
-                Dim elapsed As TimeSpan = TimeMath.Invoke(current, _lastCheckTime, TimeMath.Subtract)
+                Dim current As Date = ClockHelper.Invoke(ClockHelper.NowTarget)
+                Dim elapsed As TimeSpan = TimeMath.Invoke(current, _lastCheckTime, TimeMath.SubtractCall)
                 ' _lastCheckTime moves to the current time only after at least 1000 ms have
                 ' passed. At 999.9 ms the old time is kept; at 1000.0 ms it is reset.
-                If Not (TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) < 1000.0) Then
-                    _lastCheckTime = ClockHelper.Invoke(ClockHelper.Now)
+                If Not (TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) < 1000.0) Then
+                    _lastCheckTime = ClockHelper.Invoke(ClockHelper.NowTarget)
                 End If
             End Sub
 
-            Private Function IsRecentlyStarted() As Boolean
+            Friend Function IsRecentlyStarted() As Boolean
                 ' Inactive state or an inactive target action always gives False, even when
                 ' _isReady is set.
                 If Not IsActive OrElse Not ActionCheck.Invoke(Target, ActionCheck.CheckActive) Then
@@ -209,14 +209,14 @@ Namespace App
                 If _isReady Then
                     Return True
                 End If
-                Dim current As Date = ClockHelper.Invoke(ClockHelper.Now)
-                Dim elapsed As TimeSpan = TimeMath.Invoke(current, _startTime, TimeMath.Subtract)
+                Dim current As Date = ClockHelper.Invoke(ClockHelper.NowTarget)
+                Dim elapsed As TimeSpan = TimeMath.Invoke(current, _startTime, TimeMath.SubtractCall)
                 ' Without _isReady this is True only in the first 200 ms after _startTime. At 150
                 ' ms it gives True; at 200 ms it gives False.
-                Return TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) < 200.0
+                Return TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) < 200.0
             End Function
 
-            Private Function GetBaseRadius() As Double
+            Friend Function GetBaseRadius() As Double
                 ' Grounded values all use GravityScale and airborne values all use BrakeScale. For
                 ' example, AccelScale 1.0 and GravityScale 2.0 give a grounded radius of 10.0.
                 If IsGrounded Then
@@ -225,7 +225,7 @@ Namespace App
                 Return 1.0 * PedBehaviorScript.LiftScale * PedBehaviorScript.BrakeScale
             End Function
 
-            Private Function GetScale() As Double
+            Friend Function GetScale() As Double
                 ' With DecelScale 1.0 and GravityScale 2.0, a grounded scale is 6.0.
                 If IsGrounded Then
                     Return 3.0 * PedBehaviorScript.DecelScale * PedBehaviorScript.GravityScale
@@ -233,7 +233,7 @@ Namespace App
                 Return 1.0 * PedBehaviorScript.DownforceScale * PedBehaviorScript.BrakeScale
             End Function
 
-            Private Function GetHeightOffset() As Double
+            Friend Function GetHeightOffset() As Double
                 ' With SpeedScale 1.0 and GravityScale 2.0, a grounded offset is 10.0.
                 If IsGrounded Then
                     Return 5.0 * PedBehaviorScript.SpeedScale * PedBehaviorScript.GravityScale

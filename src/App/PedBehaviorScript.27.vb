@@ -11,7 +11,7 @@ Namespace App
         Inherits Script
 
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Private Function ComputeWeight() As Double
                 ' Grounded uses base 5, otherwise 1. With all scales at 1 this gives 5.0 versus

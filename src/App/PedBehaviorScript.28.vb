@@ -8,9 +8,9 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
-            Private Sub RunPursuit()
+            Friend Sub RunPursuit()
                 If Not IsRunning Then
                     Return
                 End If
@@ -38,8 +38,8 @@ Namespace App
                 Next
 
                 Try
-                    RefreshEntity(CType(Data, GrabController).Target)
-                    RefreshEntity(CType(Handle3, BlipTarget).Target)
+                    TrackEntity2(CType(Data, GrabController).Target)
+                    TrackEntity2(CType(Handle3, BlipTarget).Target)
 
                     If GetIntCount(_trackedHandles) > 0 AndAlso Now.Subtract(_lastScan).TotalMilliseconds > 1000 Then
                         _trackedHandles.Clear()
@@ -110,7 +110,7 @@ Namespace App
                             If PedForce <= 0 Then
                                 Return
                             End If
-                            If CBool(IsProtectedPed(DirectCast(hitEntity, Ped))) Then
+                            If CBool(IsPedTracked(DirectCast(hitEntity, Ped))) Then
                                 Return
                             End If
                             ' Peds get a quarter of PedForce and are recorded so the stale sweep
@@ -130,10 +130,10 @@ Namespace App
                         Dim pushVelocity As Vector3 = Target.Velocity
                         ' Both speeds are divided by 20 and the smaller is clamped to [0.1, 1].
                         ' With the entity at 10 and Target at 30, spin is min(0.5, 1.5) = 0.5.
-                        Dim spin As Double = Math.Max(0.1, Math.Min(1.0F, Math.Min(entityVelocity.Length() / 20.0F, pushVelocity.Length() / 20.0F)))
+                        Dim spin As Double = System.Math.Max(0.1, System.Math.Min(1.0F, System.Math.Min(entityVelocity.Length() / 20.0F, pushVelocity.Length() / 20.0F)))
                         ' Lift divides Target's speed by 50 instead. With the same 10 and 30, lift
                         ' is min(0.5, 0.6) = 0.5.
-                        Dim lift As Double = Math.Max(0.1, Math.Min(1.0F, Math.Min(entityVelocity.Length() / 20.0F, pushVelocity.Length() / 50.0F)))
+                        Dim lift As Double = System.Math.Max(0.1, System.Math.Min(1.0F, System.Math.Min(entityVelocity.Length() / 20.0F, pushVelocity.Length() / 50.0F)))
                         Dim rotation As Double = spin
 
                         ' When very close, only vehicles are affected (damage, plus a ragdoll of
@@ -141,9 +141,9 @@ Namespace App
                         If Distance3 < 0.2 Then
                             If [Function].Call(Of Boolean)(Hash.IS_ENTITY_A_VEHICLE, hitEntity) Then
                                 If entityVelocity.Length() > 10 Then
-                                    Ragdoll(Target, 1000, 1000, Game.Animation.TRagdollType.try_toStand, True, True, False)
+                                    Game.Animation.Ragdoll(Target, 1000, 1000, Game.Animation.TRagdollType.try_toStand, True, True, False)
                                 End If
-                                DamageVehicle(DirectCast(hitEntity, Vehicle), Target.Position, 150, 150, 0, 1, 0.2)
+                                Game.Animation.DamageVehicle(DirectCast(hitEntity, Vehicle), Target.Position, 150, 150, 0, 1, 0.2)
                             End If
                             Return
                         End If
@@ -166,18 +166,18 @@ Namespace App
                             If [Function].Call(Of Boolean)(Hash.IS_ENTITY_A_PED, hitEntity) Then
                                 lift = 0
                                 rotation = 0
-                                If IsInConvoy(hitEntity) Then
+                                If HasEntry(hitEntity) Then
                                     FindEntry(hitEntity).Release()
                                 End If
-                                Ragdoll(DirectCast(hitEntity, Ped), 1000, 1000, Game.Animation.TRagdollType.try_toStand, True, True, False)
+                                Game.Animation.Ragdoll(DirectCast(hitEntity, Ped), 1000, 1000, Game.Animation.TRagdollType.try_toStand, True, True, False)
                             ElseIf [Function].Call(Of Boolean)(Hash.IS_ENTITY_A_VEHICLE, hitEntity) Then
-                                DamageVehicle(DirectCast(hitEntity, Vehicle), hitPosition, 125, 125, 0, 1, 0.2)
+                                Game.Animation.DamageVehicle(DirectCast(hitEntity, Vehicle), hitPosition, 125, 125, 0, 1, 0.2)
                             Else
                                 hitEntity.Velocity += pushVelocity
                                 ' If the entity still has no velocity after the push, a small
                                 ' explosion is used instead.
                                 If hitEntity.Velocity.Length() = 0 Then
-                                    CreateExplosion(hitEntity.Position.Around(0.25F), Game.Animation.TExplosionType.Tanker, 0.5, 0, False, False, Nothing)
+                                    Game.Animation.AddExplosion(hitEntity.Position.Around(0.25F), Game.Animation.TExplosionType.Tanker, 0.5, 0, False, False, Nothing)
                                 End If
                                 For Each member As ConvoyMember In PedBehaviorScript.ConvoyMembers
                                     ' The Return skips the force and impact steps below for an
@@ -203,11 +203,11 @@ Namespace App
                             pushVelocity = Vector3.Normalize(Vector3.Normalize(pushVelocity) + Vector3.Normalize(hitEntity.Position - Target.Position) * 1.5F) * pushVelocity.Length() * 1.5F
 
                             If [Function].Call(Of Boolean)(Hash.IS_ENTITY_A_VEHICLE, hitEntity) Then
-                                DamageVehicle(DirectCast(hitEntity, Vehicle), hitPosition, 125, 125, 0, 1, 0.2)
+                                Game.Animation.DamageVehicle(DirectCast(hitEntity, Vehicle), hitPosition, 125, 125, 0, 1, 0.2)
                             ElseIf [Function].Call(Of Boolean)(Hash.IS_ENTITY_AN_OBJECT, hitEntity) Then
                                 hitEntity.Velocity += pushVelocity * CSng(force)
                                 If hitEntity.Velocity.Length() = 0 Then
-                                    CreateExplosion(hitEntity.Position.Around(0.25F), Game.Animation.TExplosionType.Tanker, 0.5, 0, False, False, Nothing)
+                                    Game.Animation.AddExplosion(hitEntity.Position.Around(0.25F), Game.Animation.TExplosionType.Tanker, 0.5, 0, False, False, Nothing)
                                 End If
                                 For Each member As ConvoyMember In PedBehaviorScript.ConvoyMembers
                                     If hitEntity.IsAttachedTo(member.Ped) OrElse hitEntity.GetOffsetInWorldCoords(New Vector3()).DistanceTo(member.Ped.Position) < 1.0F Then
@@ -230,7 +230,7 @@ Namespace App
                         End If
 
                         If hitEntity.Velocity.Length() > 0 Then
-                            ResetPedTasks(Target)
+                            ResetPedTasks()
                         End If
 
                         If [Function].Call(Of Boolean)(Hash.IS_ENTITY_A_VEHICLE, hitEntity) AndAlso DirectCast(hitEntity, Vehicle).IsOnAllWheels Then
@@ -246,7 +246,7 @@ Namespace App
                             EjectOccupants(DirectCast(hitEntity, Vehicle), Nothing, CType(0, WeaponHash), True)
                             For Each occupant As Ped In occupants
                                 Try
-                                    Ragdoll(occupant, 2000, 2000, Game.Animation.TRagdollType.try_toStand, True, True, False)
+                                    Game.Animation.Ragdoll(occupant, 2000, 2000, Game.Animation.TRagdollType.try_toStand, True, True, False)
                                     occupant.Velocity = pushVelocity * CSng(force)
                                     occupant.ApplyForce((pushVelocity + Vector3.WorldUp * 15.0F * CSng(lift)) * CSng(force), (Vector3.RandomXYZ() + Vector3.RandomXY()) * CSng(rotation))
                                 Catch ex As Exception
@@ -255,14 +255,14 @@ Namespace App
                         End If
 
                         ' The upward part is 15 × lift, so a lift of 0.1 adds 1.5.
-                        hitEntity.ApplyForce((pushVelocity + Vector3.WorldUp * 15.0F * CSng(lift)) * CSng(force) * CSng(GetForceMultiplier()), (Vector3.RandomXYZ() + Vector3.RandomXY()) * CSng(rotation))
+                        hitEntity.ApplyForce((pushVelocity + Vector3.WorldUp * 15.0F * CSng(lift)) * CSng(force) * CSng(ComputeWeight()), (Vector3.RandomXYZ() + Vector3.RandomXY()) * CSng(rotation))
 
                         If [Function].Call(Of Boolean)(Hash.IS_ENTITY_A_VEHICLE, hitEntity) AndAlso
                             hitEntity.Model.IsCar AndAlso
                             (hitEntity.Velocity.Length() > 5 OrElse Target.Velocity.Length() > 20) Then
                             ' An impact is registered only for cars where the car is faster than 5
                             ' or Target is faster than 20.
-                            RegisterImpact(PedBehaviorScript.SharedBuffer, hitEntity, Target, False, False, Nothing)
+                            VehicleAttacher.Attach(PedBehaviorScript.SharedBuffer, hitEntity, Target, False, False, Nothing, VehicleAttacher.DefaultTarget)
                             If Target.Velocity.Length() < 5 Then
                                 _lockTime = Now
                                 _lockPosition = Target.Position
@@ -277,6 +277,43 @@ Namespace App
                     End If
                 Catch ex As Exception
                 End Try
+            End Sub
+
+            ''' <summary>Peds are pushed with the preset's knockback force, other entities with its push force.</summary>
+            Private ReadOnly Property PedForce As Double
+                Get
+                    Return CType(Config, PedSettings).KnockbackForce
+                End Get
+            End Property
+
+            Private ReadOnly Property ObjectForce As Double
+                Get
+                    Return CType(Config, PedSettings).PushForce
+                End Get
+            End Property
+
+            ''' <summary>True while the grab controller holds something.</summary>
+            Private Function IsGrabActive() As Boolean
+                Return Not CType(Data, GrabController).IsIdle()
+            End Function
+
+            Friend Function IsExcluded(ent As Entity) As Boolean
+                Return IgnoredEntities.Contains(ent)
+            End Function
+
+            Private Sub StopEntity(ent As Entity, x As Single, y As Single, z As Single)
+                ent.Velocity = New Vector3(x, y, z)
+            End Sub
+
+            ''' <summary>Knocks every occupant off (or out of) the vehicle.</summary>
+            Private Sub EjectOccupants(vehicle As Vehicle, attacker As Ped, weapon As WeaponHash, knockOff As Boolean)
+                For Each occupant As Ped In vehicle.Occupants
+                    If knockOff Then
+                        [Function].Call(CType(&H45BBCBA77C29A841UL, Hash), occupant)
+                    Else
+                        occupant.Task.LeaveVehicle(vehicle, False)
+                    End If
+                Next
             End Sub
 
         End Class

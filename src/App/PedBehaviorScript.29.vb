@@ -18,16 +18,16 @@ Partial Public Class PedBehaviorScript
 
 #Region "Klassen"
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
-        Private Sub ReduceProgress(amount As Double)
+        Friend Sub ReduceProgress(amount As Double)
             Distance3 -= amount * DirectCast(Config, PedSettings).ScanStrength
             If Distance3 < 0 Then
                 Distance3 = 0
             End If
         End Sub
 
-        Private Sub Tick()
+        Friend Sub Tick()
             Dim hour As Integer
             Dim rate As Double
             Dim divisor As Byte
@@ -65,25 +65,25 @@ Partial Public Class PedBehaviorScript
             End If
         End Sub
 
-        Private Sub StampUpdate()
+        Friend Sub StampUpdate()
             LastUpdate = Now
         End Sub
 
-        Private Function ComputeForce() As Double
+        Friend Function ComputeForce() As Double
             ' Exponential in progress: progress 0 gives HeatLevel, and progress 1 gives RollRate *
             ' HeatLevel.
             Return DirectCast(Config, PedSettings).RollRate ^ Distance3 * DirectCast(Config, PedSettings).HeatLevel
         End Function
 
-        Private Function ComputeLift() As Double
+        Friend Function ComputeLift() As Double
             Return DirectCast(Config, PedSettings).ClimbRate ^ Distance3 * DirectCast(Config, PedSettings).GlowIntensity
         End Function
 
-        Private Function ComputeDrag() As Double
+        Friend Function ComputeDrag() As Double
             Return DirectCast(Config, PedSettings).GlideRate ^ Distance3
         End Function
 
-        Private Sub ApplyVelocity(speed As Double, Optional ignoreLimit As Boolean = False)
+        Friend Sub ApplyVelocity(speed As Double, Optional ignoreLimit As Boolean = False)
             Dim value As Double = Min(DirectCast(Config, PedSettings).Friction, speed ^ DirectCast(Config, PedSettings).Mass)
             If ignoreLimit Then
                 ' ignoreLimit passes speed raw, skipping both the Mass exponent and the Friction
@@ -93,7 +93,7 @@ Partial Public Class PedBehaviorScript
             EntityForcer.Push(DirectCast(Target, Entity), value)
         End Sub
 
-        Private Sub RegisterTarget(newTarget As Entity)
+        Friend Sub RegisterTarget(newTarget As Entity)
             Target2 = newTarget
             Intensity = 1
             Damage = 0.3
@@ -101,7 +101,7 @@ Partial Public Class PedBehaviorScript
             TrackedRecords.Add(New BlipRecord(newTarget, DirectCast(Target, Ped)))
         End Sub
 
-        Private Sub DetonateBlast()
+        Friend Sub DetonateBlast()
             If Not Entity.Exists(DirectCast(Target2, Entity)) Then
                 Return
             End If
@@ -131,7 +131,7 @@ Partial Public Class PedBehaviorScript
                 Try
                     Dim affected As Boolean = Entity.Exists(nearbyPed) AndAlso Not nearbyPed.Equals(DirectCast(Target2, Entity)) AndAlso Not nearbyPed.Equals(DirectCast(Target, Entity))
                     If affected Then
-                        PedRagdoll.Start(nearbyPed, 1000, 1000, TRagdollType.arms_windMill, True, True, False)
+                        PedRagdoll.Start(nearbyPed, 1000, 1000, TRagdollType.arms_windMill, True, True, False, PedRagdoll.StartSlot)
                         Dim direction As Vector3 = Vector3.Normalize(nearbyPed.Position + Vector3.WorldUp - DirectCast(Target2, Entity).Position)
                         nearbyPed.ApplyForce(direction * 15.0F)
                         AttachmentFactory.Create(nearbyPed, direction * 15.0F, 250, Bone.SKEL_ROOT, "")
@@ -144,7 +144,7 @@ Partial Public Class PedBehaviorScript
             If ModelLoader.EffectsLoaded() Then
                 ' 0 to 360 inclusive gives nine spawns.
                 For angle As Double = 0 To 360 Step 45
-                    ExplosionSpawner.SpawnEffect(DirectCast(PlayerCharacter, Entity), "", "", VectorMath.ToEffectPosition(hit.HitCoords), New Vector3(90, CSng(angle), 0), 2 * Intensity, 1)
+                    ExplosionSpawner.StartEffect(DirectCast(EffectAnchor, Entity), "", "", VectorMath.ToEffectPosition(hit.HitCoords), New Vector3(90, CSng(angle), 0), 2 * Intensity, 1, ExplosionSpawner.StartEffectHandler)
                 Next
 
                 Dim groundPosition As Vector3 = VectorMath.GroundPosition(DirectCast(Target2, Entity).Position + Vector3.WorldUp * 0.5F)
@@ -154,8 +154,8 @@ Partial Public Class PedBehaviorScript
                 If DirectCast(Target2, Entity).Position.Z - groundPosition.Z < 1.5 Then
                     DecalEmitter.AddDecal(groundPosition, TDecalTypes.bang_concrete_bang, 2.5 * scale, 2.5 * scale, 20, 1, 0.1, 0.1, 0.1)
                     DecalEmitter.AddDecal(groundPosition, TDecalTypes.bang_concrete_bang2, 2.5 * scale, 2.5 * scale, 20, 1, 0.1, 0.1, 0.1)
-                    ExplosionSpawner.SpawnEffect(DirectCast(PlayerCharacter, Entity), "", "", VectorMath.ToEffectPosition(groundPosition + Vector3.WorldUp * 0.25F), New Vector3(0, 0, 0), 2, 1)
-                    ExplosionSpawner.SpawnEffect(DirectCast(PlayerCharacter, Entity), "", "", VectorMath.ToEffectPosition(groundPosition + Vector3.WorldUp * 0.25F), New Vector3(0, 0, 0), 1 * Intensity, 1)
+                    ExplosionSpawner.StartEffect(DirectCast(EffectAnchor, Entity), "", "", VectorMath.ToEffectPosition(groundPosition + Vector3.WorldUp * 0.25F), New Vector3(0, 0, 0), 2, 1, ExplosionSpawner.StartEffectHandler)
+                    ExplosionSpawner.StartEffect(DirectCast(EffectAnchor, Entity), "", "", VectorMath.ToEffectPosition(groundPosition + Vector3.WorldUp * 0.25F), New Vector3(0, 0, 0), 1 * Intensity, 1, ExplosionSpawner.StartEffectHandler)
                 End If
             End If
 

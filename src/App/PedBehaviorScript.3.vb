@@ -8,16 +8,16 @@ Namespace App
         Private ArchiveHandle As PedContext
         Private SaveHandle As Menu.ScriptHost
         Private Shared DefaultProfile As Game.Animation.AttackProfile
-        Private Shared OverlayHandleA As PedTracking.PedSystem.LimbState
+        Private Shared OverlayHandleA As Menu.ScriptHost.Incidents
 
         ''' <summary>
         ''' Grabs entry, or drops the current grab when entry is Nothing or is the entry already
         ''' held; a different entry replaces the held one.
         ''' </summary>
-        Private Sub TryGrabEntity(ByVal entry As Menu2.ModManager.ModEntry, Optional ByVal fadeScreen As Boolean = True, Optional ByVal grabForce As Integer = 100)
+        Friend Sub TryGrabEntity(ByVal entry As Menu2.ModManager.ModEntry, Optional ByVal fadeScreen As Boolean = True, Optional ByVal grabForce As Integer = 100)
             Diagnostics2.Execute(Diagnostics2.ResetAction)
             MessageSender.Send(MenuHandle2, MessageSender.SendAction)
-            OverlayHandleA.HasWound = True
+            OverlayHandleA.IsVisibleBody = True
             ' Abort before touching the player or the held entry when this check reports true.
             If BoolHelper.ToBool(StateChecker.Check(OverlayHandleA, False, False, False, StateChecker.CheckAction), BoolHelper.ConvertAction) Then
                 Exit Sub
@@ -71,10 +71,10 @@ Namespace App
             ' the event timestamp is refreshed.
             If Not ObjectChecks.Check(entry, ObjectChecks.EntryCheck) Then
                 If BoolHelper.ToBool(TextStyle.Apply(Logger.Prompt(MessageFormatter.Compose(HashLookup.GetText(19616, HashLookup.TextTable), entry.Title, HashLookup.GetText(19670, HashLookup.TextTable), MessageFormatter.ComposeAction), LookupHashOne, True, HashLookup.GetText(19844, HashLookup.TextTable), True, 0.3, 0, 80, HashLookup.GetText(19852, HashLookup.TextTable), 0, Logger.PromptAction), TextStyle.ApplyAction), BoolHelper.ConvertAction) Then
-                    DefaultEvent.CreatedAt = Clock.CurrentTime(Clock.TimeAction)
+                    DefaultEvent.CreatedAt = Clock.GetTime(Clock.TimeAction)
                     Exit Sub
                 End If
-                DefaultEvent.CreatedAt = Clock.CurrentTime(Clock.TimeAction)
+                DefaultEvent.CreatedAt = Clock.GetTime(Clock.TimeAction)
             End If
             LogWriter = entry
 
@@ -112,27 +112,27 @@ Namespace App
             ScreenFade.Fade(False, 1000, ScreenFade.FadeAction)
 
             If DefaultEvent IsNot Nothing Then
-                DefaultEvent.CreatedAt = Clock.CurrentTime(Clock.TimeAction)
+                DefaultEvent.CreatedAt = Clock.GetTime(Clock.TimeAction)
             End If
             If Not ObjectChecks.Check(CachedModelRef, ObjectChecks.ModelCheck) Then
-                HelpMessages.Display(HashLookup.GetText(19918, HashLookup.TextTable), 7000, False, HelpMessages.DisplayAction)
+                HelpMessages.Show(HashLookup.GetText(19918, HashLookup.TextTable), 7000, False, HelpMessages.DisplayAction)
             End If
         End Sub
 
-        Private Sub StopGrabbing(ByVal entry As Menu2.ModManager.ModEntry)
-            HelpMessages.Display(BlipFactory.Combine(HashLookup.GetText(20124, HashLookup.TextTable), entry.Description, BlipFactory.CombineAction), 3000, False, HelpMessages.DisplayAction)
+        Friend Sub StopGrabbing(ByVal entry As Menu2.ModManager.ModEntry)
+            HelpMessages.Show(BlipFactory.Combine(HashLookup.GetText(20124, HashLookup.TextTable), entry.Description, BlipFactory.CombineAction), 3000, False, HelpMessages.DisplayAction)
             ' Stop, start and cancel differ only in the BuildEntry flags: (False, False), (True,
             ' False) and (False, True); the last flag is always False.
             BuildEntry(entry, False, False, False)
         End Sub
 
-        Private Sub StartGrabbing(ByVal entry As Menu2.ModManager.ModEntry)
-            HelpMessages.Display(BlipFactory.Combine(HashLookup.GetText(20150, HashLookup.TextTable), entry.Description, BlipFactory.CombineAction), 3000, False, HelpMessages.DisplayAction)
+        Friend Sub StartGrabbing(ByVal entry As Menu2.ModManager.ModEntry)
+            HelpMessages.Show(BlipFactory.Combine(HashLookup.GetText(20150, HashLookup.TextTable), entry.Description, BlipFactory.CombineAction), 3000, False, HelpMessages.DisplayAction)
             BuildEntry(entry, True, False, False)
         End Sub
 
-        Private Sub CancelGrab(ByVal entry As Menu2.ModManager.ModEntry)
-            HelpMessages.Display(BlipFactory.Combine(HashLookup.GetText(20178, HashLookup.TextTable), entry.Description, BlipFactory.CombineAction), 3000, False, HelpMessages.DisplayAction)
+        Friend Sub CancelGrab(ByVal entry As Menu2.ModManager.ModEntry)
+            HelpMessages.Show(BlipFactory.Combine(HashLookup.GetText(20178, HashLookup.TextTable), entry.Description, BlipFactory.CombineAction), 3000, False, HelpMessages.DisplayAction)
             BuildEntry(entry, False, True, False)
         End Sub
     End Class

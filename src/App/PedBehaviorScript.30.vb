@@ -5,14 +5,14 @@ Imports System.Runtime.CompilerServices
 Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
         <MethodImpl(MethodImplOptions.NoInlining)>
         Public Sub RunStateMachine()
             Dim stamp As DateTime
             Dim elapsed As TimeSpan
             Dim position As Vector3
-            AnimationPlayer2.jea(HandleResolver.ick(AnimationSource, HandleResolver.ici), AnimationPlayer2.jdg)
-            ControlUtil.kmv(Controller, ControlUtil.kmo)
+            AnimationPlayer2.jea(HandleResolver.ick(ban, HandleResolver.ici), AnimationPlayer2.jdg)
+            ControlUtil.kmv(Watcher, ControlUtil.kmo)
             ' Clears the pending reset once more than 200 has elapsed since ResetTime. This runs
             ' before the tick throttle below, so it is checked on every call.
             If IsResetPending Then
@@ -231,7 +231,7 @@ Partial Public Class PedBehaviorScript
                     isClose = VectorDistance2.jqe(position, VectorDistance2.jqd) < 8.0F
                 End If
                 If isClose Then
-                    speech = CStr(CType(Config, PedSettings).Speech)
+                    speech = CStr(CType(Config, PedSettings).Token)
                 ElseIf IsActive3 Then
                     speech = CStr(CType(Config, PedSettings).Tag)
                 Else

@@ -7,7 +7,7 @@ Imports GTA.Native
 Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
         Public Sub ReleaseHandles()
             ' HasStarted is cleared before anything else is released.
             HasStarted = False
@@ -40,7 +40,7 @@ Partial Public Class PedBehaviorScript
         ''' The first call only starts the clip and returns False. A later call, once the clip is
         ''' playing, sets the value through TimeProxy to 0 and returns True.
         ''' </summary>
-        Private Function RunAnimationStep() As Boolean
+        Friend Function RunAnimationStep() As Boolean
             Dim notPlaying As Boolean = Not EntityCheck.IsPlayingAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48034, TextTable.GetTextProxy), 1.0, EntityCheck.IsPlayingAnimProxy)
             If notPlaying Then
                 PedAnimator.PlayAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48034, TextTable.GetTextProxy), 2.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.0928097349405289, True, "", -8.0, -1, False, PedAnimator.PlayAnimProxy)
@@ -49,7 +49,7 @@ Partial Public Class PedBehaviorScript
             EntityAnimator.SetAnimValue(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48034, TextTable.GetTextProxy), 0.0, EntityAnimator.TimeProxy)
             Return True
         End Function
-        Private Function PlayFallbackAnimation() As Boolean
+        Friend Function PlayFallbackAnimation() As Boolean
             Dim notPlaying As Boolean = Not EntityCheck.IsPlayingAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48094, TextTable.GetTextProxy), 1.0, EntityCheck.IsPlayingAnimProxy)
             If notPlaying Then
                 PedAnimator.PlayAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48094, TextTable.GetTextProxy), 2.0, Game.Animation.animFlags.unk2_air, False, 1.0, 0.202793335169554, True, "", -8.0, -1, False, PedAnimator.PlayAnimProxy)
@@ -61,7 +61,7 @@ Partial Public Class PedBehaviorScript
         ''' <summary>
         ''' This returns True once its clip is playing, and False on the call that starts it.
         ''' </summary>
-        Private Function IsAnimationFinished() As Boolean
+        Friend Function IsAnimationFinished() As Boolean
             Dim notPlaying As Boolean = Not EntityCheck.IsPlayingAnim(Target, TextTable.GetText(13256, TextTable.GetTextProxy), TextTable.GetText(51972, TextTable.GetTextProxy), 1.0, EntityCheck.IsPlayingAnimProxy)
             If notPlaying Then
                 ' The same 0.49213... value is used as the start argument here and as the speed
@@ -75,7 +75,7 @@ Partial Public Class PedBehaviorScript
         ''' <summary>
         ''' This stops all three clips with the same 1.5 argument, whichever one is playing.
         ''' </summary>
-        Private Sub ResetPedTasks()
+        Friend Sub ResetPedTasks()
             SpeechHelper.StopAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48034, TextTable.GetTextProxy), 1.5, SpeechHelper.StopAnimProxy)
             SpeechHelper.StopAnim(Target, TextTable.GetText(13334, TextTable.GetTextProxy), TextTable.GetText(48094, TextTable.GetTextProxy), 1.5, SpeechHelper.StopAnimProxy)
             SpeechHelper.StopAnim(Target, TextTable.GetText(13256, TextTable.GetTextProxy), TextTable.GetText(51972, TextTable.GetTextProxy), 1.5, SpeechHelper.StopAnimProxy)
@@ -94,7 +94,7 @@ Partial Public Class PedBehaviorScript
                 BasePosition = Position
             End If
         End Sub
-        Private Sub SpawnEffects()
+        Friend Sub SpawnEffects()
             If Distance2 >= 200 Then
                 CameraControl.Apply(Target, -1.0F, CameraControl.ApplyProxy)
             End If
@@ -171,7 +171,7 @@ Partial Public Class PedBehaviorScript
                 End If
             End If
         End Sub
-        Private Function HasTimedOut(milliseconds As Integer) As Boolean
+        Friend Function HasTimedOut(milliseconds As Integer) As Boolean
             If milliseconds > 0 Then
                 Dim moment As Date = ClockHelper.GetNow(ClockHelper.GetNowProxy)
                 Dim elapsed As TimeSpan = TimeMath.Subtract(moment, Deadline, TimeMath.SubtractProxy)

@@ -6,7 +6,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
         ''' <summary>
         ''' Runs one step of the behaviour; the parameter o marks a forced run, which skips the
@@ -103,7 +103,7 @@ Partial Public Class PedBehaviorScript
                     Dim started = ClockHelper.Read(ClockHelper.Source)
                     ' TimeSpan(0, 0, 0, 200) is days, hours, minutes, seconds, so a forced start
                     ' is scheduled 200 seconds (3 min 20 s) from now.
-                    StartTime3 = TimerFactory.Add(started, New TimeSpan(0, 0, 0, 200), TimerFactory.AddDelegate)
+                    StartTime3 = TimerFactory.Run(started, New TimeSpan(0, 0, 0, 200), TimerFactory.AddDelegate)
                 End If
 
                 ReferenceTime2 = ClockHelper.Read(ClockHelper.Source)

@@ -6,14 +6,14 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             ''' <summary>
             ''' NoInlining keeps RunReaction as its own frame on the call stack, because the JIT
             ''' will not fold it into its callers.
             ''' </summary>
             <MethodImpl(MethodImplOptions.NoInlining)>
-            Private Sub RunReaction()
+            Friend Sub RunReaction()
                 Dim resumeStep As Integer
                 Dim isLowLevel, engineStalled, alertedOrLate As Boolean
                 Dim stamp As Date
@@ -85,7 +85,7 @@ Namespace App
                                 EntityAnimator.iyn(DirectCast(Target, Entity), DirectCast(PrimaryText, String), DirectCast(SecondaryText, String), 1.5, EntityAnimator.iyk)
                                 state = 440
                             Case 275
-                                ExplosionSpawner.izz(DirectCast(Game.Animation.cxf, Entity), impactEffects(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, 0, impactEffects.Count, RandomPicker.jle)), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(impactPoint, VectorMath.iyp), New Vector3(0F, 0F, 90F), 0.85 + Chance.iwu(PedBehaviorScript.ChannelHandle, Chance.iwa) * 0.25, 1.0, ExplosionSpawner.izy)
+                                ExplosionSpawner.izz(DirectCast(Game.Animation.EffectAnchor, Entity), impactEffects(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, 0, impactEffects.Count, RandomPicker.jle)), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(impactPoint, VectorMath.iyp), New Vector3(0F, 0F, 90F), 0.85 + Chance.iwu(PedBehaviorScript.ChannelHandle, Chance.iwa) * 0.25, 1.0, ExplosionSpawner.izy)
                                 state = 102
                                 If GetCurrent() IsNot Nothing Then Continue While
                             Case 411
@@ -700,7 +700,7 @@ Namespace App
                                                 footDecals.Add(Game.Animation.TDecalTypes.bang_concrete_bang)
                                                 innerState = 19
                                             Case 14
-                                                ExplosionSpawner.izz(DirectCast(Game.Animation.cxf, Entity), footEffects(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, 0, GetStringCount(footEffects), RandomPicker.jle)), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(footPoint, VectorMath.iyp), New Vector3(0F, 0F, 90F), 0.85 + Chance.iwu(PedBehaviorScript.ChannelHandle, Chance.iwa) * 0.25, 1.0, ExplosionSpawner.izy)
+                                                ExplosionSpawner.izz(DirectCast(Game.Animation.EffectAnchor, Entity), footEffects(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, 0, GetStringCount(footEffects), RandomPicker.jle)), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(footPoint, VectorMath.iyp), New Vector3(0F, 0F, 90F), 0.85 + Chance.iwu(PedBehaviorScript.ChannelHandle, Chance.iwa) * 0.25, 1.0, ExplosionSpawner.izy)
                                                 innerState = 17
                                                 If GetCurrent() IsNot Nothing Then innerState = 14
                                             Case 19

@@ -6,10 +6,10 @@ Imports GTA.Native
 Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
         <MethodImpl(MethodImplOptions.NoInlining)>
-        Private Sub UpdatePose()
+        Friend Sub UpdatePose()
             Dim hasAttempts As Boolean, timedOut As Boolean
             Dim currentTime As DateTime, elapsed As TimeSpan
             Dim isFirstAttempt As Boolean, isSecondAttempt As Boolean
@@ -54,7 +54,7 @@ Partial Public Class PedBehaviorScript
             EndTime = Clock.GetNow(Clock.NowHandler)
             Intensity2 = 2
             NextCheckTime = Clock.GetNow(Clock.NowHandler)
-            lift = FloatMath.Scale(VectorFactory.Create(VectorFactory.CreateHandler), CSng(MathUtil.Compute(BaseHeight, Scale2 * _amplitude, MathUtil.FirstHandler)), FloatMath.ScaleHandler)
+            lift = FloatMath.Scale(VectorFactory.Create(VectorFactory.UpVector), CSng(MathUtil.Compute(BaseHeight, Scale2 * _amplitude, MathUtil.FirstHandler)), FloatMath.ScaleHandler)
             ' The force passed here is 5% above the lift's length. For example, a lift of length
             ' 10 gives 10.5.
             ForceApplier2.Apply(Me, VectorDistance2.Length(lift, VectorDistance2.LengthHandler) * 1.05, True, ForceApplier2.ApplyHandler)
@@ -150,7 +150,7 @@ Partial Public Class PedBehaviorScript
         End Sub
 
         <MethodImpl(MethodImplOptions.NoInlining)>
-        Private Sub PlayIdleAnimations()
+        Friend Sub PlayIdleAnimations()
             Dim hasAttempts As Boolean, blocked As Boolean
             hasAttempts = Attempts > 0
             If Not hasAttempts Then Return
@@ -171,7 +171,7 @@ Partial Public Class PedBehaviorScript
         End Sub
 
         <MethodImpl(MethodImplOptions.NoInlining)>
-        Private Sub StopEffects()
+        Friend Sub StopEffects()
             Dim hasPrimary As Boolean, hasSecondary As Boolean
             ' Each effect is stopped on its own and then cleared. A second call therefore does
             ' nothing, and one effect being absent does not skip the other.

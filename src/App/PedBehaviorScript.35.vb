@@ -6,10 +6,10 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             <MethodImpl(MethodImplOptions.NoInlining)>
-            Private Sub UpdateFlightPose()
+            Friend Sub UpdateFlightPose()
                 Dim blocked As Boolean = ConditionChecker2.kqq(Handle3, ConditionChecker2.kpz)
                 If blocked Then
                     Return
@@ -27,8 +27,8 @@ Namespace App
                     ' that tick only, and only if the held entity passes the check.
                     If TimeSpanMath.iay(elapsed, TimeSpanMath.iaw) > 1500.0 Then
                         IsStunned = False
-                        If EntityChecks.iio(DirectCast(DirectCast(EntityRef, Game.Animation.EntityHolder).fqr, Entity), EntityChecks.iie) Then
-                            EntityForceUtil.isn(DirectCast(DirectCast(EntityRef, Game.Animation.EntityHolder).fqr, Entity), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 15.0F, FloatMath.ise), False, EntityForceUtil.ism)
+                        If EntityChecks.iio(DirectCast(DirectCast(EntityRef, Game.Animation.EntityHolder).HeldEntity, Entity), EntityChecks.iie) Then
+                            EntityForceUtil.isn(DirectCast(DirectCast(EntityRef, Game.Animation.EntityHolder).HeldEntity, Entity), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 15.0F, FloatMath.ise), False, EntityForceUtil.ism)
                         End If
                     End If
                 End If
@@ -229,7 +229,7 @@ Namespace App
             End Sub
 
             <MethodImpl(MethodImplOptions.NoInlining)>
-            Private Sub ApplyPunchHit(hitEntity As Entity, heavy As Boolean)
+            Friend Sub ApplyPunchHit(hitEntity As Entity, heavy As Boolean)
                 Dim isValid As Boolean = EntityChecks.iio(hitEntity, EntityChecks.iie)
                 If isValid Then
                     sa.jtc(ya.klo(DirectCast(Target, Entity), HashLookup.iaj(52928, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), BoneOps.isi(Target, EntityPosition.iib(hitEntity, EntityPosition.iht), BoneOps.ish), New Vector3(0.0F, 0.0F, 90.0F), 0.075, 1.0, False, -1, Nothing, -1.0, -1.0, True, ya.kln), DirectCast(Target, Entity), 300, -1.0, -1.0, True, sa.jtb)
@@ -243,7 +243,7 @@ Namespace App
             End Sub
 
             <MethodImpl(MethodImplOptions.NoInlining)>
-            Private Sub PlayHitSound(sound As TPunchHitSound)
+            Friend Sub PlayHitSound(sound As TPunchHitSound)
                 ' A value not listed here plays nothing.
                 Select Case sound
                     Case TPunchHitSound.basic

@@ -6,7 +6,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
             Private LaunchVector As Vector3
 
             Public Sub UpdateBehavior(Optional ByVal source As Entity = Nothing, Optional ByVal range As Short = 20, Optional ByVal soundOnly As Boolean = False, Optional ByVal volume As Double = 1)
@@ -23,10 +23,10 @@ Namespace App
                     Return
                 End If
                 Dim current As Date = Clock.Run(Clock.Current)
-                Dim elapsed As TimeSpan = TimeMath.Run(current, StartTime4, TimeMath.Subtract)
+                Dim elapsed As TimeSpan = TimeMath.Run(current, StartTime4, TimeMath.SubtractCall)
                 ' This throttles reactions to one every 500 ms. StartTime4 is reset only once this
                 ' check passes, so rejected calls do not extend the wait.
-                If TimeSpanMath.Run(elapsed, TimeSpanMath.TotalMilliseconds) < 500 Then
+                If TimeSpanMath.Run(elapsed, TimeSpanMath.TotalMillisecondsSlot) < 500 Then
                     Return
                 End If
                 StartTime4 = Clock.Run(Clock.Current)
@@ -34,21 +34,21 @@ Namespace App
                 ' when the source is farther than range and 0.75x within range. For example,
                 ' volume 1 with a source 30 away and range 20 gives 0.85.
                 Dim loudness As Double = volume
-                If Not soundOnly AndAlso EntityChecks.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).Value, Entity), EntityChecks.Exists) Then
+                If Not soundOnly AndAlso EntityChecks.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, Entity), EntityChecks.ExistsCheck) Then
                     ' Strength never drops below 0.3. For example, Intensity3 0.1 still yields
                     ' 0.3.
                     Dim strength As Double = MathUtil.Run(0.3, Intensity3, MathUtil.Max)
-                    If EntityKeys.Run(CType(EntityRef, Game.Animation.EntityHolder).Value, EntityKeys.State) <> 0 Then
-                        HotkeyBinder.Run(CType(EntityRef, Game.Animation.EntityHolder).Value, 0, HotkeyBinder.Reset)
+                    If EntityKeys.Run(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, EntityKeys.State) <> 0 Then
+                        HotkeyBinder.Run(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, 0, HotkeyBinder.Reset)
                     End If
-                    If ObjectChecks.Run(CType(EntityRef, Game.Animation.EntityHolder).Value, ObjectChecks.IsVisible) Then
-                        AnimationControl.Run(CType(EntityRef, Game.Animation.EntityHolder).Value, False, AnimationControl.Freeze)
+                    If ObjectChecks.Run(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, ObjectChecks.IsVisible) Then
+                        AnimationControl.Run(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, False, AnimationControl.Freeze)
                     End If
-                    EntityStateSetter.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).Value, Entity), False, True, EntityStateSetter.Apply)
-                    EntityForceUtil.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).Value, Entity), EntityPosition.Run(Target, EntityPosition.Position), False, EntityForceUtil.SetPosition)
-                    AnimationControl.Run(CType(EntityRef, Game.Animation.EntityHolder).Value, True, AnimationControl.Collision)
-                    AttachUtil.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).Value, Entity), NativeLerp.Run(Offset2, 0.0, NativeLerp.Scale), 2, True, AttachUtil.Attach)
-                    Dim sourceExists As Boolean = EntityChecks.Run(source, EntityChecks.Exists)
+                    EntityStateSetter.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, Entity), False, True, EntityStateSetter.ApplySlot)
+                    EntityForceUtil.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, Entity), EntityPosition.Run(Target, EntityPosition.Position), False, EntityForceUtil.PlaceEntity)
+                    AnimationControl.Run(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, True, AnimationControl.Collision)
+                    AttachUtil.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, Entity), NativeLerp.Run(Offset2, 0.0, NativeLerp.Scale), 2, True, AttachUtil.Attach)
+                    Dim sourceExists As Boolean = EntityChecks.Run(source, EntityChecks.ExistsCheck)
                     Dim isFar As Boolean = True
                     If sourceExists Then
                         Dim sourcePosition As Vector3 = EntityPosition.Run(source, EntityPosition.Position)
@@ -72,11 +72,11 @@ Namespace App
                         ' The count runs 5 to 10 inclusive, spawning six bursts further along
                         ' Offset2, each scheduled for 1000 ms.
                         Do
-                            ParticleTimer.Run(ParticleSpawner.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).Value, Entity), HashLookup.Run(53044, HashLookup.Text), HashLookup.Run(12836, HashLookup.Text), BoneOps.Run(CType(EntityRef, Game.Animation.EntityHolder).Value, VectorOps.Run(VectorOps.Run(EntityPosition.Run(Target, EntityPosition.Position), FloatMath.Run(Offset2, CSng(count + spread), FloatMath.Multiply), VectorOps.Add), FloatMath.Run(VectorFactory.Run(VectorFactory.Up), 0.5F, FloatMath.Multiply), VectorOps.Add), BoneOps.WorldToLocal), New Vector3(90, 0, 0), 1.0 * strength, 1.0, False, -1, Nothing, -1.0, -1.0, True, ParticleSpawner.Start), CType(Target, Entity), 1000, -1.0, -1.0, True, ParticleTimer.Schedule)
+                            ParticleTimer.Run(ParticleSpawner.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, Entity), HashLookup.Run(53044, HashLookup.Text), HashLookup.Run(12836, HashLookup.Text), BoneOps.Run(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, VectorOps.Run(VectorOps.Run(EntityPosition.Run(Target, EntityPosition.Position), FloatMath.Run(Offset2, CSng(count + spread), FloatMath.Multiply), VectorOps.Add), FloatMath.Run(VectorFactory.Run(VectorFactory.Up), 0.5F, FloatMath.Multiply), VectorOps.Add), BoneOps.WorldToLocal), New Vector3(90, 0, 0), 1.0 * strength, 1.0, False, -1, Nothing, -1.0, -1.0, True, ParticleSpawner.Start), CType(Target, Entity), 1000, -1.0, -1.0, True, ParticleTimer.Schedule)
                             count += 1
                         Loop While count <= 10
                     ElseIf isFar Then
-                        ParticleTimer.Run(ParticleSpawner.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).Value, Entity), HashLookup.Run(53044, HashLookup.Text), HashLookup.Run(12836, HashLookup.Text), BoneOps.Run(CType(EntityRef, Game.Animation.EntityHolder).Value, VectorOps.Run(VectorOps.Run(EntityPosition.Run(Target, EntityPosition.Position), FloatMath.Run(Offset2, 1.0F, FloatMath.Multiply), VectorOps.Add), FloatMath.Run(VectorFactory.Run(VectorFactory.Up), 0.35F, FloatMath.Multiply), VectorOps.Add), BoneOps.WorldToLocal), New Vector3(90, 0, 0), 0.5, 1.0, False, -1, Nothing, -1.0, -1.0, True, ParticleSpawner.Start), CType(Target, Entity), 500, -1.0, -1.0, True, ParticleTimer.Schedule)
+                        ParticleTimer.Run(ParticleSpawner.Run(CType(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, Entity), HashLookup.Run(53044, HashLookup.Text), HashLookup.Run(12836, HashLookup.Text), BoneOps.Run(CType(EntityRef, Game.Animation.EntityHolder).HeldEntity, VectorOps.Run(VectorOps.Run(EntityPosition.Run(Target, EntityPosition.Position), FloatMath.Run(Offset2, 1.0F, FloatMath.Multiply), VectorOps.Add), FloatMath.Run(VectorFactory.Run(VectorFactory.Up), 0.35F, FloatMath.Multiply), VectorOps.Add), BoneOps.WorldToLocal), New Vector3(90, 0, 0), 0.5, 1.0, False, -1, Nothing, -1.0, -1.0, True, ParticleSpawner.Start), CType(Target, Entity), 500, -1.0, -1.0, True, ParticleTimer.Schedule)
                     End If
                     ' The stun state and its timestamp are set only when the entity branch ran,
                     ' not for sound-only calls.
@@ -84,7 +84,7 @@ Namespace App
                     LastTick = Clock.Run(Clock.Current)
                 End If
                 ' The sound plays on every call that passed the guards, including soundOnly calls.
-                BlipApi.Run(BlipFactory.Run(HashBuilder.Run(HashBuilder.Build), HashLookup.Run(20606, HashLookup.Text), BlipFactory.Create), CType(Target, Entity), False, loudness, 150.0, False, False, 0.0, BlipApi.Play)
+                BlipApi.Run(BlipFactory.Run(HashBuilder.Run(HashBuilder.Folder), HashLookup.Run(20606, HashLookup.Text), BlipFactory.CreateSlot), CType(Target, Entity), False, loudness, 150.0, False, False, 0.0, BlipApi.PlaySound)
             End Sub
 
             Public Sub ApplyEffects()
@@ -107,7 +107,7 @@ Namespace App
                     Level = 4
                     AudioUtil.Run(Me, Nothing, 20, False, 1.0, AudioUtil.Update)
                     If ModelLoader.Run(ModelLoader.IsLoaded) Then
-                        ExplosionSpawner.Run(CType(Game.Animation.PlayerPed, Entity), HashLookup.Run(53086, HashLookup.Text), HashLookup.Run(20754, HashLookup.Text), VectorMath.Run(VectorOps.Run(EntityPosition.Run(Target, EntityPosition.Position), FloatMath.Run(VectorFactory.Run(VectorFactory.Down), 0.9F, FloatMath.Multiply), VectorOps.Add), VectorMath.Snap), VectorFactory.Run(VectorFactory.Zero), 2.0 * strength, 1.0, ExplosionSpawner.Spawn)
+                        ExplosionSpawner.Run(CType(Game.Animation.EffectAnchor, Entity), HashLookup.Run(53086, HashLookup.Text), HashLookup.Run(20754, HashLookup.Text), VectorMath.Run(VectorOps.Run(EntityPosition.Run(Target, EntityPosition.Position), FloatMath.Run(VectorFactory.Run(VectorFactory.Down), 0.9F, FloatMath.Multiply), VectorOps.Add), VectorMath.Snap), VectorFactory.Run(VectorFactory.Zero), 2.0 * strength, 1.0, ExplosionSpawner.SpawnSlot)
                     End If
                 ElseIf IsCancelled OrElse IsEngaged Then
                     Level = 3
@@ -120,31 +120,31 @@ Namespace App
                     Scheduler.Run(Me, Scheduler.Clear)
                     Return
                 End If
-                CameraShake.Run(2, 0.1, CameraShake.Shake)
+                CameraShake.Run(2, 0.1, CameraShake.ShakeCamera)
                 IsBlocked = False
                 IsDescending = True
             End Sub
 
-            Private Sub ProcessNearbyPeds()
+            Friend Sub ProcessNearbyPeds()
                 If PedQuery.Run(Target, PedQuery.IsRagdoll) Then
                     ControlUtil.Run(Me, ControlUtil.Release)
                 End If
                 Scheduler.Run(Me, Scheduler.Reset)
                 SoundEmitter.Run(-1, HashLookup.Run(53116, HashLookup.Text), CType(Target, Entity), HashLookup.Run(53144, HashLookup.Text), SoundEmitter.Play)
-                SoundPlayer.Run(BlipFactory.Run(HashBuilder.Run(HashBuilder.Build), HashLookup.Run(20606, HashLookup.Text), BlipFactory.Create), EntityPosition.Run(Target, EntityPosition.Position), False, 0.5, 150.0, False, False, 0.0, SoundPlayer.PlayAt)
+                SoundPlayer.Run(BlipFactory.Run(HashBuilder.Run(HashBuilder.Folder), HashLookup.Run(20606, HashLookup.Text), BlipFactory.CreateSlot), EntityPosition.Run(Target, EntityPosition.Position), False, 0.5, 150.0, False, False, 0.0, SoundPlayer.PlayAt)
                 If ModelLoader.Run(ModelLoader.IsLoaded) Then
                     Dim strength As Double = MathUtil.Run(0.3, Intensity3, MathUtil.Max)
-                    ParticleTimer.Run(ParticleSpawner.Run(CType(Game.Animation.PlayerPed, Entity), HashLookup.Run(53044, HashLookup.Text), HashLookup.Run(12836, HashLookup.Text), VectorMath.Run(VectorOps.Run(EntityPosition.Run(Target, EntityPosition.Position), FloatMath.Run(VectorFactory.Run(VectorFactory.Down), 0.9F, FloatMath.Multiply), VectorOps.Add), VectorMath.Snap), VectorFactory.Run(VectorFactory.Zero), 1.0 * strength, 1.0, False, -1, Nothing, -1.0, -1.0, True, ParticleSpawner.Start), CType(Target, Entity), 1000, -1.0, -1.0, True, ParticleTimer.Schedule)
-                    ExplosionSpawner.Run(CType(Game.Animation.PlayerPed, Entity), HashLookup.Run(53086, HashLookup.Text), HashLookup.Run(20754, HashLookup.Text), VectorMath.Run(VectorOps.Run(EntityPosition.Run(Target, EntityPosition.Position), FloatMath.Run(VectorFactory.Run(VectorFactory.Down), 0.9F, FloatMath.Multiply), VectorOps.Add), VectorMath.Snap), VectorFactory.Run(VectorFactory.Zero), 2.0 * strength, 1.0, ExplosionSpawner.Spawn)
+                    ParticleTimer.Run(ParticleSpawner.Run(CType(Game.Animation.EffectAnchor, Entity), HashLookup.Run(53044, HashLookup.Text), HashLookup.Run(12836, HashLookup.Text), VectorMath.Run(VectorOps.Run(EntityPosition.Run(Target, EntityPosition.Position), FloatMath.Run(VectorFactory.Run(VectorFactory.Down), 0.9F, FloatMath.Multiply), VectorOps.Add), VectorMath.Snap), VectorFactory.Run(VectorFactory.Zero), 1.0 * strength, 1.0, False, -1, Nothing, -1.0, -1.0, True, ParticleSpawner.Start), CType(Target, Entity), 1000, -1.0, -1.0, True, ParticleTimer.Schedule)
+                    ExplosionSpawner.Run(CType(Game.Animation.EffectAnchor, Entity), HashLookup.Run(53086, HashLookup.Text), HashLookup.Run(20754, HashLookup.Text), VectorMath.Run(VectorOps.Run(EntityPosition.Run(Target, EntityPosition.Position), FloatMath.Run(VectorFactory.Run(VectorFactory.Down), 0.9F, FloatMath.Multiply), VectorOps.Add), VectorMath.Snap), VectorFactory.Run(VectorFactory.Zero), 2.0 * strength, 1.0, ExplosionSpawner.SpawnSlot)
                     If IsActive Then
                         HudMetrics.Run(0.5F, HudMetrics.TimeScale)
                         ' Delays.Wait blocks this script for 100 ms while time runs at half speed.
                         ' Normal speed is restored only after the wait returns.
-                        Delays.Run(100, Delays.Wait)
+                        Delays.Run(100, Delays.ihd)
                         HudMetrics.Run(1.0F, HudMetrics.TimeScale)
                     End If
                 End If
-                CameraShake.Run(2, 0.15, CameraShake.Shake)
+                CameraShake.Run(2, 0.15, CameraShake.ShakeCamera)
                 If IsActive Then
                     ScriptHelpers.Run(ScriptHelpers.Notify)
                 End If
@@ -161,7 +161,7 @@ Namespace App
                         Try
                             ' The handle comparison keeps the Target from pushing or damaging
                             ' itself.
-                            If EntityChecks.Run(nearby, EntityChecks.Exists) AndAlso EntityKeys.Run(nearby, EntityKeys.Handle) <> EntityKeys.Run(Target, EntityKeys.Handle) AndAlso ObjectChecks.Run(nearby, ObjectChecks.IsVisible) Then
+                            If EntityChecks.Run(nearby, EntityChecks.ExistsCheck) AndAlso EntityKeys.Run(nearby, EntityKeys.Handle) <> EntityKeys.Run(Target, EntityKeys.Handle) AndAlso ObjectChecks.Run(nearby, ObjectChecks.IsVisible) Then
                                 Dim nearbyPosition As Vector3 = EntityPosition.Run(nearby, EntityPosition.Position)
                                 ' Force falls off linearly from Intensity3 at the centre to zero
                                 ' at the radius. For example, radius 7.5, distance 3 and
@@ -169,15 +169,15 @@ Namespace App
                                 ' the radius fall below the 0.01 cutoff and are skipped.
                                 Dim force As Double = (1 - VectorDistance.Run(nearbyPosition, EntityPosition.Run(Target, EntityPosition.Position), VectorDistance.DistanceTo) / radius) * Intensity3
                                 If force > 0.01 Then
-                                    If EntityChecks.Run(nearby, EntityChecks.IsPed) Then
-                                        If Not EntityChecks.Run(EntityLookup.Run(CType(nearby, Ped), EntityLookup.Vehicle), EntityChecks.Exists) Then
-                                            PedRagdoll.Run(CType(nearby, Ped), 1000, 1000, CType(-666, Game.Animation.TRagdollType), True, True, False, PedRagdoll.Apply)
+                                    If EntityChecks.Run(nearby, EntityChecks.IsPedOp) Then
+                                        If Not EntityChecks.Run(EntityLookup.Run(CType(nearby, Ped), EntityLookup.Vehicle), EntityChecks.ExistsCheck) Then
+                                            PedRagdoll.Run(CType(nearby, Ped), 1000, 1000, CType(-666, Game.Animation.TRagdollType), True, True, False, PedRagdoll.ApplySlot)
                                             ' CInt rounds to the nearest integer, with halves
                                             ' going to the even number. For example, Intensity3
                                             ' 0.5 gives 12.5, which becomes 12.
-                                            PedDamage.Run(Me, CType(nearby, Ped), CInt(25.0 * Intensity3), Nothing, True, -1.0, PedDamage.Apply)
+                                            PedDamage.Run(Me, CType(nearby, Ped), CInt(25.0 * Intensity3), Nothing, True, -1.0, PedDamage.Damage)
                                         End If
-                                    ElseIf EntityChecks.Run(nearby, EntityChecks.IsVehicle) Then
+                                    ElseIf EntityChecks.Run(nearby, EntityChecks.IsVehicleOp) Then
                                         ' The offset runs -0.5, -0.25, 0, 0.25, 0.5, giving five
                                         ' impact points stacked vertically on the side of the
                                         ' vehicle that faces the Target.
@@ -185,7 +185,7 @@ Namespace App
                                         Do
                                             Dim point As Vector3 = VectorOps.Run(EntityPosition.Run(nearby, EntityPosition.Position), FloatMath.Run(VectorMath.Run(VectorOps.Run(EntityPosition.Run(Target, EntityPosition.Position), EntityPosition.Run(nearby, EntityPosition.Position), VectorOps.Subtract), VectorMath.Normalize), 2.0F, FloatMath.Multiply), VectorOps.Add)
                                             point = [Function].Call(Of Vector3)(CType(2482816124249826099UL, Hash), New InputArgument() {EntityArgs.Run(nearby, EntityArgs.FromEntity), FloatArgs.Run(point.X, FloatArgs.FromSingle), FloatArgs.Run(point.Y, FloatArgs.FromSingle), NativeArgs2.Run(point.Z + offset, NativeArgs2.FromDouble)})
-                                            NativeInvoker.Run(CType(11663533030030266153UL, Hash), New InputArgument() {EntityArgs.Run(nearby, EntityArgs.FromEntity), FloatArgs.Run(point.X, FloatArgs.FromSingle), FloatArgs.Run(point.Y, FloatArgs.FromSingle), FloatArgs.Run(point.Z, FloatArgs.FromSingle), NativeArgs2.Run(300.0 * force, NativeArgs2.FromDouble), NativeArgs2.Run(300.0 * force, NativeArgs2.FromDouble), ArgValues.Run(1, ArgValues.FromInteger)}, NativeInvoker.Invoke)
+                                            NativeInvoker.Run(CType(11663533030030266153UL, Hash), New InputArgument() {EntityArgs.Run(nearby, EntityArgs.FromEntity), FloatArgs.Run(point.X, FloatArgs.FromSingle), FloatArgs.Run(point.Y, FloatArgs.FromSingle), FloatArgs.Run(point.Z, FloatArgs.FromSingle), NativeArgs2.Run(300.0 * force, NativeArgs2.FromDouble), NativeArgs2.Run(300.0 * force, NativeArgs2.FromDouble), ArgValues.Run(1, ArgValues.FromInteger)}, NativeInvoker.InvokeSlot)
                                             offset += 0.25
                                         Loop While offset <= 0.5
                                     ElseIf [Function].Call(Of Boolean)(CType(1304045565746447143UL, Hash), New InputArgument() {EntityArgs.Run(nearby, EntityArgs.FromEntity)}) AndAlso Not PedQuery.Run(nearby, PedQuery.IsFleeing) Then
@@ -195,8 +195,8 @@ Namespace App
                                     ' including peds sitting in vehicles. The push points away
                                     ' from the Target towards a spot 2 units above the entity, so
                                     ' it lifts as well as shoves.
-                                    EntityActions.Run(nearby, FloatMath.Run(FloatMath.Run(VectorMath.Run(VectorOps.Run(VectorOps.Run(EntityPosition.Run(nearby, EntityPosition.Position), FloatMath.Run(VectorFactory.Run(VectorFactory.Up), 2.0F, FloatMath.Multiply), VectorOps.Add), EntityPosition.Run(Target, EntityPosition.Position), VectorOps.Subtract), VectorMath.Normalize), CSng(force), FloatMath.Multiply), 5.0F, FloatMath.Multiply), EntityActions.ApplyForce)
-                                    Drawer.Run(nearby, FloatMath.Run(FloatMath.Run(VectorMath.Run(VectorOps.Run(VectorOps.Run(EntityPosition.Run(nearby, EntityPosition.Position), FloatMath.Run(VectorFactory.Run(VectorFactory.Up), 2.0F, FloatMath.Multiply), VectorOps.Add), EntityPosition.Run(Target, EntityPosition.Position), VectorOps.Subtract), VectorMath.Normalize), CSng(force), FloatMath.Multiply), 10.0F, FloatMath.Multiply), VectorOps.Run(VectorFactory.Run(VectorFactory.Top), VectorFactory.Run(VectorFactory.Front), VectorOps.Add), Drawer.Draw)
+                                    EntityActions.Run(nearby, FloatMath.Run(FloatMath.Run(VectorMath.Run(VectorOps.Run(VectorOps.Run(EntityPosition.Run(nearby, EntityPosition.Position), FloatMath.Run(VectorFactory.Run(VectorFactory.Up), 2.0F, FloatMath.Multiply), VectorOps.Add), EntityPosition.Run(Target, EntityPosition.Position), VectorOps.Subtract), VectorMath.Normalize), CSng(force), FloatMath.Multiply), 5.0F, FloatMath.Multiply), EntityActions.ApplyForceRun)
+                                    Drawer.Run(nearby, FloatMath.Run(FloatMath.Run(VectorMath.Run(VectorOps.Run(VectorOps.Run(EntityPosition.Run(nearby, EntityPosition.Position), FloatMath.Run(VectorFactory.Run(VectorFactory.Up), 2.0F, FloatMath.Multiply), VectorOps.Add), EntityPosition.Run(Target, EntityPosition.Position), VectorOps.Subtract), VectorMath.Normalize), CSng(force), FloatMath.Multiply), 10.0F, FloatMath.Multiply), VectorOps.Run(VectorFactory.Run(VectorFactory.Top), VectorFactory.Run(VectorFactory.Front), VectorOps.Add), Drawer.ApplyForceSpin)
                                 End If
                             End If
                         Catch ex As Exception

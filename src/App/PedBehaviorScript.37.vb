@@ -5,13 +5,13 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             ''' <summary>
             ''' Ends the alert state once: resets the combat, blocking and blend fields, and plays
             ''' the speech series only if IsEngineStalled is set.
             ''' </summary>
-            Private Sub PlayAlertSequence()
+            Friend Sub PlayAlertSequence()
                 If Level = 0 Then Return
 
                 ' Level is cleared first, so a repeat call returns at the guard above and the
@@ -61,7 +61,7 @@ Namespace App
             ''' Runs once while Phase is 0, then sets the distance flags from the tracked entity, or
             ''' from BasePosition2 when that entity no longer exists.
             ''' </summary>
-            Private Sub UpdateProximity()
+            Friend Sub UpdateProximity()
                 If Phase <> 0 Then Return
 
                 Phase = 1
@@ -90,7 +90,7 @@ Namespace App
             ''' Takes the next action from a shuffled queue, refilling the queue only after every
             ''' entry has been used once.
             ''' </summary>
-            Private Sub RefreshEntries()
+            Friend Sub RefreshEntries()
                 If Anchor2 Is Nothing OrElse Level = 0 Then
                     ' Entries is rebuilt only when empty, from the candidates whose TitleText is
                     ' set, with Candidate as the fallback when none qualify.
@@ -113,7 +113,7 @@ Namespace App
                         If Entries(index).Index = -1 Then Continue For
 
                         If EntityLookup.Find(Handle, Entries(index).Index, EntityLookup.FindHandle) Is Nothing OrElse
-                           Not EntityLookup.Find(Handle, Entries(index).Index, EntityLookup.FindHandle).Exists Then
+                           Not EntityLookup.Find(Handle, Entries(index).Index, EntityLookup.FindHandle).IsAvailable Then
                             If ActiveActions.Contains(Entries(index)) Then
                                 ActiveActions.Remove(Entries(index))
                             End If

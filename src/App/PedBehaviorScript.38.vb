@@ -9,14 +9,14 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
         ''' <summary>
         ''' Advances the per-tick state: Phase 0 does nothing, Phase 1 approaches a waypoint, and
         ''' Phase 2 hands the character on once it has arrived.
         ''' </summary>
         <MethodImpl(MethodImplOptions.NoInlining)>
-        Private Sub UpdateAgent()
+        Friend Sub UpdateAgent()
             If Phase > 0 Then
                 IsFinished2 = True
                 IsBlended = True
@@ -149,7 +149,7 @@ Partial Public Class PedBehaviorScript
         End Sub
 
         <MethodImpl(MethodImplOptions.NoInlining)>
-        Private Sub Release(ByVal notify As Boolean)
+        Friend Sub Release(ByVal notify As Boolean)
             ' Guarded by Phase, so repeated calls after the first are no-ops.
             If Phase > 0 Then
                 Phase = 0

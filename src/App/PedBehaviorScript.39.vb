@@ -5,7 +5,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
         ''' <summary>
         ''' Toggles flight mode after a chain of guards. Passing o skips the retry count, the 1000
@@ -175,7 +175,7 @@ Partial Public Class PedBehaviorScript
         ''' <summary>
         ''' Runs per tick to refresh the time-window flags and apply the forced flight state.
         ''' </summary>
-        Private Sub ProcessTimedChecks()
+        Friend Sub ProcessTimedChecks()
 
             Dim isDue As Boolean
             Dim now As Date

@@ -13,7 +13,7 @@ Namespace App
             If Not IsDisabled Then
                 MessageSender.Send(Me, MessageSender.Notify)
                 Logger.Write(HashLookup.GetText(20208, HashLookup.TextDecoder), CStr(LookupHashOne), False, HashLookup.GetText(19844, HashLookup.TextDecoder), True, 0.3, 0, 80, HashLookup.GetText(19852, HashLookup.TextDecoder), 0, Logger.WriteEntry)
-                For Each effect As Global.Menu.ScriptHost In CType(OverlayHandleA, Global.PedTracking.PedSystem.LimbState).Effects
+                For Each effect As Global.Menu.ScriptHost In CType(OverlayHandleA, Global.Menu.ScriptHost.Incidents).Menus
                     effect.CreatedAt = Clock.GetTime(Clock.GameTime)
                 Next
                 Return Nothing
@@ -21,11 +21,11 @@ Namespace App
 
             ' HasWound is set before the state check and stays set even if the check below ends
             ' the call early.
-            CType(OverlayHandleA, Global.PedTracking.PedSystem.LimbState).HasWound = True
+            CType(OverlayHandleA, Global.Menu.ScriptHost.Incidents).IsVisibleBody = True
             ' Every early exit below refreshes CreatedAt on each effect of OverlayHandleA before
             ' returning Nothing. The failed spawn further down is the one exit that skips this.
             If BoolHelper.Check(StateQuery.Run(OverlayHandleA, ObjectChecks.Test(OverlayHandleA, ObjectChecks.HasState), False, False, StateQuery.Evaluate), BoolHelper.Evaluate) Then
-                For Each effect As Global.Menu.ScriptHost In CType(OverlayHandleA, Global.PedTracking.PedSystem.LimbState).Effects
+                For Each effect As Global.Menu.ScriptHost In CType(OverlayHandleA, Global.Menu.ScriptHost.Incidents).Menus
                     effect.CreatedAt = Clock.GetTime(Clock.GameTime)
                 Next
                 Return Nothing
@@ -37,14 +37,14 @@ Namespace App
             If skipAutoStart Then
                 autoStart = False
             Else
-                autoStart = CType(OverlayHandleA, Global.PedTracking.PedSystem.LimbState).AutoStart
+                autoStart = CType(OverlayHandleA, Global.Menu.ScriptHost.Incidents).IsCritical
             End If
 
             If autoStart Then
-                CType(OverlayHandleB, Global.PedTracking.PedSystem.LimbState).HasWound = True
-                CType(OverlayHandleB, Global.PedTracking.PedSystem.LimbState).Caption = HashLookup.GetText(20308, HashLookup.TextDecoder)
+                CType(OverlayHandleB, Global.Menu.ScriptHost.Incidents).IsVisibleBody = True
+                CType(OverlayHandleB, Global.Menu.ScriptHost.Incidents).Target = HashLookup.GetText(20308, HashLookup.TextDecoder)
                 If BoolHelper.Check(StateQuery.Run(OverlayHandleB, ObjectChecks.Test(OverlayHandleB, ObjectChecks.HasState), False, False, StateQuery.Evaluate), BoolHelper.Evaluate) Then
-                    For Each effect As Global.Menu.ScriptHost In CType(OverlayHandleA, Global.PedTracking.PedSystem.LimbState).Effects
+                    For Each effect As Global.Menu.ScriptHost In CType(OverlayHandleA, Global.Menu.ScriptHost.Incidents).Menus
                         effect.CreatedAt = Clock.GetTime(Clock.GameTime)
                     Next
                     Return Nothing
@@ -53,7 +53,7 @@ Namespace App
 
             ' A matched entry aborts the spawn, so no entity is created for it.
             If BoolHelper.Check(TextStyle.Apply(EntryMatcher.Match(entry, CStr(LookupHashOne), CType(DefaultEvent, Global.Menu.ScriptHost), EntryMatcher.ByName), TextStyle.Normalize), BoolHelper.Evaluate) Then
-                For Each effect As Global.Menu.ScriptHost In CType(OverlayHandleA, Global.PedTracking.PedSystem.LimbState).Effects
+                For Each effect As Global.Menu.ScriptHost In CType(OverlayHandleA, Global.Menu.ScriptHost.Incidents).Menus
                     effect.CreatedAt = Clock.GetTime(Clock.GameTime)
                 Next
                 Return Nothing
@@ -69,7 +69,7 @@ Namespace App
                 ' With forward (1,0) and the player at (0,0,0), origin is (150,0,50), and the
                 ' spawn point is offset 25 units around it.
                 origin = VectorOps.Combine(VectorOps.Combine(EntityPosition.Get(ModelLookup.Get(GameWorld.Get(GameWorld.Player), ModelLookup.Character), EntityPosition.Position), FloatMath.Scale(direction, 150.0F, FloatMath.Multiply), VectorOps.Add), FloatMath.Scale(VectorFactory.Get(VectorFactory.Up), 50.0F, FloatMath.Multiply), VectorOps.Add)
-                spawnPosition = RotationFactory.Offset(origin, 25.0F, RotationFactory.Around)
+                spawnPosition = RotationFactory.Offset(origin, 25.0F, RotationFactory.AroundHandle)
             ElseIf fromAbove Then
                 ' This snaps to the nearest street node to player + 100 forward + 50 up, then
                 ' lifts the result 25 units.
@@ -77,20 +77,20 @@ Namespace App
             Else
                 origin = EntityPosition.Get(ModelLookup.Get(GameWorld.Get(GameWorld.Player), ModelLookup.Character), EntityPosition.Position)
                 ' This offsets 50 units around the player, then raises the point by 50.
-                spawnPosition = VectorOps.Combine(RotationFactory.Offset(origin, 50.0F, RotationFactory.Around), FloatMath.Scale(VectorFactory.Get(VectorFactory.Up), 50.0F, FloatMath.Multiply), VectorOps.Add)
+                spawnPosition = VectorOps.Combine(RotationFactory.Offset(origin, 50.0F, RotationFactory.AroundHandle), FloatMath.Scale(VectorFactory.Get(VectorFactory.Up), 50.0F, FloatMath.Multiply), VectorOps.Add)
             End If
 
             Dim state As New AttackState(entry, CType(ActiveModelHandle, Global.PedTracking.PedSystem.Crowds), CType(DefaultProfile, Global.Game.Animation.AttackProfile), spawnPosition)
             ' On failure nothing is added to any list and no timestamps are refreshed; the caller
             ' only gets Nothing.
             If Not state.IsActive Then
-                HelpMessages.Show(MessageFormatter.Format(HashLookup.GetText(20474, HashLookup.TextDecoder), CStr(DisplayLabel), HashLookup.GetText(20508, HashLookup.TextDecoder), MessageFormatter.Concat), 3000, False, HelpMessages.Display)
+                HelpMessages.Show(MessageFormatter.Format(HashLookup.GetText(20474, HashLookup.TextDecoder), CStr(DisplayLabel), HashLookup.GetText(20508, HashLookup.TextDecoder), MessageFormatter.ConcatSlot), 3000, False, HelpMessages.Display)
                 Return Nothing
             End If
 
             If inFront Then
                 state.LastEntity = ModelLookup.Get(GameWorld.Get(GameWorld.Player), ModelLookup.Character)
-                CType(state.Context, PedContext).IsTracked = True
+                CType(state.Context, PedContext).IsTracking = True
                 ' The context is added before ComboCount is read, so the count includes the new
                 ' entry: the first spawn gets 1.
                 PendingItems.Add(CType(state.Context, PedContext))
@@ -185,7 +185,7 @@ Namespace App
             Next
 
             If Not ObjectChecks.Test(MenuHandle2, ObjectChecks.IsHidden) Then
-                MessageSender.Send(HandleResolver.Resolve(CType(ActiveEntry, PedContext).BlipEntity, HandleResolver.ResolveBlip), MessageSender.Show)
+                MessageSender.Send(HandleResolver.Resolve(CType(ActiveEntry, PedContext).Handle, HandleResolver.ResolveBlip), MessageSender.Show)
             End If
         End Sub
 #End Region

@@ -8,9 +8,9 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
-            Private Sub ApplyPedComponents()
+            Friend Sub ApplyPedComponents()
 
                 ' Each outfit swap runs once per switch: this sets IsApplied and ApplyPedProps
                 ' clears it, so repeated calls in a row do nothing. A value of -1 disables the
@@ -24,7 +24,7 @@ Namespace App
 
             End Sub
 
-            Private Sub ApplyPedProps()
+            Friend Sub ApplyPedProps()
 
                 If CType(Config, PedSettings).HeadTexture <> -1 AndAlso IsApplied Then
                     IsApplied = False
@@ -33,7 +33,7 @@ Namespace App
 
             End Sub
 
-            Private Sub UpdateHandles()
+            Friend Sub UpdateHandles()
 
                 If IsActive3 Then
                     Dim currentTime As DateTime = ClockHelper.iat(ClockHelper.ias)
@@ -57,7 +57,7 @@ Namespace App
 
             End Sub
 
-            Private Sub SpawnEffects2()
+            Friend Sub SpawnEffects2()
 
                 ' Fix truncates toward zero before CInt. A result below 1 spawns nothing.
                 Dim effectCount As Integer = CInt(Fix(MathUtil2.igt(MathUtil.igm(1.0, 5.0 * RangeApi.iiz(RangeApi.iiy), MathUtil.igi), MathUtil2.ign)))
@@ -86,7 +86,7 @@ Namespace App
 
             End Sub
 
-            Private Sub UpdateState()
+            Friend Sub UpdateState()
 
                 ' This runs only on the switch from inactive to active, so the outfit and timer
                 ' are not reapplied every tick.
@@ -101,7 +101,7 @@ Namespace App
 
             End Sub
 
-            Private Sub ApplyPedVariation()
+            Friend Sub ApplyPedVariation()
 
                 If IsActive3 Then
                     IsActive3 = False

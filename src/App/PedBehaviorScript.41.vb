@@ -6,13 +6,13 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             ''' <summary>
             ''' Keeps the JIT from inlining this method into its callers.
             ''' </summary>
             <MethodImpl(MethodImplOptions.NoInlining)>
-            Private Sub RunStateMachine2()
+            Friend Sub RunStateMachine2()
                 Dim forwardHit As RaycastResult
                 Dim isMovingVertically, isFalling As Boolean
                 Dim probeDistance As Integer
@@ -306,7 +306,7 @@ L0:
                             Case 92
                                 ' Also 0.25 above impactPoint, but at 1 × impactStrength, half the
                                 ' size of the effect at state 43.
-                                ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectHost, Entity), HashLookup.GetText(51906, HashLookup.Lookup), HashLookup.GetText(50148, HashLookup.Lookup), VectorMath.Transform(VectorOps.Apply(impactPoint, FloatMath.Multiply(VectorFactory.Create(VectorFactory.UpVector), 0.25F, FloatMath.Multiplication), VectorOps.Addition), VectorMath.EffectTransform), New Vector3(0.0F, 0.0F, 0.0F), 1.0 * impactStrength, 1.0, ExplosionSpawner.Spawning)
+                                ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectAnchor, Entity), HashLookup.GetText(51906, HashLookup.LookupSlot), HashLookup.GetText(50148, HashLookup.LookupSlot), VectorMath.Transform(VectorOps.Apply(impactPoint, FloatMath.Multiply(VectorFactory.Create(VectorFactory.UpVector), 0.25F, FloatMath.Multiplication), VectorOps.Addition), VectorMath.EffectTransform), New Vector3(0.0F, 0.0F, 0.0F), 1.0 * impactStrength, 1.0, ExplosionSpawner.Spawning)
                                 state = 97
                                 Continue Do
                             Case 213
@@ -908,7 +908,7 @@ L0:
                             Case 43
                                 ' Raised 0.25 above impactPoint and sized 2 × impactStrength, so
                                 ' from 0.2 to 2.0.
-                                ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectHost, Entity), HashLookup.GetText(51876, HashLookup.Lookup), HashLookup.GetText(20754, HashLookup.Lookup), VectorMath.Transform(VectorOps.Apply(impactPoint, FloatMath.Multiply(VectorFactory.Create(VectorFactory.UpVector), 0.25F, FloatMath.Multiplication), VectorOps.Addition), VectorMath.EffectTransform), New Vector3(0.0F, 0.0F, 0.0F), 2.0 * impactStrength, 1.0, ExplosionSpawner.Spawning)
+                                ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectAnchor, Entity), HashLookup.GetText(51876, HashLookup.LookupSlot), HashLookup.GetText(20754, HashLookup.LookupSlot), VectorMath.Transform(VectorOps.Apply(impactPoint, FloatMath.Multiply(VectorFactory.Create(VectorFactory.UpVector), 0.25F, FloatMath.Multiplication), VectorOps.Addition), VectorMath.EffectTransform), New Vector3(0.0F, 0.0F, 0.0F), 2.0 * impactStrength, 1.0, ExplosionSpawner.Spawning)
                                 state = 92
                                 If HasNoCurrent() Then
                                     Continue Do
@@ -1096,7 +1096,7 @@ L0:
                                 ' by angle, at size 2 × impactStrength, so from 0.2 to 2.0. Angle
                                 ' starts at 0 and steps by 45 until it exceeds 360, which gives
                                 ' nine spawns at 0, 45, …, 360.
-                                ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectHost, Entity), HashLookup.GetText(20726, HashLookup.Lookup), HashLookup.GetText(20754, HashLookup.Lookup), VectorMath.Transform(DistanceHelper.GetPoint(nearHit, DistanceHelper.HitPoint), VectorMath.EffectTransform), New Vector3(90.0F, CSng(angle), 0.0F), 2.0 * impactStrength, 1.0, ExplosionSpawner.Spawning)
+                                ExplosionSpawner.Spawn(DirectCast(Global.Game.Animation.EffectAnchor, Entity), HashLookup.GetText(20726, HashLookup.LookupSlot), HashLookup.GetText(20754, HashLookup.LookupSlot), VectorMath.Transform(DistanceHelper.GetPoint(nearHit, DistanceHelper.HitPoint), VectorMath.EffectTransform), New Vector3(90.0F, CSng(angle), 0.0F), 2.0 * impactStrength, 1.0, ExplosionSpawner.Spawning)
                                 state = 57
                                 Continue Do
                             Case 95
@@ -1117,11 +1117,11 @@ L0:
                                 End If
                                 GoTo L0
                             Case 61
-                                ' Handle2 must hold a PedTracking.PedSystem.LimbState here.
+                                ' Handle2 must hold a Menu.ScriptHost.Incidents here.
                                 ' DirectCast throws InvalidCastException for any other type, and
                                 ' the member set throws NullReferenceException if Handle2 is
                                 ' Nothing.
-                                DirectCast(Handle2, PedTracking.PedSystem.LimbState).HasWound = True
+                                DirectCast(Handle2, Menu.ScriptHost.Incidents).IsVisibleBody = True
                                 state = 105
                                 If GetCurrent() Is Nothing Then
                                     Continue Do

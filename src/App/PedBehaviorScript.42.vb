@@ -5,9 +5,9 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
-            Private Sub UpdateAnimation()
+            Friend Sub UpdateAnimation()
                 If Engaged Then
                     ' Cleared before anything else so a single engagement arms the sequence at
                     ' most once.
@@ -33,7 +33,7 @@ Namespace App
                 End If
             End Sub
 
-            Private Sub ApplyDecalEffects()
+            Friend Sub ApplyDecalEffects()
                 ' State 0 means idle. A run moves through 1, 2 and 3 in order.
                 If State > 0 Then
                     If ActionRunner.IsBusy(Me, ActionRunner.IsBusyHandle) Then
@@ -120,7 +120,7 @@ Namespace App
                             ExplosionSpawner.StartEffect(CType(Target, Entity), "", "", BoneOps.GetOffset(Target, VectorOps.Add(VectorMath.Adjust(BoneReader.GetBonePosition(Target, Bone.IK_L_Foot, BoneReader.GetBonePositionHandle), VectorMath.AdjustHandle), FloatMath.Multiply(VectorFactory.GetVector(VectorFactory.LiftDirection), 0.2F, FloatMath.MultiplyHandle), VectorOps.AddHandle), BoneOps.GetOffsetHandle), VectorFactory.GetVector(VectorFactory.NoRotation), effectScale, 1.0, ExplosionSpawner.StartEffectHandle)
                             ExplosionSpawner.StartEffect(CType(Target, Entity), "", "", BoneOps.GetOffset(Target, VectorOps.Add(VectorMath.Adjust(BoneReader.GetBonePosition(Target, Bone.IK_R_Foot, BoneReader.GetBonePositionHandle), VectorMath.AdjustHandle), FloatMath.Multiply(VectorFactory.GetVector(VectorFactory.LiftDirection), 0.2F, FloatMath.MultiplyHandle), VectorOps.AddHandle), BoneOps.GetOffsetHandle), VectorFactory.GetVector(VectorFactory.NoRotation), effectScale, 1.0, ExplosionSpawner.StartEffectHandle)
                             If IsActive Then
-                                CameraShaker.Shake(CameraShake.MediumExplosion, 0.05F, CameraShaker.ShakeHandle)
+                                CameraShaker.Shake(GTA.CameraShake.MediumExplosion, 0.05F, CameraShaker.ShakeHandle)
                             End If
                             ' Only heavier falls get a blip. Its scale is 0.4 × intensity, for
                             ' example 0.6 at an intensity of 1.5.
@@ -147,7 +147,7 @@ Namespace App
                 End If
             End Sub
 
-            Private Sub ResetAnimation()
+            Friend Sub ResetAnimation()
                 If State > 0 Then
                     State = 0
                     ' A reset also clears IsDisabled, so the next run needs IsActive or a fresh

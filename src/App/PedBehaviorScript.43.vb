@@ -8,11 +8,11 @@ Namespace App
 
 #Region "Private Methods"
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
-            Private Sub UpdateSteering()
+            Friend Sub UpdateSteering()
                 If IsActive Then
-                    NativeInvoker.Invoke(CType(7856627101237848957L, Hash), New InputArgument() {NativeArgs2.Invoke(0.0, NativeArgs2.Convert)}, NativeInvoker.Native)
+                    NativeInvoker.Invoke(CType(7856627101237848957L, Hash), New InputArgument() {NativeArgs2.Invoke(0.0, NativeArgs2.ConvertSlot)}, NativeInvoker.Native)
                 End If
 
                 ' Each factor drops to 0 when neither of its flags is set, then ramps back up per
@@ -147,9 +147,9 @@ Namespace App
                 ' 200 ms have passed since NextCheck.
                 If VectorCompare.Invoke(Push, VectorFactory.Invoke(VectorFactory.Zero), VectorCompare.NotEqual) Then
                     desired = VectorOps.Invoke(desired, Push, VectorOps.Add)
-                    Dim stamp As DateTime = Clock.Invoke(Clock.Now)
-                    Dim elapsed As TimeSpan = TimeMath.Invoke(stamp, NextCheck, TimeMath.Subtract)
-                    If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 200 Then
+                    Dim stamp As DateTime = Clock.Invoke(Clock.NowTarget)
+                    Dim elapsed As TimeSpan = TimeMath.Invoke(stamp, NextCheck, TimeMath.SubtractCall)
+                    If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 200 Then
                         Push = FloatMath.Invoke(Push, 0.75F, FloatMath.Scale)
                         If VectorDistance2.Invoke(Push, VectorDistance2.Length) < 0.01 Then
                             Push = VectorFactory.Invoke(VectorFactory.Zero)
@@ -158,7 +158,7 @@ Namespace App
                 End If
 
                 If Not SkipVelocity Then
-                    ForceApplier2.Invoke(Me, VectorDistance2.Invoke(desired, VectorDistance2.Length), False, ForceApplier2.Apply)
+                    ForceApplier2.Invoke(Me, VectorDistance2.Invoke(desired, VectorDistance2.Length), False, ForceApplier2.ApplyVelocity)
                     ' Velocity moves halfway toward desired. The next line then overrides Z so
                     ' vertical speed matches desired exactly.
                     EntityActions.Invoke(Target, VectorOps.Invoke(EntityPosition.Invoke(CType(Target, Ped), EntityPosition.Velocity), FloatMath.Invoke(VectorOps.Invoke(desired, EntityPosition.Invoke(Target, EntityPosition.Velocity), VectorOps.Subtract), 0.5F, FloatMath.Scale), VectorOps.Add), EntityActions.SetVelocity)
@@ -172,9 +172,9 @@ Namespace App
                 ' QueuedTime.
                 If VectorCompare.Invoke(QueuedDirection, VectorFactory.Invoke(VectorFactory.Zero), VectorCompare.NotEqual) Then
                     Velocity = VectorMath.Invoke(QueuedDirection, VectorMath.Normalize)
-                    Dim stamp As DateTime = Clock.Invoke(Clock.Now)
-                    Dim elapsed As TimeSpan = TimeMath.Invoke(stamp, QueuedTime, TimeMath.Subtract)
-                    If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 100 Then
+                    Dim stamp As DateTime = Clock.Invoke(Clock.NowTarget)
+                    Dim elapsed As TimeSpan = TimeMath.Invoke(stamp, QueuedTime, TimeMath.SubtractCall)
+                    If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 100 Then
                         QueuedDirection = VectorFactory.Invoke(VectorFactory.Zero)
                     End If
                 End If
@@ -222,9 +222,9 @@ Namespace App
                 ' LevelingSpeed grows by 0.01 per tick once more than 500 ms have passed since
                 ' LastLevelTime, capped at 1.
                 If LevelingSpeed < 1 Then
-                    Dim stamp As DateTime = Clock.Invoke(Clock.Now)
-                    Dim elapsed As TimeSpan = TimeMath.Invoke(stamp, LastLevelTime, TimeMath.Subtract)
-                    If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 500 Then
+                    Dim stamp As DateTime = Clock.Invoke(Clock.NowTarget)
+                    Dim elapsed As TimeSpan = TimeMath.Invoke(stamp, LastLevelTime, TimeMath.SubtractCall)
+                    If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 500 Then
                         LevelingSpeed += 0.01
                         If LevelingSpeed > 1 Then LevelingSpeed = 1
                     End If

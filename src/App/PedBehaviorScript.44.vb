@@ -5,14 +5,14 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
-            Private Sub MoveToPosition(destination As Vector3, Optional force As Boolean = False, Optional speed As Double = 1.0)
+            Friend Sub MoveToPosition(destination As Vector3, Optional force As Boolean = False, Optional speed As Double = 1.0)
                 PedEffects.Invoke(Me, VectorMath.Invoke(VectorOps.Invoke(destination, EntityPosition.Invoke(Target, EntityPosition.Position), VectorOps.Subtract), VectorMath.Normalize), force, speed, PedEffects.TurnToward)
                 HasNoCurrent()
             End Sub
 
-            Private Sub SlideToPosition(destination As Vector3, Optional force As Boolean = False, Optional speed As Double = 1.0)
+            Friend Sub SlideToPosition(destination As Vector3, Optional force As Boolean = False, Optional speed As Double = 1.0)
                 Dim position As Vector3
                 Dim active As Boolean
                 Dim idle As Boolean
@@ -48,7 +48,7 @@ Namespace App
                 AttachUtil.Invoke(DirectCast(Target, Entity), NativeLerp.Invoke(position, 0.0, NativeLerp.WithHeight), 0, True, AttachUtil.SetPosition)
             End Sub
 
-            Private Sub DriftToPosition(destination As Vector3, Optional force As Boolean = False)
+            Friend Sub DriftToPosition(destination As Vector3, Optional force As Boolean = False)
                 Dim position As Vector3
                 Dim active As Boolean
                 Dim idle As Boolean
@@ -91,27 +91,27 @@ Namespace App
                 AttachUtil.Invoke(DirectCast(Target, Entity), position, 0, True, AttachUtil.SetPosition)
             End Sub
 
-            Private Sub RefreshPedState()
+            Friend Sub RefreshPedState()
                 Dim ready As Boolean
                 Dim elapsed As TimeSpan
                 Dim velocity As Vector3
                 Dim onFoot As Boolean
                 Dim checkTime As Date
                 While True
-                    If ConditionChecker2.Invoke(Target, ConditionChecker2.Check) Then
+                    If ConditionChecker2.Invoke(Target, ConditionChecker2.CheckTarget) Then
                         If GetCurrent() IsNot Nothing Then Continue While
                         ready = True
                     Else
                         ready = PedQuery.Invoke(Target, PedQuery.IsOnFoot)
                     End If
                     If ready Then
-                        checkTime = Clock.Invoke(Clock.Now)
+                        checkTime = Clock.Invoke(Clock.NowTarget)
                         If GetCurrent() IsNot Nothing Then Continue While
-                        elapsed = TimeMath.Invoke(checkTime, _lastCheckTime2, TimeMath.Subtract)
+                        elapsed = TimeMath.Invoke(checkTime, _lastCheckTime2, TimeMath.SubtractCall)
                         ' The check only proceeds when more than 500 ms have passed; exactly 500
                         ' does not. An unset _lastCheckTime2 is Date.MinValue, so the first check
                         ' always passes.
-                        ready = TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 500.0
+                        ready = TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 500.0
                     End If
                     If GetCurrent() IsNot Nothing Then Continue While
                     If Not ready Then Return
@@ -119,22 +119,22 @@ Namespace App
                     Do
                         ' The timestamp is taken before the velocity read, so the next half-second
                         ' window counts from this check.
-                        _lastCheckTime2 = Clock.Invoke(Clock.Now)
+                        _lastCheckTime2 = Clock.Invoke(Clock.NowTarget)
                     Loop Until HasNoCurrent()
                     velocity = EntityPosition.Invoke(Target, EntityPosition.Velocity)
                     onFoot = PedQuery.Invoke(Target, PedQuery.IsOnFoot)
                     If onFoot Then
                         ' Animation control is switched off and then on again, so it always ends
                         ' enabled for a character on foot.
-                        AnimationControl.Invoke(Target, False, AnimationControl.SetEnabled)
-                        AnimationControl.Invoke(Target, True, AnimationControl.SetEnabled)
+                        AnimationControl.Invoke(Target, False, AnimationControl.SetEnabledSlot)
+                        AnimationControl.Invoke(Target, True, AnimationControl.SetEnabledSlot)
                         If GetCurrent() IsNot Nothing Then Continue While
                     End If
                     ' The vertical component is dropped, so only horizontal velocity is written
                     ' back.
                     velocity.Z = 0.0F
                     Do While GetCurrent() IsNot Nothing
-                        AnimationControl.Invoke(Target, True, AnimationControl.SetEnabled)
+                        AnimationControl.Invoke(Target, True, AnimationControl.SetEnabledSlot)
                         If GetCurrent() IsNot Nothing Then Continue While
                         velocity.Z = 0.0F
                     Loop
@@ -146,7 +146,7 @@ Namespace App
                 End While
             End Sub
 
-            Private Sub ResetPedTask()
+            Friend Sub ResetPedTask()
                 Dim isPlaying As Boolean
                 Do
                     ' This returns as soon as nothing is reported playing, so a character that is
@@ -154,7 +154,7 @@ Namespace App
                     isPlaying = ActionCheck.Invoke(Target, ActionCheck.IsPlaying)
                     If Not isPlaying Then Return
                     If GetCurrent() Is Nothing Then
-                        AnimationPlayer2.Invoke(BoneLookup.Invoke(Target, BoneLookup.Resolve), AnimationPlayer2.Stop)
+                        AnimationPlayer2.Invoke(BoneLookup.Invoke(Target, BoneLookup.Resolve), AnimationPlayer2.StopSlot)
                         If HasNoCurrent() Then Return
                     End If
                 Loop

@@ -3,13 +3,13 @@ Imports GTA
 Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
         ''' <summary>
         ''' This runs each tick. It picks the slow or idle pose set, then starts or drives the
         ''' looping upper-body pose and the base clip under it.
         ''' </summary>
-        Private Sub UpdateFlightPose2()
+        Friend Sub UpdateFlightPose2()
             If PedQuery.jpn(Target, PedQuery.jou) Then
                 Return
             End If
@@ -199,14 +199,14 @@ Partial Public Class PedBehaviorScript
                 End If
             End If
         End Sub
-        Private Sub Detach()
+        Friend Sub Detach()
             _isDetached = True
             ScriptBinder.kpv(Me, ScriptBinder.kpt)
         End Sub
         ''' <summary>
         ''' This consumes the flag set by Detach, so the delay runs once per detach.
         ''' </summary>
-        Private Sub ApplyDetachment()
+        Friend Sub ApplyDetachment()
             If _isDetached Then
                 _isDetached = False
                 FrameDelay.jkl(Me, 1.0, FrameDelay.jkd)
@@ -216,7 +216,7 @@ Partial Public Class PedBehaviorScript
         ''' _startDict and _startClip here are whatever UpdateFlightPose2 chose last. The sequence
         ''' ends with the same 2.0 delay used for a skipped tick.
         ''' </summary>
-        Private Sub PlayFlightAnims()
+        Friend Sub PlayFlightAnims()
             Cooldown = 1.0
             SpeechHelper.izt(DirectCast(Target, Ped), TextTable.iaj(53682, TextTable.iag), TextTable.iaj(53568, TextTable.iag), 10.0, SpeechHelper.izs)
             SpeechHelper.izt(DirectCast(Target, Ped), TextTable.iaj(14284, TextTable.iag), TextTable.iaj(53536, TextTable.iag), 10.0, SpeechHelper.izs)

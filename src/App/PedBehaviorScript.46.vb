@@ -4,7 +4,7 @@ Imports GTA.Math
 Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 #Region "Functions"
         Function CheckApproach() As Boolean
             ' OrElse stops at the first True, so the later ActionRunner.Run calls run only when
@@ -44,7 +44,7 @@ Partial Public Class PedBehaviorScript
             ' For example, 2500 ms becomes 2.5.
             Return MathUtil.Combine(DeltaTime, TimeSpanMath.GetTotalMilliseconds(elapsed, TimeSpanMath.TotalMillisecondsOp) / 1000, MathUtil.CombineOp)
         End Function
-        Private Sub MoveTowardTarget(maxSpeed As Double)
+        Friend Sub MoveTowardTarget(maxSpeed As Double)
             If PedQuery.Query(Target, PedQuery.QueryOp) Then Return
             Dim otherVehicleVelocity As Vector3 = EntityPosition.GetVector(Target, EntityPosition.VelocityOp)
             ' Only horizontal speed is capped. When the cap applies, the new velocity has Z = 0.
@@ -54,7 +54,7 @@ Partial Public Class PedBehaviorScript
                 EntityActions.SetVector(Target, FloatMath.Multiply(VectorMath.Normalize(otherVehicleVelocity, VectorMath.NormalizeOp), CSng(maxSpeed), FloatMath.MultiplyOp), EntityActions.VelocityOp)
             End If
         End Sub
-        Private Function PlayAnimation(ByVal clip As Boolean, Optional ByVal ratio As Double = 1) As Boolean
+        Friend Function PlayAnimation(ByVal clip As Boolean, Optional ByVal ratio As Double = 1) As Boolean
             ' When clip is True, this branch never runs and the fixed pair of clips below is
             ' always used. A False return means a clip was just started on this call. True means
             ' it was already playing.
@@ -85,7 +85,7 @@ Partial Public Class PedBehaviorScript
             EntityAnimator.Apply(DirectCast(Target, Entity), HashLookup.GetString(13334, HashLookup.StringTable), HashLookup.GetString(53866, HashLookup.StringTable), 0.14, EntityAnimator.TimeOp)
             Return True
         End Function
-        Private Sub StopAnimation()
+        Friend Sub StopAnimation()
             ' Repeated calls do nothing until IsAnimating is set again by PlayAnimation.
             If Not IsAnimating Then Return
             ' reset
@@ -102,10 +102,10 @@ Partial Public Class PedBehaviorScript
             IsDone = True
             FrameDelay.Wait(Me, 8, FrameDelay.WaitOp)
         End Sub
-        Private Function CanAct() As Boolean
+        Friend Function CanAct() As Boolean
             Return IsGrounded3 And IsPaused
         End Function
-        Private Function TryGoToPosition(ByVal Location As Vector3, ByVal KeepEnt As Entity, Optional ByVal ClipRadius As Int16 = 80, Optional UseClip As Double = 1, Optional ToKeep As Boolean = True) As Boolean
+        Friend Function TryGoToPosition(ByVal Location As Vector3, ByVal KeepEnt As Entity, Optional ByVal ClipRadius As Int16 = 80, Optional UseClip As Double = 1, Optional ToKeep As Boolean = True) As Boolean
             ' While KeepEnt exists, Location is ignored and the entity's live position is used
             ' instead.
             If EntityChecks.Check(KeepEnt, EntityChecks.ExistsOp) Then

@@ -6,10 +6,10 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             <MethodImpl(MethodImplOptions.NoInlining)>
-            Private Function ApplySteering(targetPoint As Vector3, Optional topSpeed As Short = 80, Optional acceleration As Double = 1, Optional updateStance As Boolean = True) As Boolean
+            Friend Function ApplySteering(targetPoint As Vector3, Optional topSpeed As Short = 80, Optional acceleration As Double = 1, Optional updateStance As Boolean = True) As Boolean
                 Dim climbing As Boolean
                 Dim movedDistance As Double
                 Dim direction As Vector3
@@ -30,7 +30,7 @@ Namespace App
                 Dim hit As RaycastResult
                 Dim stalled As Boolean
 
-                If ActionCheck.Invoke(Target, ActionCheck.Check) Then
+                If ActionCheck.Invoke(Target, ActionCheck.CheckTarget) Then
                     ControlUtil.Invoke(Me, ControlUtil.Release)
                 End If
 
@@ -39,9 +39,9 @@ Namespace App
                 If IsDone Then
                     timerExpired = True
                 Else
-                    stamp = Clock.Invoke(Clock.Now)
-                    elapsed = TimeMath.Invoke(stamp, LastCheckTime, TimeMath.Subtract)
-                    timerExpired = TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 500
+                    stamp = Clock.Invoke(Clock.NowTarget)
+                    elapsed = TimeMath.Invoke(stamp, LastCheckTime, TimeMath.SubtractCall)
+                    timerExpired = TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 500
                 End If
 
                 If timerExpired Then
@@ -51,10 +51,10 @@ Namespace App
                     LastPosition = New Vector3()
                     If VectorDistance.Invoke(targetPoint, EntityPosition.Invoke(Target, EntityPosition.Position), VectorDistance.DistanceTo) > 1 Then
                         ' The sound plays only when the ped is more than 1 unit from the target.
-                        AudioUtil.Invoke(Me, Nothing, 20, True, 0.45, AudioUtil.Play)
+                        AudioUtil.Invoke(Me, Nothing, 20, True, 0.45, AudioUtil.PlaySound)
                     End If
-                    LastResetTime = Clock.Invoke(Clock.Now)
-                    LastStrideTime = Clock.Invoke(Clock.Now)
+                    LastResetTime = Clock.Invoke(Clock.NowTarget)
+                    LastStrideTime = Clock.Invoke(Clock.NowTarget)
                 End If
 
                 If IsPaused AndAlso Not IsActive2 AndAlso RayCaster.Invoke(Target, 2, IntersectOptions.Map, 0.5, False, RayCaster.Probe) AndAlso Not ConditionChecker2.Invoke(Me, ConditionChecker2.ContextCheck) Then
@@ -74,17 +74,17 @@ Namespace App
                 ' When unarmed, the ped turns toward the target at most every 500 ms and gives up
                 ' 3 s after the last reset.
                 If Not IsArmed Then
-                    AnimationControl.Invoke(Target, True, AnimationControl.Toggle)
-                    stamp = Clock.Invoke(Clock.Now)
-                    elapsed = TimeMath.Invoke(stamp, LastTurnTime, TimeMath.Subtract)
-                    If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 500 Then
-                        LastTurnTime = Clock.Invoke(Clock.Now)
+                    AnimationControl.Invoke(Target, True, AnimationControl.ToggleTarget)
+                    stamp = Clock.Invoke(Clock.NowTarget)
+                    elapsed = TimeMath.Invoke(stamp, LastTurnTime, TimeMath.SubtractCall)
+                    If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 500 Then
+                        LastTurnTime = Clock.Invoke(Clock.NowTarget)
                         EntityActions.Invoke(BoneLookup.Invoke(Target, BoneLookup.Resolve), targetPoint, EntityActions.FaceTowards)
                     End If
-                    stamp = Clock.Invoke(Clock.Now)
-                    elapsed = TimeMath.Invoke(stamp, LastResetTime, TimeMath.Subtract)
-                    If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 3000 Then
-                        EntityCleanup.Invoke(BoneLookup.Invoke(Target, BoneLookup.Resolve), EntityCleanup.Clear)
+                    stamp = Clock.Invoke(Clock.NowTarget)
+                    elapsed = TimeMath.Invoke(stamp, LastResetTime, TimeMath.SubtractCall)
+                    If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 3000 Then
+                        EntityCleanup.Invoke(BoneLookup.Invoke(Target, BoneLookup.Resolve), EntityCleanup.ClearSlot)
                         CameraUtil.Invoke(Me, CameraUtil.Reset)
                         ClearEntities(Entities)
                         Return False
@@ -94,49 +94,49 @@ Namespace App
 
                 ' Refreshing this on every call that gets this far stops the 500 ms reset at the
                 ' top from firing between consecutive calls.
-                LastCheckTime = Clock.Invoke(Clock.Now)
+                LastCheckTime = Clock.Invoke(Clock.NowTarget)
                 ' The default of 2 is above the 1-unit thresholds checked later, so a call that
                 ' takes no position sample can never count as stuck.
                 movedDistance = 2
-                stamp = Clock.Invoke(Clock.Now)
-                elapsed = TimeMath.Invoke(stamp, LastResetTime, TimeMath.Subtract)
-                If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 500 Then
-                    If VectorCompare.Invoke(LastPosition, New Vector3(), VectorCompare.AreEqual) Then
+                stamp = Clock.Invoke(Clock.NowTarget)
+                elapsed = TimeMath.Invoke(stamp, LastResetTime, TimeMath.SubtractCall)
+                If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 500 Then
+                    If VectorCompare.Invoke(LastPosition, New Vector3(), VectorCompare.VectorEquals) Then
                         LastPosition = EntityPosition.Invoke(Target, EntityPosition.Position)
                     End If
                     If IsPaused Then
-                        stamp = Clock.Invoke(Clock.Now)
-                        elapsed = TimeMath.Invoke(stamp, LastMoveCheckTime, TimeMath.Subtract)
-                        If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 500 Then
-                            LastMoveCheckTime = Clock.Invoke(Clock.Now)
+                        stamp = Clock.Invoke(Clock.NowTarget)
+                        elapsed = TimeMath.Invoke(stamp, LastMoveCheckTime, TimeMath.SubtractCall)
+                        If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 500 Then
+                            LastMoveCheckTime = Clock.Invoke(Clock.NowTarget)
                             sample = EntityPosition.Invoke(Target, EntityPosition.Position)
                             movedDistance = VectorDistance.Invoke(sample, LastPosition, VectorDistance.DistanceTo)
                             ' A Speed of -1 turns on the stuck teleport. After 1500 ms with under
                             ' 1 unit moved per 500 ms sample, the ped is moved by Destination and
                             ' steering ends.
                             If Speed = -1 AndAlso movedDistance < 1 Then
-                                stamp = Clock.Invoke(Clock.Now)
-                                elapsed = TimeMath.Invoke(stamp, LastStrideTime, TimeMath.Subtract)
-                                If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 1500 Then
+                                stamp = Clock.Invoke(Clock.NowTarget)
+                                elapsed = TimeMath.Invoke(stamp, LastStrideTime, TimeMath.SubtractCall)
+                                If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 1500 Then
                                     ControlUtil.Invoke(Me, ControlUtil.Reset)
-                                    EntityForceUtil.Invoke(Target, VectorOps.Invoke(EntityPosition.Invoke(Target, EntityPosition.Position), Destination, VectorOps.Add), False, EntityForceUtil.SetPosition)
+                                    EntityForceUtil.Invoke(Target, VectorOps.Invoke(EntityPosition.Invoke(Target, EntityPosition.Position), Destination, VectorOps.Add), False, EntityForceUtil.PlaceEntity)
                                     ClearEntities(Entities)
                                     LastPosition = EntityPosition.Invoke(Target, EntityPosition.Position)
                                     Return False
                                 End If
                             Else
-                                LastStrideTime = Clock.Invoke(Clock.Now)
+                                LastStrideTime = Clock.Invoke(Clock.NowTarget)
                             End If
                             LastPosition = EntityPosition.Invoke(Target, EntityPosition.Position)
                         End If
                     End If
                 End If
 
-                stamp = Clock.Invoke(Clock.Now)
-                elapsed = TimeMath.Invoke(stamp, LastResetTime, TimeMath.Subtract)
+                stamp = Clock.Invoke(Clock.NowTarget)
+                elapsed = TimeMath.Invoke(stamp, LastResetTime, TimeMath.SubtractCall)
                 ' LastResetTime only changes when the top timer expires. While calls keep
                 ' arriving, steering therefore ends about 3 s after each reset.
-                If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 3000 Then
+                If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 3000 Then
                     CameraUtil.Invoke(Me, CameraUtil.Reset)
                     ClearEntities(Entities)
                     Return False
@@ -178,13 +178,13 @@ Namespace App
                                 If Not IsHeld Then
                                     IsHeld = True
                                     If IsInvincible Then
-                                        stamp = Clock.Invoke(Clock.Now)
-                                        elapsed = TimeMath.Invoke(stamp, StartTime4, TimeMath.Subtract)
-                                        If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 1000 Then
+                                        stamp = Clock.Invoke(Clock.NowTarget)
+                                        elapsed = TimeMath.Invoke(stamp, StartTime4, TimeMath.SubtractCall)
+                                        If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 1000 Then
                                             ' The sound plays only when the climb first starts,
                                             ' and only if at least 1 s has passed since
                                             ' StartTime4.
-                                            AudioUtil.Invoke(Me, Nothing, 20, True, 0.65, AudioUtil.Play)
+                                            AudioUtil.Invoke(Me, Nothing, 20, True, 0.65, AudioUtil.PlaySound)
                                         End If
                                     End If
                                 End If
@@ -203,7 +203,7 @@ Namespace App
 
                 direction = VectorMath.Invoke(VectorOps.Invoke(targetPoint, EntityPosition.Invoke(Target, EntityPosition.Position), VectorOps.Subtract), VectorMath.Normalized)
                 If Not ConditionChecker2.Invoke(Me, ConditionChecker2.ContextCheck) Then
-                    PedEffects.Invoke(Me, direction, False, 3.5, PedEffects.Apply)
+                    PedEffects.Invoke(Me, direction, False, 3.5, PedEffects.ApplySlot)
                 Else
                     offset = VectorOps.Invoke(NativeLerp.Invoke(direction, 0, NativeLerp.Transform), New Vector3(-30.0F, -5.0F, -20.0F), VectorOps.Add)
                     AttachUtil.Invoke(Target, offset, 2, True, AttachUtil.Attach)
@@ -220,7 +220,7 @@ Namespace App
 
                 groundOffset = direction
                 If Not ConditionChecker2.Invoke(Me, ConditionChecker2.ContextCheck) Then
-                    hit = GroundRaycaster.Invoke(EntityPosition.Invoke(Target, EntityPosition.Position), VectorOps.Invoke(BoneOps.Invoke(Target, FloatMath.Invoke(VectorFactory.Invoke(VectorFactory.Forward), 2.0F, FloatMath.Multiply), BoneOps.OffsetPosition), FloatMath.Invoke(VectorFactory.Invoke(VectorFactory.Down), 3.0F, FloatMath.Multiply), VectorOps.Add), IntersectOptions.Map, GroundRaycaster.Raycast)
+                    hit = GroundRaycaster.Invoke(EntityPosition.Invoke(Target, EntityPosition.Position), VectorOps.Invoke(BoneOps.Invoke(Target, FloatMath.Invoke(VectorFactory.Invoke(VectorFactory.Primary), 2.0F, FloatMath.Multiply), BoneOps.OffsetPosition), FloatMath.Invoke(VectorFactory.Invoke(VectorFactory.Down), 3.0F, FloatMath.Multiply), VectorOps.Add), IntersectOptions.Map, GroundRaycaster.Raycast)
                     If HitUtil.Invoke(hit, HitUtil.DidHit) AndAlso Not PedQuery.Invoke(Target, PedQuery.PrimaryCheck) Then
                         ' This is the hit height plus 0.9 minus the ped's height. With the ped at
                         ' Z 10 and a hit at 9.5, the result is 0.4 up.
@@ -257,13 +257,13 @@ Namespace App
                 ' With a top speed of 80, a ramp of 50 and TimeScale 1, the ramp becomes 61.
                 If VectorDistance.Invoke(sample, targetPoint, VectorDistance.DistanceTo) < 10.0F Then
                     targetSpeed *= 2
-                    ElapsedTime += (targetSpeed - ElapsedTime) * 0.1 * TimeScale
+                    ElapsedTime += (targetSpeed - ElapsedTime) * 0.1 * GlobalTimeScale
                 End If
 
                 heightFactor = 1
                 If ConditionChecker2.Invoke(Me, ConditionChecker2.ContextCheck) Then
                     heightFactor = 5
-                    StartTime2 = Clock.Invoke(Clock.Now)
+                    StartTime2 = Clock.Invoke(Clock.NowTarget)
                 End If
 
                 ' The lift length caps the velocity below. It is the ground offset times the
@@ -282,23 +282,23 @@ Namespace App
                     velocity = FloatMath.Invoke(VectorMath.Invoke(velocity, VectorMath.Normalized), VectorDistance2.Invoke(lift, VectorDistance2.Length), FloatMath.Multiply)
                 End If
 
-                stamp = Clock.Invoke(Clock.Now)
-                elapsed = TimeMath.Invoke(stamp, LastStrideTime, TimeMath.Subtract)
+                stamp = Clock.Invoke(Clock.NowTarget)
+                elapsed = TimeMath.Invoke(stamp, LastStrideTime, TimeMath.SubtractCall)
                 stalled = False
                 ' Stalled needs three things: more than 300 ms since the last stride, a fresh
                 ' sample this call that moved under 1 unit, and a current speed under 30. Each
                 ' stalled call pushes the jump window forward.
-                If Not (TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) <= 300) AndAlso Not (movedDistance >= 1) Then
+                If Not (TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) <= 300) AndAlso Not (movedDistance >= 1) Then
                     sample = EntityPosition.Invoke(Target, EntityPosition.Velocity)
                     stalled = VectorDistance2.Invoke(sample, VectorDistance2.Length) < 30.0F
                 End If
                 If stalled Then
-                    LastJumpTime = Clock.Invoke(Clock.Now)
+                    LastJumpTime = Clock.Invoke(Clock.NowTarget)
                 End If
 
-                stamp = Clock.Invoke(Clock.Now)
-                elapsed = TimeMath.Invoke(stamp, LastJumpTime, TimeMath.Subtract)
-                If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) < 700 Then
+                stamp = Clock.Invoke(Clock.NowTarget)
+                elapsed = TimeMath.Invoke(stamp, LastJumpTime, TimeMath.SubtractCall)
+                If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) < 700 Then
                     ' For 700 ms after a stall, the steering velocity is replaced by 3 units up
                     ' minus one unit along the old heading. This backs the ped off and lifts it,
                     ' with a length of about 3.16.
@@ -312,11 +312,11 @@ Namespace App
                     velocity = FloatMath.Invoke(VectorMath.Invoke(velocity, VectorMath.Normalized), CSng(MathUtil.Invoke(Speed, VectorDistance2.Invoke(velocity, VectorDistance2.Length), MathUtil.Max)), FloatMath.Multiply)
                 End If
 
-                EntityActions.Invoke(Target, velocity, EntityActions.ApplyVelocity)
+                EntityActions.Invoke(Target, velocity, EntityActions.VelocityApply)
                 ' The ramp adds 0.4 × acceleration × TimeScale per call and can overshoot by one
                 ' step. Going from 50 to 80 at 1 × 1 takes 75 calls.
                 If ElapsedTime < targetSpeed Then
-                    ElapsedTime += 0.4 * acceleration * TimeScale
+                    ElapsedTime += 0.4 * acceleration * GlobalTimeScale
                 End If
                 Return True
             End Function

@@ -6,13 +6,13 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             ''' <summary>
             ''' A missing entity is never near. Touching counts regardless of distance; otherwise
             ''' the test is strict, so with the default 2.0 an entity exactly 2.0 away is not near.
             ''' </summary>
-            Private Function IsNearTarget(other As Entity, Optional maxDistance As Double = 2.0) As Boolean
+            Friend Function IsNearTarget(other As Entity, Optional maxDistance As Double = 2.0) As Boolean
                 If Not EntityChecks.Exists(other, EntityChecks.ExistsFn) Then
                     Return False
                 End If
@@ -27,7 +27,7 @@ Namespace App
             ''' Valid when the resolved entity exists, or when the action check passes even though
             ''' it does not.
             ''' </summary>
-            Private Function IsTargetValid() As Boolean
+            Friend Function IsTargetValid() As Boolean
                 Return EntityChecks.Exists(EntityLookup.Resolve(Target, EntityLookup.ResolveFn), EntityChecks.ExistsFn) OrElse ActionCheck.Check(Target, ActionCheck.CheckFn)
             End Function
 
@@ -35,7 +35,7 @@ Namespace App
             ''' Returns Nothing while a mission is active and this context is active, so callers
             ''' must handle Nothing.
             ''' </summary>
-            Private Function GetTargetEntity() As Entity
+            Friend Function GetTargetEntity() As Entity
                 Dim hidden As Boolean = PedBehaviorScript.IsMissionActive AndAlso IsActive
                 If hidden Then
                     Return Nothing
@@ -46,7 +46,7 @@ Namespace App
             ''' <summary>
             ''' Modes without a case here, such as normal, show no screen effect.
             ''' </summary>
-            Private Sub ApplyVisionModeEffects()
+            Friend Sub ApplyVisionModeEffects()
                 Select Case CType(Config, PedSettings).VisionMode
                     Case TVisionMode.Vision1
                         ScreenEffects.Show(HashLookup.GetText(53922, HashLookup.GetTextFn), 0.83, ScreenEffects.ShowFn)
@@ -137,7 +137,7 @@ Namespace App
             ''' The list is cleared first, so each scan replaces the previous result instead of
             ''' adding to it.
             ''' </summary>
-            Private Sub ScanNearbyEntities()
+            Friend Sub ScanNearbyEntities()
                 TrackedEntities.Clear()
 
                 ' Radii differ by kind: 150 for peds, 100 for vehicles and 50 for props.

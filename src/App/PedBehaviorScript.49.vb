@@ -6,9 +6,9 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
-            Private Sub ApplyBoneEffects()
+            Friend Sub ApplyBoneEffects()
                 If Not IsActive Then
                     Return
                 End If
@@ -148,7 +148,7 @@ Namespace App
             ''' This is a linear search returning the first member whose Ped compares equal, or
             ''' Nothing when none does.
             ''' </summary>
-            Private Function FindEntry(target As Entity) As ConvoyMember
+            Friend Function FindEntry(target As Entity) As ConvoyMember
                 For Each member As ConvoyMember In ConvoyMembers
                     If EntityComparer.AreEqual(member.Ped, target, EntityComparer.EqualFunc) Then
                         Return member
@@ -157,7 +157,7 @@ Namespace App
                 Return Nothing
             End Function
 
-            Private Function HasEntry(target As Entity) As Boolean
+            Friend Function HasEntry(target As Entity) As Boolean
                 Return FindEntry(target) IsNot Nothing
             End Function
 

@@ -8,7 +8,7 @@ Partial Public Class PedBehaviorScript
     Inherits Script
 
     <MethodImpl(MethodImplOptions.NoInlining)>
-    Private Sub UpdateSpawnLoop()
+    Friend Sub UpdateSpawnLoop()
 
         Dim canRun As Boolean
         Dim excludedHandles As List(Of Integer)
@@ -103,7 +103,7 @@ Partial Public Class PedBehaviorScript
     End Sub
 
     <MethodImpl(MethodImplOptions.NoInlining)>
-    Private Sub InitializeCachedObject()
+    Friend Sub InitializeCachedObject()
 
         Dim canRun As Boolean
 
@@ -121,7 +121,7 @@ Partial Public Class PedBehaviorScript
     End Sub
 
     <MethodImpl(MethodImplOptions.NoInlining)>
-    Private Sub ProcessTransformations()
+    Friend Sub ProcessTransformations()
 
         Dim isRandom As Boolean
         Dim historyEmpty As Boolean

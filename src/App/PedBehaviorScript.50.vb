@@ -6,14 +6,14 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             ''' <summary>
             ''' On the first call this only creates the holder and returns False, so the prop is
             ''' attached on a later call. It returns True once the prop is on the target's hand, or
             ''' after any victim has been handled.
             ''' </summary>
-            Private Function AttachRagdoll(Optional ByVal victim As Entity = Nothing, Optional ByVal boneId As Bone = Bone.SKEL_Head) As Boolean
+            Friend Function AttachRagdoll(Optional ByVal victim As Entity = Nothing, Optional ByVal boneId As Bone = Bone.SKEL_Head) As Boolean
                 If _prop Is Nothing Then
                     ' _prop stays set after this, so later calls skip creation even if its
                     ' instance is gone.
@@ -23,28 +23,28 @@ Namespace App
 
                 Dim holder As Game.Animation.EntityHolder = CType(_prop, Game.Animation.EntityHolder)
 
-                If Not EntityChecks.Check(CType(holder.Instance, Entity), EntityChecks.ExistsOp) Then
+                If Not EntityChecks.Check(CType(holder.HeldEntity, Entity), EntityChecks.ExistsOp) Then
                     Return False
                 End If
 
-                If ObjectChecks.Check(holder.Instance, ObjectChecks.IsAttachedOp) Then
-                    AnimationControl.Apply(holder.Instance, False, AnimationControl.DetachOp)
+                If ObjectChecks.Check(holder.HeldEntity, ObjectChecks.IsAttachedOp) Then
+                    AnimationControl.Apply(holder.HeldEntity, False, AnimationControl.DetachOp)
                 End If
 
-                HotkeyBinder.Apply(holder.Instance, 0, HotkeyBinder.ApplyOp)
+                HotkeyBinder.Apply(holder.HeldEntity, 0, HotkeyBinder.ApplyOp)
 
                 ' If the prop is not on the target, it is attached to the target's right hand at a
                 ' fixed offset and the call ends. The victim branch runs only when this check
                 ' passes.
-                If Not EntityFilter.Check(holder.Instance, CType(Target, Entity), EntityFilter.IsAttachedToOp) Then
-                    EntityLinker.Attach(CType(holder.Instance, Entity), CType(Target, Entity), 0, BoneLookup.GetIndex(Target, Bone.SKEL_R_Hand, BoneLookup.GetIndexOp), New Vector3(0.138F, 0.129F, -0.025F), New Vector3(), False, False, False, True, True, False, EntityLinker.AttachOp)
+                If Not EntityFilter.Check(holder.HeldEntity, CType(Target, Entity), EntityFilter.IsAttachedToOp) Then
+                    EntityLinker.Attach(CType(holder.HeldEntity, Entity), CType(Target, Entity), 0, BoneLookup.GetIndex(Target, Bone.SKEL_R_Hand, BoneLookup.GetIndexOp), New Vector3(0.138F, 0.129F, -0.025F), New Vector3(), False, False, False, True, True, False, EntityLinker.AttachOp)
                     Return True
                 End If
 
                 ' A missing or non-ped victim leaves the prop as it is and still returns True.
                 If EntityChecks.Check(victim, EntityChecks.ExistsOp) AndAlso EntityChecks.Check(victim, EntityChecks.IsPedOp) Then
                     If EntityChecks.Check(victim, EntityChecks.StateOp) Then
-                        PhysicsLinker.Attach(victim, CType(holder.Instance, Entity), BoneLookup.GetIndex(CType(victim, Ped), boneId, BoneLookup.GetIndexOp), 0, New Vector3(), New Vector3(), New Vector3(), False, 0.0, False, False, False, 0, PhysicsLinker.AttachOp)
+                        PhysicsLinker.Attach(victim, CType(holder.HeldEntity, Entity), BoneLookup.GetIndex(CType(victim, Ped), boneId, BoneLookup.GetIndexOp), 0, New Vector3(), New Vector3(), New Vector3(), False, 0.0, False, False, False, 0, PhysicsLinker.AttachOp)
                     Else
                         ' A victim that fails the state check is ragdolled instead of being linked
                         ' to the prop.
@@ -55,7 +55,7 @@ Namespace App
                 Return True
             End Function
 
-            Private Sub ReleaseProp2()
+            Friend Sub ReleaseProp2()
                 If _prop IsNot Nothing Then
                     AlertSystem.Apply(_prop, False, AlertSystem.ApplyOp)
                     ' Cleared so the next AttachRagdoll builds a new holder.
@@ -92,12 +92,12 @@ Namespace App
                             End If
                         End If
                     Catch ex As Exception
-                        Notifications.Show(ArrayJoiner.Join(New String() {HashLookup.Text(54540, HashLookup.TextOp), Converter.Describe(ex, Converter.DescribeOp), HashLookup.Text(19608, HashLookup.TextOp), CStr(state.Payload), HashLookup.Text(20766, HashLookup.TextOp), HashLookup.Text(state.Index, HashLookup.NumberOp)}, ArrayJoiner.JoinOp), True, True, True, "", 0, Notifications.ShowOp)
+                        Notifications.Show(ArrayJoiner.Join(New String() {HashLookup.GetText(54540, HashLookup.TextOp), Converter.Describe(ex, Converter.DescribeOp), HashLookup.GetText(19608, HashLookup.TextOp), CStr(state.Payload), HashLookup.GetText(20766, HashLookup.TextOp), HashLookup.GetText(state.Index, HashLookup.NumberOp)}, ArrayJoiner.JoinOp), True, True, True, "", 0, Notifications.ShowOp)
                     End Try
                 Next
             End Sub
 
-            Private Function HasActiveEntry() As Boolean
+            Friend Function HasActiveEntry() As Boolean
                 For Each entry As StateBase In _activeEntries
                     If ConditionChecker2.Check(entry, ConditionChecker2.ActiveOp) Then
                         Return True
@@ -106,7 +106,7 @@ Namespace App
                 Return False
             End Function
 
-            Private Function HasBlockingFlag() As Boolean
+            Friend Function HasBlockingFlag() As Boolean
                 For Each state As StateBase In AllTargets
                     If ConditionChecker2.Check(state, ConditionChecker2.ActiveOp) Then
                         Return True
@@ -129,11 +129,11 @@ Namespace App
             ''' <summary>
             ''' Config must be a PedSettings, or the cast throws.
             ''' </summary>
-            Private Function GetBagValue(ByVal ent As Entity) As Double
+            Friend Function GetBagValue(ByVal ent As Entity) As Double
                 If EntityChecks.Check(ent, EntityChecks.IsPedOp) Then
                     Return CType(Config, PedSettings).KnockbackForce
                 End If
-                Return CType(Config, PedSettings).ImpactRadius
+                Return CType(Config, PedSettings).PushForce
             End Function
 
         End Class

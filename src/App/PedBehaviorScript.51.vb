@@ -5,9 +5,9 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
-            Private Sub ApplyEffect(source As Entity, direction As Vector3, force As Double, damage As Integer, Optional radius As Double = 2, Optional bonus As Double = 0, Optional scale As Double = 1)
+            Friend Sub ApplyEffect(source As Entity, direction As Vector3, force As Double, damage As Integer, Optional radius As Double = 2, Optional bonus As Double = 0, Optional scale As Double = 1)
                 Dim targets As New List(Of Entity)
                 Dim baseOffset As Vector3 = VectorOps.Add(FloatMath.Scale(VectorFactory.Get(VectorFactory.UpSource), 50.0F, FloatMath.ScaleOp), VectorFactory.Get(VectorFactory.ForwardSource), VectorOps.AddOp)
                 CameraShake.Shake(2, 0.065 * _intensity, CameraShake.ShakeOp)
@@ -25,7 +25,7 @@ Namespace App
                 ' plus 0.5 forward, and force is scaled by LockedMultiplier.
                 If LastAnchor IsNot Nothing AndAlso CType(LastAnchor, StateBase).IsLocked Then
                     FrameDelay.Wait(Me, 0.001, FrameDelay.WaitOp)
-                    force *= MathUtil.Scale(CType(Config, PedSettings).LockedMultiplier, bonus, MathUtil.ScaleOp)
+                    force *= MathUtil.Scale(CType(Config, PedSettings).HoldTime, bonus, MathUtil.ScaleOp)
                     baseOffset = VectorOps.Add(FloatMath.Scale(VectorFactory.Get(VectorFactory.UpSource), 0.5F, FloatMath.ScaleOp), FloatMath.Scale(VectorFactory.Get(VectorFactory.ForwardSource), 0.5F, FloatMath.ScaleOp), VectorOps.AddOp)
                 Else
                     FrameDelay.Wait(Me, 0.002, FrameDelay.WaitOp)
@@ -129,7 +129,7 @@ Namespace App
                 Next
             End Sub
 
-            Private Function GetCachedEntity() As Entity
+            Friend Function GetCachedEntity() As Entity
                 Return CType(CachedEntity, Entity)
             End Function
         End Class

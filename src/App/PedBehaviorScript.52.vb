@@ -4,7 +4,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
         Public Sub RunStateMachine(ByVal isManual As Boolean, ByVal isSilent As Boolean)
             Dim currentTime As DateTime
@@ -184,21 +184,21 @@ Partial Public Class PedBehaviorScript
             Return FindAssignment(target) IsNot Nothing
         End Function
 
-        Private Sub CopyAssignments()
+        Friend Sub CopyAssignments()
             ' Snapshot is filled before Assignments is passed on, so it keeps the entries as they
             ' were.
             Snapshot.AddRange(Assignments)
             ClearWaypoints(Assignments)
         End Sub
 
-        Private Sub SelectFirstVehicle()
+        Friend Sub SelectFirstVehicle()
             PromptApi.Show(Me, PromptApi.SelectPrompt)
             ' ResetActions must not be empty here, or the indexer throws.
             LastAnchor = ResetActions(0)
             RemoveMarkerAt(ResetActions, 0)
         End Sub
 
-        Private Sub RefreshSelection()
+        Friend Sub RefreshSelection()
             ' The pool is only rebuilt once the current queue has been used up.
             If GetMarkerCount(ResetActions) = 0 Then
                 ExitActions.Clear()

@@ -2,7 +2,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             ''' <summary>
             ''' Keeps returning the same anchor while it stays attached. A new one is picked only
@@ -72,7 +72,7 @@ Namespace App
                     If KnockedDown Then Return False
 
                     _damageScale = Chance.Roll(Me, Chance.DamageScaleRoll)
-                    CType(_attackTask, PedTracking.PedSystem.LimbState).HasWound = True
+                    CType(_attackTask, Menu.ScriptHost.Incidents).IsVisibleBody = True
 
                     If ValueComparer.AreEqual(PedPropertyGetter.GetAttack(Me, PedPropertyGetter.GetAttackCall), TSpecialAttack.melee_groundPunch, False, ValueComparer.AreEqualCall) Then
                         EffectPlayer.Play(_groundPunchEffect, CType(CachedEntity, GTA.Entity), BasePosition2, EffectPlayer.PlayGroundPunch)
@@ -153,11 +153,11 @@ Namespace App
             ''' Phase machine: 0 is idle, 1 waits for the first ragdoll to play out, and 2 is the
             ''' short recovery after the second ragdoll.
             ''' </summary>
-            Private Sub ReactToHit(Entity As GTA.Entity, Vector As GTA.Math.Vector3, DisabledControlThisFrame As Boolean)
+            Friend Sub ReactToHit(Entity As GTA.Entity, Vector As GTA.Math.Vector3, DisabledControlThisFrame As Boolean)
 
             End Sub
 
-            Private Sub UpdateState2()
+            Friend Sub UpdateState2()
                 If _phase > 0 Then
                     Dim CurrentTime As Date = Clock.GetNow(Clock.GetNowCall)
                     Dim Elapsed As TimeSpan = TimeMath.Subtract(CurrentTime, _startTime3, TimeMath.SubtractCall)
@@ -174,7 +174,7 @@ Namespace App
                         ' in _hitCount.
                         If TimeSpanMath.TotalMilliseconds(Elapsed, TimeSpanMath.TotalMillisecondsCall) > 1000 Then
                             _phase = 2
-                            AnimationPlayer2.Stop(BoneLookup.Resolve(Target, BoneLookup.ResolveCall), AnimationPlayer2.StopCall)
+                            AnimationPlayer2.Stop(BoneLookup.Find(Target, BoneLookup.ResolveCall), AnimationPlayer2.StopCall)
                             NativeInvoker.Invoke(CType(&H8D8ACD8388CD99CEUL, GTA.Native.Hash), New GTA.Native.InputArgument() {NativeArgs.FromPed(CType(Target, GTA.Ped), NativeArgs.FromPedCall)}, NativeInvoker.InvokeCall)
                             PedRagdoll.Start(CType(Target, GTA.Ped), 1000, 1000, Game.Animation.TRagdollType.Auto, True, True, False, PedRagdoll.StartCall)
                             EntityStateSetter.Apply(CType(Target, GTA.Entity), True, True, EntityStateSetter.ApplyCall)
@@ -209,7 +209,7 @@ Namespace App
             ''' Returns True only when the check fails and damage is 500 or less. Above 500 the
             ''' damage is bound instead, and the result is False.
             ''' </summary>
-            Private Function TryRagdoll() As Boolean
+            Friend Function TryRagdoll() As Boolean
                 If Not ActionCheck.Check(Target, ActionCheck.CheckCall) Then
                     If _damage > 500 Then
                         HotkeyBinder.Bind(Target, CInt(MathUtil2.Round(_damage, MathUtil2.RoundCall)), HotkeyBinder.BindCall)

@@ -5,7 +5,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             ''' <summary>
             ''' Counts consecutive qualifying calls. Nothing changes for 500 ms after StartTime8
@@ -14,9 +14,9 @@ Namespace App
             Public Sub UpdateState3()
                 Dim recent As Boolean
                 If IsActive Then
-                    Dim currentTime As Date = ClockHelper.Invoke(ClockHelper.Now)
-                    Dim elapsed As TimeSpan = TimeMath.Invoke(currentTime, StartTime8, TimeMath.Subtract)
-                    recent = TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) < 500
+                    Dim currentTime As Date = ClockHelper.Invoke(ClockHelper.NowTarget)
+                    Dim elapsed As TimeSpan = TimeMath.Invoke(currentTime, StartTime8, TimeMath.SubtractCall)
+                    recent = TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) < 500
                 Else
                     recent = False
                 End If
@@ -41,7 +41,7 @@ Namespace App
                     ' HasTarget is set. ApplyBehavior plays the sound once for that flag and then
                     ' clears it.
                     If Counter > 1 Then
-                        StartTime8 = ClockHelper.Invoke(ClockHelper.Now)
+                        StartTime8 = ClockHelper.Invoke(ClockHelper.NowTarget)
                         HasTarget = True
                     End If
                 Else
@@ -54,16 +54,16 @@ Namespace App
             ''' misses or a wall blocks without a climb.
             ''' </summary>
             Public Function ShouldRetreat() As Boolean
-                Dim currentTime As Date = ClockHelper.Invoke(ClockHelper.Now)
-                Dim elapsed As TimeSpan = TimeMath.Invoke(currentTime, Timestamp2, TimeMath.Subtract)
-                Return TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) < 200
+                Dim currentTime As Date = ClockHelper.Invoke(ClockHelper.NowTarget)
+                Dim elapsed As TimeSpan = TimeMath.Invoke(currentTime, Timestamp2, TimeMath.SubtractCall)
+                Return TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) < 200
             End Function
 
             ''' <summary>
             ''' Runs one step per call. It returns early on any failed gate, so the velocity,
             ''' animation and effect changes below apply only when every check passes.
             ''' </summary>
-            Private Sub ApplyBehavior()
+            Friend Sub ApplyBehavior()
                 If Fired > 0 Then
                     Return
                 End If
@@ -81,9 +81,9 @@ Namespace App
                 End If
 
                 Dim count As Integer = Counter
-                Dim currentTime As Date = ClockHelper.Invoke(ClockHelper.Now)
-                Dim sinceDeadline As TimeSpan = TimeMath.Invoke(currentTime, Deadline2, TimeMath.Subtract)
-                If TimeSpanMath.Invoke(sinceDeadline, TimeSpanMath.TotalMilliseconds) < 200 Then
+                Dim currentTime As Date = ClockHelper.Invoke(ClockHelper.NowTarget)
+                Dim sinceDeadline As TimeSpan = TimeMath.Invoke(currentTime, Deadline2, TimeMath.SubtractCall)
+                If TimeSpanMath.Invoke(sinceDeadline, TimeSpanMath.TotalMillisecondsSlot) < 200 Then
                     count = IntMath.Invoke(2, count, IntMath.Select)
                 End If
 
@@ -146,7 +146,7 @@ Namespace App
                 If Not HitUtil.Invoke(hit, HitUtil.DidHit) Then
                     ScriptBinder.Invoke(Me, ScriptBinder.Yield)
                     FrameDelay.Invoke(Me, 8.0, FrameDelay.Wait)
-                    Timestamp2 = ClockHelper.Invoke(ClockHelper.Now)
+                    Timestamp2 = ClockHelper.Invoke(ClockHelper.NowTarget)
                     Return
                 End If
 
@@ -173,7 +173,7 @@ Namespace App
                             Return
                         End If
                         ScriptBinder.Invoke(Me, ScriptBinder.Yield)
-                        Timestamp2 = ClockHelper.Invoke(ClockHelper.Now)
+                        Timestamp2 = ClockHelper.Invoke(ClockHelper.NowTarget)
                         Return
                     End If
                 End If
@@ -190,7 +190,7 @@ Namespace App
                     IsAiming = True
                 ElseIf Counter > 1 AndAlso IsAiming Then
                     IsAiming = False
-                    EffectStarter.Invoke(Phase2, TextTable.Invoke(52686, TextTable.Lookup), DirectCast(Target, Entity), TextTable.Invoke(52720, TextTable.Lookup), EffectStarter.Start)
+                    EffectStarter.Invoke(Phase2, TextTable.Invoke(52686, TextTable.LookupSlot), DirectCast(Target, Entity), TextTable.Invoke(52720, TextTable.LookupSlot), EffectStarter.Start)
                 End If
 
                 Dim velocity As Vector3 = PositionReader.Invoke(Target, PositionReader.Velocity)
@@ -199,10 +199,10 @@ Namespace App
                 Height2 += (point.Z - Height2) * MathUtil.Invoke(0.2, LerpMath.Invoke(1.0F, VectorDistance2.Invoke(velocity, VectorDistance2.Length) / 200.0F, LerpMath.Apply), MathUtil.Max)
                 point.Z = CSng(Height2)
 
-                If Not EntityCheck.Invoke(DirectCast(Target, Entity), DirectCast(AnimDictionary2, String), DirectCast(AnimDict3, String), 1.0, EntityCheck.IsPlayingAnim) Then
+                If Not EntityCheck.Invoke(DirectCast(Target, Entity), DirectCast(AnimDictionary2, String), DirectCast(AnimDict3, String), 1.0, EntityCheck.AnimPlayingSlot) Then
                     ' Starting the loop returns early, so speed and velocity are applied only once
                     ' the animation is playing.
-                    PedAnimator.Invoke(DirectCast(Target, Ped), DirectCast(AnimDictionary2, String), DirectCast(AnimDict3, String), 8.0, PedAnimations.animFlags.repeat, False, 1.0, 0.0, True, "", -8.0, -1, False, PedAnimator.PlayAnim)
+                    PedAnimator.Invoke(DirectCast(Target, Ped), DirectCast(AnimDictionary2, String), DirectCast(AnimDict3, String), 8.0, PedAnimations.animFlags.repeat, False, 1.0, 0.0, True, "", -8.0, -1, False, PedAnimator.PlayAnimSlot)
                     Return
                 End If
 
@@ -224,7 +224,7 @@ Namespace App
                 If Distance > -1 Then
                     animSpeed = MathUtil.Invoke(Distance, animSpeed, MathUtil.Min)
                 End If
-                EntityAnimator.Invoke(DirectCast(Target, Entity), DirectCast(AnimDictionary2, String), DirectCast(AnimDict3, String), animSpeed, EntityAnimator.SetAnimSpeed)
+                EntityAnimator.Invoke(DirectCast(Target, Entity), DirectCast(AnimDictionary2, String), DirectCast(AnimDict3, String), animSpeed, EntityAnimator.AnimSpeedSet)
 
                 Dim flat As Vector3 = point
                 flat.Z = 0
@@ -239,7 +239,7 @@ Namespace App
                 Dim factor As Double = Offset
                 If Counter > 1 Then
                     factor += Increment
-                    EndTime = ClockHelper.Invoke(ClockHelper.Now)
+                    EndTime = ClockHelper.Invoke(ClockHelper.NowTarget)
                 End If
 
                 ' Zero when count is 1 or Intensity6 is 0. Otherwise it grows with factor, count -
@@ -254,7 +254,7 @@ Namespace App
 
                 If HasTarget Then
                     HasTarget = False
-                    AudioUtil.Invoke(Me, Nothing, 20, False, 1.0, AudioUtil.Play)
+                    AudioUtil.Invoke(Me, Nothing, 20, False, 1.0, AudioUtil.PlaySound)
                 End If
 
                 If Intensity6 < 1 Then

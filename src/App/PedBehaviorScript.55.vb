@@ -6,9 +6,9 @@ Partial Public Class PedBehaviorScript
     Inherits Script
 
     #Region "Other Classes"
-    Private Partial Class PedContext
+    Friend Partial Class PedContext
 
-        Private Sub RunMainLoop()
+        Friend Sub RunMainLoop()
             ' The flag is cleared before any work, so the body runs once each time HasTimer is
             ' set.
             If Not HasTimer Then Return
@@ -44,7 +44,7 @@ Partial Public Class PedBehaviorScript
             End If
         End Sub
 
-        Private Sub PlayIdleAnimation()
+        Friend Sub PlayIdleAnimation()
             AnimationPlayer.izt(DirectCast(Target, Ped), DirectCast(AnimDictionary2, String), DirectCast(AnimDict3, String), 1.5, AnimationPlayer.izs)
         End Sub
 
@@ -52,7 +52,7 @@ Partial Public Class PedBehaviorScript
         ''' This does nothing while HasTimer is set or Stage is 0. Stage 1 keeps issuing the
         ''' animation until the 1.0 check passes, then moves to Stage 2, which checks against 0.25.
         ''' </summary>
-        Private Sub RunCombatLogic()
+        Friend Sub RunCombatLogic()
             If HasTimer Then Return
             If StateQuery.kua(Me, StateQuery.kth) Then Return
             ' Stage is a Byte, so this returns only when Stage is 0.
@@ -78,7 +78,7 @@ Partial Public Class PedBehaviorScript
             End If
         End Sub
 
-        Private Sub PlayStageAnimation()
+        Friend Sub PlayStageAnimation()
             If Stage > 0 Then
                 ' Stage is reset before the animation plays, so RunCombatLogic stops acting on
                 ' later calls.
@@ -137,7 +137,7 @@ Partial Public Class PedBehaviorScript
                         ' spawn at the same heading. Each spawn sits at the target position plus a
                         ' vector scaled by 0.5, with pitch 90 and the loop angle as yaw.
                         For angle As Double = 0.0 To 360.0 Step 45.0
-                            ExplosionSpawner.izz(DirectCast(Game.Animation.cxf, Entity), HashLookup.iaj(20726, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(VectorOps.isl(EntityPosition.iib(Target, EntityPosition.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 0.5F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(90.0F, CSng(angle), 0.0F), 2.0, 1.0, ExplosionSpawner.izy)
+                            ExplosionSpawner.izz(DirectCast(Game.Animation.EffectAnchor, Entity), HashLookup.iaj(20726, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(VectorOps.isl(EntityPosition.iib(Target, EntityPosition.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 0.5F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(90.0F, CSng(angle), 0.0F), 2.0, 1.0, ExplosionSpawner.izy)
                         Next
                     End If
                 End If

@@ -2,10 +2,10 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits GTA.Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
         Private Shared Current As Object
 
-        Private Sub Update()
+        Friend Sub Update()
             Dim dtmNow As DateTime
             Dim tsElapsed As TimeSpan
 
@@ -211,6 +211,10 @@ Partial Public Class PedBehaviorScript
             Private Gentle As Boolean
             Private Shared Active As Object
 
+            Public Sub New(pOwner As PedContext)
+                Owner = pOwner
+            End Sub
+
             Public Function HasPhase() As Boolean
                 Return State > 0
             End Function
@@ -248,7 +252,7 @@ Partial Public Class PedBehaviorScript
                 Dim blnValid As Boolean = State = 0 AndAlso EntityChecker.Check(pTarget, EntityChecker.ExistsFn)
                 If Not blnValid Then Return
 
-                Dim blnRefused As Boolean = pGently AndAlso Not DirectCast(Owner, PedContext).AllowGentle
+                Dim blnRefused As Boolean = pGently AndAlso Not DirectCast(Owner, PedContext).AllowMove
                 If blnRefused Then Return
 
                 ' A gentle pickup of the first kind skips the kind permissions. Otherwise the
@@ -257,9 +261,9 @@ Partial Public Class PedBehaviorScript
                 Dim blnCheckKind As Boolean = Not pGently OrElse Not EntityChecker.Check(pTarget, EntityChecker.FirstKindFn)
                 If blnCheckKind Then
                     If EntityChecker.Check(pTarget, EntityChecker.FirstKindFn) Then
-                        If Not DirectCast(Owner, PedContext).AllowFirstKind Then Return
+                        If Not DirectCast(Owner, PedContext).AllowAttack Then Return
                     ElseIf EntityChecker.Check(pTarget, EntityChecker.SecondKindFn) Then
-                        If Not DirectCast(Owner, PedContext).AllowSecondKind Then Return
+                        If Not DirectCast(Owner, PedContext).AllowRun Then Return
                     End If
                 End If
 

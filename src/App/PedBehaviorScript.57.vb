@@ -5,7 +5,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Public Class PedWatcher
 

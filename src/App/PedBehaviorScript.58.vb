@@ -5,7 +5,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Public Class PedWatcher
 
@@ -29,7 +29,7 @@ Namespace App
                                 NativeCover.ivn(Tag, ped, NativeCover.ivk)
                                 ml.iya(CType(Tag, Camera), ml.ixz)
                                 If Not ObjectChecks.iov(Tag, ObjectChecks.ion) Then
-                                    mz.izx(Tag, CameraShake.Hand, 2.0F, mz.izw)
+                                    mz.izx(Tag, GTA.CameraShake.Hand, 2.0F, mz.izw)
                                 End If
                             End If
                         End If
@@ -95,7 +95,7 @@ Namespace App
                             If ModelLoader.iks(ModelLoader.ikm) Then
                                 ' The loop runs nine times, from 0 through 360 inclusive.
                                 For angle As Double = 0.0 To 360.0 Step 45.0
-                                    ExplosionSpawner.izz(CType(PedAnimations.cxf, Entity), TextTable.iaj(20726, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(VectorOps.isl(PositionReader.iib(ped, PositionReader.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 0.5F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(90.0F, CSng(angle), 0.0F), 2.0, 1.0, ExplosionSpawner.izy)
+                                    ExplosionSpawner.izz(CType(PedAnimations.EffectAnchor, Entity), TextTable.iaj(20726, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(VectorOps.isl(PositionReader.iib(ped, PositionReader.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 0.5F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(90.0F, CSng(angle), 0.0F), 2.0, 1.0, ExplosionSpawner.izy)
                                 Next
                             End If
                             Return
@@ -109,7 +109,7 @@ Namespace App
                                     Enabled = False
                                     If ModelLoader.iks(ModelLoader.ikm) Then
                                         For angle As Double = 0.0 To 360.0 Step 45.0
-                                            ExplosionSpawner.izz(CType(PedAnimations.cxf, Entity), TextTable.iaj(20726, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(DistanceHelper.izb(hit, DistanceHelper.iyz), VectorMath.iyp), New Vector3(CSng(angle), 180.0F, 0.0F), 2.0, 1.0, ExplosionSpawner.izy)
+                                            ExplosionSpawner.izz(CType(PedAnimations.EffectAnchor, Entity), TextTable.iaj(20726, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(DistanceHelper.izb(hit, DistanceHelper.iyz), VectorMath.iyp), New Vector3(CSng(angle), 180.0F, 0.0F), 2.0, 1.0, ExplosionSpawner.izy)
                                         Next
                                     End If
                                 End If

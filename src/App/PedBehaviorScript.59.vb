@@ -5,7 +5,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Public Class PedWatcher
 
@@ -200,8 +200,8 @@ Namespace App
                             ' Both particle effects are skipped unless the loader reports ready;
                             ' the decals and knockback do not depend on it.
                             If ModelLoader.IsReady(ModelLoader.ReadyHandler) Then
-                                ExplosionSpawner.StartEffect(CType(PedAnimations.EffectSource, Entity), TextTable.GetText(95926, TextTable.Source), TextTable.GetText(95988, TextTable.Source), VectorMath.Apply(impactPos, VectorMath.ModeEffect), New Vector3(45.0F, 0.0F, 45.0F), 2.0, 1.0, ExplosionSpawner.StartEffectHandler)
-                                ExplosionSpawner.StartEffect(CType(PedAnimations.EffectSource, Entity), TextTable.GetText(96018, TextTable.Source), TextTable.GetText(20754, TextTable.Source), VectorMath.Apply(impactPos, VectorMath.ModeEffect), New Vector3(0.0F, 0.0F, 0.0F), 2.0, 1.0, ExplosionSpawner.StartEffectHandler)
+                                ExplosionSpawner.StartEffect(CType(PedAnimations.EffectAnchor, Entity), TextTable.GetText(95926, TextTable.Source), TextTable.GetText(95988, TextTable.Source), VectorMath.Apply(impactPos, VectorMath.ModeEffect), New Vector3(45.0F, 0.0F, 45.0F), 2.0, 1.0, ExplosionSpawner.StartEffectHandler)
+                                ExplosionSpawner.StartEffect(CType(PedAnimations.EffectAnchor, Entity), TextTable.GetText(96018, TextTable.Source), TextTable.GetText(20754, TextTable.Source), VectorMath.Apply(impactPos, VectorMath.ModeEffect), New Vector3(0.0F, 0.0F, 0.0F), 2.0, 1.0, ExplosionSpawner.StartEffectHandler)
                             End If
 
                             ' The intensity is combined with 3.0 through the min handler before it
@@ -264,7 +264,7 @@ Namespace App
                                             isPed = EntityChecker.Check(target, EntityChecker.PedCheck)
 
                                             If isPed Then
-                                                PedRagdoll.Ragdoll(CType(target, Ped), 1000, 1000, PedAnimations.TRagdollType.arms_windMill, True, True, False, PedRagdoll.RagdollHandler)
+                                                PedRagdoll.Apply(CType(target, Ped), 1000, 1000, PedAnimations.TRagdollType.arms_windMill, True, True, False, PedRagdoll.RagdollHandler)
 
                                                 entityPos = PositionReader.Read(target, PositionReader.Position)
                                                 ' This is a flat distance, so a target above or
@@ -305,7 +305,7 @@ Namespace App
                                             attachment = AttachmentFactory.Create(target, push, CInt(250.0 * ActivityProbe.Measure(_owner, target, ActivityProbe.MeasureHandler)), Bone.SKEL_ROOT, "", AttachmentFactory.CreateHandler)
                                             ' The push length is compared against the AttackCount
                                             ' setting.
-                                            attachment.Exceeded = VectorDistance2.Length(push, VectorDistance2.LengthHandler) > CType(CType(_owner, PedContext).Config, PedSettings).AttackCount
+                                            attachment.IsOverThreshold = VectorDistance2.Length(push, VectorDistance2.LengthHandler) > CType(CType(_owner, PedContext).Config, PedSettings).AttackCount
                                             attachment.Charge = CType(CType(_owner, PedContext).Config, PedSettings).ChargeTime
                                             attachment.Combo = CType(CType(_owner, PedContext).Config, PedSettings).ComboIndex
                                             ' This only drops the local reference; the object

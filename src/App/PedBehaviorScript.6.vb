@@ -10,7 +10,7 @@ Namespace App
         ''' Called repeatedly. Each call does one step of the current stage and returns, and the
         ''' stage only advances when its exit condition is met on that call.
         ''' </summary>
-        Private Sub UpdateBehavior()
+        Friend Sub UpdateBehavior()
             Dim ped As Ped = ModelLookup.GetCharacter(GameWorld.GetPlayer(GameWorld.PlayerAccessor), ModelLookup.CharacterAccessor)
 
             If RouteHandle Is Nothing Then
@@ -36,7 +36,7 @@ Namespace App
 
             ' Refreshed only after the watchdog passes, so a timed-out call leaves the old value.
             If ArchiveHandle IsNot Nothing Then
-                CType(ArchiveHandle, PedContext).LastUpdated = ClockHelper.GetNow(ClockHelper.NowAccessor)
+                CType(ArchiveHandle, PedContext).LastUpdate = ClockHelper.GetNow(ClockHelper.NowAccessor)
             End If
 
             If ModeIndex = 1 Then
@@ -93,7 +93,7 @@ Namespace App
                 ' Applied on every call before the velocity is set, with the same 2000.0 as the
                 ' return leg.
                 EntityForcer.Apply(ped, 2000.0, EntityForcer.ForceAccessor)
-                EntityActions.SetVelocity(ped, FloatMath.Scale(chaseDirection, 100.0F, FloatMath.ScaleAccessor), EntityActions.VelocityAccessor)
+                EntityActions.SetVector(ped, FloatMath.Scale(chaseDirection, 100.0F, FloatMath.ScaleAccessor), EntityActions.VelocityAccessor)
                 CameraControl.SetHeading(ped, CSng(DirectionMath.ToHeading(chaseDirection, DirectionMath.HeadingAccessor)), CameraControl.HeadingAccessor)
 
                 Dim currentPosition As Vector3 = PositionReader.GetPosition(ped, PositionReader.PositionAccessor)
@@ -101,7 +101,7 @@ Namespace App
                 ' ends the run through the watchdog.
                 If DistanceCalc.Distance(currentPosition, EndPosition, DistanceCalc.DistanceAccessor) < 2.0F Then
                     ModeIndex = 3
-                    EntityActions.SetVelocity(ped, New Vector3(), EntityActions.VelocityAccessor)
+                    EntityActions.SetVector(ped, New Vector3(), EntityActions.VelocityAccessor)
                     LastTimestamp = ClockHelper.GetNow(ClockHelper.NowAccessor)
                     ' Switching mode can change which ped the player controls. The 100 ms wait
                     ' gives that time to take effect before the character is fetched again.
@@ -155,7 +155,7 @@ Namespace App
                     returnDirection.Z = CSng((PositionReader.GetPosition(ped, PositionReader.PositionAccessor).Z - 0.9 - DistanceHelper.GetHitPosition(returnHit, DistanceHelper.HitPositionAccessor).Z) * -1.0)
                 End If
                 EntityForcer.Apply(ped, 2000.0, EntityForcer.ForceAccessor)
-                EntityActions.SetVelocity(ped, FloatMath.Scale(returnDirection, 100.0F, FloatMath.ScaleAccessor), EntityActions.VelocityAccessor)
+                EntityActions.SetVector(ped, FloatMath.Scale(returnDirection, 100.0F, FloatMath.ScaleAccessor), EntityActions.VelocityAccessor)
 
                 Dim currentPosition As Vector3 = PositionReader.GetPosition(ped, PositionReader.PositionAccessor)
                 ' Within 10 units the heading is no longer updated, so the ped keeps its last
@@ -192,7 +192,7 @@ Namespace App
         ''' Only acts while the figure is in stage 1. It switches the mode back with True and ends
         ''' the script; later stages are left to UpdateBehavior.
         ''' </summary>
-        Private Sub ProcessIdleState()
+        Friend Sub ProcessIdleState()
             If ModeIndex > 0 Then
                 Dim player As Ped = ModelLookup.GetCharacter(GameWorld.GetPlayer(GameWorld.PlayerAccessor), ModelLookup.CharacterAccessor)
                 If ModeIndex = 1 Then
@@ -210,7 +210,7 @@ Namespace App
                 Return
             End If
 
-            CType(OverlayHandleA, StateFlags).Enabled = True
+            OverlayHandleA.IsVisibleBody = True
             ' If the overlay reports busy, nothing starts and no state changes.
             Dim overlayBusy As Boolean = BoolHelper.ToBoolean(OverlayCheck.Evaluate(OverlayHandleA, ObjectChecks.Check(OverlayHandleA, ObjectChecks.StateAccessor), False, False, OverlayCheck.EvaluateAccessor), BoolHelper.ConvertAccessor)
             If overlayBusy Then Return
@@ -218,7 +218,7 @@ Namespace App
             If Not ObjectChecks.Check(entry, ObjectChecks.ValidAccessor) Then
                 ' Reached only for entries that fail the check. The method returns when the prompt
                 ' result converts to True.
-                Dim declined As Boolean = BoolHelper.ToBoolean(TextStyle.IsConfirmed(PromptBuilder.Show(entry, CStr(LookupHashOne), CType(DefaultEvent, EntityHandle), PromptBuilder.ShowAccessor), TextStyle.ConfirmAccessor), BoolHelper.ConvertAccessor)
+                Dim declined As Boolean = BoolHelper.ToBoolean(TextStyle.IsConfirmed(PromptBuilder.Show(entry, CStr(LookupHashOne), CType(DefaultEvent, Global.Menu.ScriptHost), PromptBuilder.ShowAccessor), TextStyle.ConfirmAccessor), BoolHelper.ConvertAccessor)
                 If declined Then Return
             End If
 

@@ -2,7 +2,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class PedDamageHandler
 
@@ -19,7 +19,7 @@ Namespace App
                 Friend Shared Function CountDecalTypes(o As Object) As Integer
                     ' Throws InvalidCastException unless o is exactly that list type, and
                     ' NullReferenceException when o is Nothing.
-                    Return DirectCast(o, List(Of p.PedAnimations.TDecalTypes)).Count
+                    Return DirectCast(o, List(Of Game.Animation.TDecalTypes)).Count
                 End Function
             End Class
 
@@ -157,7 +157,7 @@ Namespace App
                                 For Each bone As GTA.Bone In bones
                                     ' Each burst gets its own random rotation of -90 to 90 on each
                                     ' axis. Its scale is 1.5 * _intensity.
-                                    ExplosionSpawner.izz(CType(p.PedAnimations.cxf, GTA.Entity), TextTable.iaj(96062, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(BoneReader.jmi(_ped, bone, BoneReader.jmh), VectorMath.iyp), New GTA.Math.Vector3(CSng(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, -90, 90, RandomPicker.jle)), CSng(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, -90, 90, RandomPicker.jle)), CSng(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, -90, 90, RandomPicker.jle))), 1.5 * Me._intensity, 1.0, ExplosionSpawner.izy)
+                                    ExplosionSpawner.izz(CType(Game.Animation.EffectAnchor, GTA.Entity), TextTable.iaj(96062, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(BoneReader.jmi(_ped, bone, BoneReader.jmh), VectorMath.iyp), New GTA.Math.Vector3(CSng(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, -90, 90, RandomPicker.jle)), CSng(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, -90, 90, RandomPicker.jle)), CSng(RandomPicker.jlf(PedBehaviorScript.ChannelHandle, -90, 90, RandomPicker.jle))), 1.5 * Me._intensity, 1.0, ExplosionSpawner.izy)
                                 Next
 
                                 ' _intensity runs 0.5, 0.85, 1.2, then 1 from the fourth round on.
@@ -260,7 +260,7 @@ Namespace App
 
                 End Sub
 
-                Private Sub StopEffects()
+                Friend Sub StopEffects()
 
                     ' A handle of 0 or less means nothing was created, so only positive handles
                     ' are passed on.
@@ -274,7 +274,7 @@ Namespace App
 
                 End Sub
 
-                Private Sub SpawnEffect()
+                Friend Sub SpawnEffect()
 
                     _startedAt = ClockHelper.iat(ClockHelper.ias)
                     ' Reset before the spawn attempt, so the 1000 ms check in UpdateEffect counts
@@ -282,7 +282,7 @@ Namespace App
                     Holder12.lqh(Me, Holder12.Holder12Slot15)
 
                     If ModelLoader.iks(ModelLoader.ikm) Then
-                        Me._handle = ya.klo(CType(p.PedAnimations.cxf, GTA.Entity), TextTable.iaj(96094, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(VectorOps.isl(_currentPosition, FloatMath.isf(_direction, CSng(_spread), FloatMath.ise), VectorOps.isk), VectorMath.iyp), New GTA.Math.Vector3(-90.0F, 0.0F, -5.0F), 0.1, 1.0, False, -1, Nothing, -1.0, -1.0, True, ya.kln)
+                        Me._handle = ya.klo(CType(Game.Animation.EffectAnchor, GTA.Entity), TextTable.iaj(96094, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(VectorOps.isl(_currentPosition, FloatMath.isf(_direction, CSng(_spread), FloatMath.ise), VectorOps.isk), VectorMath.iyp), New GTA.Math.Vector3(-90.0F, 0.0F, -5.0F), 0.1, 1.0, False, -1, Nothing, -1.0, -1.0, True, ya.kln)
                     End If
                 End Sub
 
@@ -312,6 +312,12 @@ Namespace App
                 Private _fadeStart As Date
                 Private _decalIds As List(Of Integer)
                 Friend Shared ActiveCarry As Object
+
+                Public Sub New(owner As PedContext, index As Integer)
+                    MyBase.New(owner, index)
+                    _context = owner
+                    _decalIds = New List(Of Integer)
+                End Sub
             End Class
 
         End Class

@@ -6,7 +6,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Public Class BlipTarget
                 Inherits StateBase
@@ -79,7 +79,7 @@ Namespace App
                 End Sub
 
                 <MethodImpl(MethodImplOptions.NoInlining)>
-                Private Function CalculateDoorPosition() As Vector3
+                Friend Function CalculateDoorPosition() As Vector3
                     ' The default, built with the factor 0.75, is kept when neither check passes.
                     Dim offset As Vector3 = BoneOps.isi(Target, FloatMath.isf(VectorFactory.imi(VectorFactory.imb), 0.75F, FloatMath.ise), BoneOps.isg)
                     ' The first hash takes priority, and the second is tried only when the first
@@ -97,12 +97,12 @@ Namespace App
                 End Function
 
                 <MethodImpl(MethodImplOptions.NoInlining)>
-                Private Function GetTargetPosition() As Vector3
+                Friend Function GetTargetPosition() As Vector3
                     Return BoneOps.isi(Target, _carryOffset, BoneOps.isg)
                 End Function
 
                 <MethodImpl(MethodImplOptions.NoInlining)>
-                Private Function GetContextPed() As Ped
+                Friend Function GetContextPed() As Ped
                     ' DirectCast throws if _context is not a PedContext or its Target is not a
                     ' Ped.
                     Return DirectCast(DirectCast(_context, PedContext).Target, Ped)

@@ -2,12 +2,12 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Public Class BlipTarget
                 Inherits StateBase
 
-                Private Sub RunCarryLoop()
+                Friend Sub RunCarryLoop()
                     If Not EntityChecks.Test(CType(_carriedPed, GTA.Entity), EntityChecks.PrimarySlot) Then
                         Return
                     End If
@@ -38,7 +38,7 @@ Namespace App
                     End If
                 End Sub
 
-                Private Sub UpdateHandPosition()
+                Friend Sub UpdateHandPosition()
                     ' Only the X part of the hand offset is scaled. When active, -0.806 * 0.65
                     ' gives about -0.524, while Y (-0.39) and Z (0.154) stay fixed. The result is
                     ' combined with _carryOffset.
@@ -130,6 +130,13 @@ Namespace App
                 Public Duration As Double
                 Public Steps As List(Of HitRecord)
 
+                Public Sub New(owner As PedContext, index As Integer)
+                    Context = owner
+                    Me.Index = index
+                    ActionIds = New List(Of Integer)
+                    Steps = New List(Of HitRecord)
+                End Sub
+
                 Public Sub SetLabels(labels As String)
                     Payload = labels
                     ' Each flag passes its current value to Resolve, which receives it alongside
@@ -144,43 +151,43 @@ Namespace App
                 ''' a PedContext and _followTarget a ModManager.ModEntry, or the casts throw.
                 ''' </summary>
                 Public Function GetText(section As String, key As String, defaultValue As String) As String
-                    Return FileQuery.ReadText(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).FilePath, section, key, defaultValue, True, FileQuery.ReadTextSlot)
+                    Return FileQuery.ReadText(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, section, key, defaultValue, True, FileQuery.ReadTextSlot)
                 End Function
 
                 Public Function GetInt(section As String, key As String, defaultValue As Integer) As Integer
-                    Return IntReader.Read(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).FilePath, section, key, defaultValue, True, IntReader.ReadSlot)
+                    Return IntReader.Read(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, section, key, defaultValue, True, IntReader.ReadSlot)
                 End Function
 
                 Public Function GetDouble(section As String, key As String, defaultValue As Double) As Double
-                    Return DoubleReader.Read(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).FilePath, section, key, defaultValue, True, DoubleReader.ReadSlot)
+                    Return DoubleReader.Read(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, section, key, defaultValue, True, DoubleReader.ReadSlot)
                 End Function
 
                 Public Function GetColor(section As String, key As String, defaultValue As System.Drawing.Color) As System.Drawing.Color
-                    Return Holder23.Read(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).FilePath, section, key, defaultValue, True, Holder23.Holder23Slot01)
+                    Return Holder23.Read(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, section, key, defaultValue, True, Holder23.Holder23Slot01)
                 End Function
 
                 Public Function GetBool(section As String, key As String, defaultValue As Boolean) As Boolean
-                    Return IniValues.ReadBool(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).FilePath, section, key, defaultValue, True, IniValues.ReadBoolSlot)
+                    Return IniValues.ReadBool(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, section, key, defaultValue, True, IniValues.ReadBoolSlot)
                 End Function
 
                 Public Sub SetText(section As String, key As String, value As String)
-                    IniWriter.Write(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).FilePath, section, key, value, IniWriter.WriteSlot)
+                    IniWriter.Write(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, section, key, value, IniWriter.WriteSlot)
                 End Sub
 
                 Public Sub SetInt(section As String, key As String, value As Integer)
-                    IniWriter.Write(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).FilePath, section, key, HashLookup.Lookup(value, HashLookup.NumberSlot), IniWriter.WriteSlot)
+                    IniWriter.Write(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, section, key, HashLookup.Lookup(value, HashLookup.NumberSlot), IniWriter.WriteSlot)
                 End Sub
 
                 Public Sub SetDouble(section As String, key As String, value As Double)
-                    IniWriter.Write(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).FilePath, section, key, MathNatives.Format(value, MathNatives.FormatSlot), IniWriter.WriteSlot)
+                    IniWriter.Write(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, section, key, MathNatives.Format(value, MathNatives.FormatSlot), IniWriter.WriteSlot)
                 End Sub
 
                 Public Sub SetColor(section As String, key As String, value As System.Drawing.Color)
-                    ColorWriter.Write(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).FilePath, section, key, value, ColorWriter.WriteSlot)
+                    ColorWriter.Write(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, section, key, value, ColorWriter.WriteSlot)
                 End Sub
 
                 Public Sub SetBool(section As String, key As String, value As Boolean)
-                    ConfigWriter.Write(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).FilePath, section, key, value, ConfigWriter.WriteSlot)
+                    ConfigWriter.Write(CType(CType(Context, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, section, key, value, ConfigWriter.WriteSlot)
                 End Sub
 
                 ''' <summary>

@@ -5,7 +5,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
         Partial Public Class StateBase
 
             ''' <summary>
@@ -221,7 +221,12 @@ Partial Public Class PedBehaviorScript
             Private _hasStumbled As Boolean
             Private _spawnTime As Date
 
-            Public Overrides Sub Enter(ByRef target As Entity, Optional position As Vector3 = Nothing, Optional force As Boolean = True)
+            Public Sub New(owner As PedContext, index As Integer)
+                MyBase.New(owner, index)
+                _collectedIds = New List(Of Integer)
+            End Sub
+
+            Public Overrides Sub AcquireTarget(ByRef target As Entity, Optional position As Vector3 = Nothing, Optional force As Boolean = True)
                 ' The context's Target is read before the shared Enter handling runs.
                 _targetEntity = CType(Context, PedContext).Target
 
@@ -267,8 +272,8 @@ Partial Public Class PedBehaviorScript
                                     ' prediction for the held entity.
                                     Offset = Nothing
 
-                                    _pendingTarget = New Global.Game.Animation.EntityHolder(DirectCast(EffectHandle, String), Global.Game.Animation.EntityHolder.TEntType.Prop, Nothing, Nothing, False, 50, Nothing, VehicleSeat.Driver)
-                                    _entity = New Global.Game.Animation.EntityHolder(HashLookup.GetText(96270, HashLookup.TextOp), Global.Game.Animation.EntityHolder.TEntType.Prop, Nothing, Nothing, False, 50, Nothing, VehicleSeat.Driver)
+                                    _pendingTarget = New Global.Game.Animation.EntityHolder(DirectCast(EffectHandle, String), Global.Game.Animation.EntityHolder.TEntType.Props, Nothing, Nothing, False, 50, Nothing, VehicleSeat.Driver)
+                                    _entity = New Global.Game.Animation.EntityHolder(HashLookup.GetText(96270, HashLookup.TextOp), Global.Game.Animation.EntityHolder.TEntType.Props, Nothing, Nothing, False, 50, Nothing, VehicleSeat.Driver)
 
                                     ' The route joins the two marker holders created just above,
                                     ' so both must be created first.
@@ -319,9 +324,9 @@ Partial Public Class PedBehaviorScript
             ''' </summary>
             Public Function IsWaitingForTargets() As Boolean
                 If _pendingTarget IsNot Nothing Then
-                    If EntityChecks.Check(CType(CType(_pendingTarget, Global.Game.Animation.EntityHolder).Entity, Entity), EntityChecks.ExistsOp) Then
+                    If EntityChecks.Check(CType(CType(_pendingTarget, Global.Game.Animation.EntityHolder).HeldEntity, Entity), EntityChecks.ExistsOp) Then
                         If _entity IsNot Nothing Then
-                            If EntityChecks.Check(CType(CType(_entity, Global.Game.Animation.EntityHolder).Entity, Entity), EntityChecks.ExistsOp) Then
+                            If EntityChecks.Check(CType(CType(_entity, Global.Game.Animation.EntityHolder).HeldEntity, Entity), EntityChecks.ExistsOp) Then
                                 Return Level = 0
                             End If
                         End If
@@ -357,7 +362,7 @@ Partial Public Class PedBehaviorScript
                     _lastPosition = VectorOps.Combine(BoneOps.ToWorld(_targetEntity, FloatMath.Scale(VectorFactory.Create(VectorFactory.ForwardOp), 25.0F, FloatMath.ScaleOp), BoneOps.ToWorldOp), FloatMath.Scale(VectorFactory.Create(VectorFactory.SideOp), 5.0F, FloatMath.ScaleOp), VectorOps.AddOp)
                 End If
 
-                PedActions.Start(CType(_targetEntity, Ped), 2.0, PedActions.StartOp)
+                PedMotion.Start(CType(_targetEntity, Ped), 2.0, PedMotion.StartOp)
 
                 CType(Context, PedContext).IsBlended = True
 

@@ -4,7 +4,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class ChaseBehavior
                 Inherits PedBehaviorScript.PedContext.StateBase
@@ -18,8 +18,8 @@ Namespace App
                     End If
 
                     If release Then
-                        EntityCleanup.jjg(CType(_entity, Global.Game.Animation.EntityHolder).fqr, EntityCleanup.jjc)
-                        Drawer.kly(CType(_entity, Global.Game.Animation.EntityHolder).fqr, VectorFactory.imi(VectorFactory.ilt), VectorOps.isl(VectorFactory.imi(VectorFactory.imf), VectorFactory.imi(VectorFactory.img), VectorOps.isj), Drawer.klx)
+                        EntityCleanup.jjg(CType(_entity, Global.Game.Animation.EntityHolder).HeldEntity, EntityCleanup.jjc)
+                        Drawer.kly(CType(_entity, Global.Game.Animation.EntityHolder).HeldEntity, VectorFactory.imi(VectorFactory.ilt), VectorOps.isl(VectorFactory.imi(VectorFactory.imf), VectorFactory.imi(VectorFactory.img), VectorOps.isj), Drawer.klx)
                         Dispatcher.ldj(Me, False, Dispatcher.ldd)
                         ' Cleared only after the three calls above, which all read _entity;
                         ' clearing first would make those casts fail on Nothing.

@@ -2,7 +2,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class ChaseBehavior
                 Inherits PedContext.StateBase
@@ -13,7 +13,7 @@ Namespace App
                 ''' _lastUpdate so the next timed wait starts from that moment. At Level 1, or above
                 ''' 9, only the push below runs.
                 ''' </summary>
-                Private Sub ApplyReactions()
+                Friend Sub ApplyReactions()
                     Dim flags As Game.Animation.animFlags
                     Dim currentTime As DateTime
                     Dim elapsed As TimeSpan
@@ -39,9 +39,9 @@ Namespace App
                             If DirectCast(Me.Context, PedContext).IsActive2 Then
                                 flags = Game.Animation.animFlags.upperBody_allowRotation
                             End If
-                            PedAnimator.Play(CType(Me._targetEntity, GTA.Ped), HashLookup.GetString(14876, HashLookup.Key), HashLookup.GetString(96638, HashLookup.Key), 4.0 * DirectCast(Me.Context, PedContext).RateScale, flags, False, 1.0, 0.13, True, "", -8.0, -1, False, PedAnimator.Key)
+                            PedAnimator.Play(CType(Me._targetEntity, GTA.Ped), HashLookup.GetString(14876, HashLookup.Key), HashLookup.GetString(96638, HashLookup.Key), 4.0 * DirectCast(Me.Context, PedContext).BlendSpeed, flags, False, 1.0, 0.13, True, "", -8.0, -1, False, PedAnimator.Key)
                         Else
-                            EntityAnimator.SetSpeed(CType(Me._targetEntity, GTA.Entity), HashLookup.GetString(14876, HashLookup.Key), HashLookup.GetString(96638, HashLookup.Key), 0.1 * DirectCast(Me.Context, PedContext).SpeedScale, EntityAnimator.Key)
+                            EntityAnimator.SetSpeed(CType(Me._targetEntity, GTA.Entity), HashLookup.GetString(14876, HashLookup.Key), HashLookup.GetString(96638, HashLookup.Key), 0.1 * DirectCast(Me.Context, PedContext).BlendTarget, EntityAnimator.Key)
                             Dim proceed As Boolean
                             ' With IsActive2 set and the Holder04 slot clear, the stage waits
                             ' until more than 300 ms have passed since _lastUpdate. In every other
@@ -59,7 +59,7 @@ Namespace App
                             End If
                             If proceed Then
                                 Me.Level = 3
-                                EntityAnimator.SetSpeed(CType(Me._targetEntity, GTA.Entity), HashLookup.GetString(14876, HashLookup.Key), HashLookup.GetString(96638, HashLookup.Key), 0.1 * DirectCast(Me.Context, PedContext).SpeedScale, EntityAnimator.Key)
+                                EntityAnimator.SetSpeed(CType(Me._targetEntity, GTA.Entity), HashLookup.GetString(14876, HashLookup.Key), HashLookup.GetString(96638, HashLookup.Key), 0.1 * DirectCast(Me.Context, PedContext).BlendTarget, EntityAnimator.Key)
                                 Me._lastUpdate = Clock.GetNow(Clock.Key)
                             End If
                         End If
@@ -76,13 +76,13 @@ Namespace App
                             Me.Level = 4
                             ' Playback returns to normal speed, scaled by SpeedScale, at the
                             ' moment the prop goes into the hand.
-                            EntityAnimator.SetSpeed(CType(Me._targetEntity, GTA.Entity), HashLookup.GetString(14876, HashLookup.Key), HashLookup.GetString(96638, HashLookup.Key), 1.0 * DirectCast(Me.Context, PedContext).SpeedScale, EntityAnimator.Key)
-                            If EntityChecks.IsValid(CType(CType(Me._entity, Game.Animation.EntityHolder).Value, GTA.Entity), EntityChecks.Key) Then
+                            EntityAnimator.SetSpeed(CType(Me._targetEntity, GTA.Entity), HashLookup.GetString(14876, HashLookup.Key), HashLookup.GetString(96638, HashLookup.Key), 1.0 * DirectCast(Me.Context, PedContext).BlendTarget, EntityAnimator.Key)
+                            If EntityChecks.IsValid(CType(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), EntityChecks.Key) Then
                                 ' This offset and rotation match the attach in stage 7. Both must
                                 ' change together or the prop will jump between the two stages.
-                                EntityLinker.Attach(CType(CType(Me._entity, Game.Animation.EntityHolder).Value, GTA.Entity), CType(Me._targetEntity, GTA.Entity), 0, BoneLookup.GetIndex(Me._targetEntity, GTA.Bone.SKEL_R_Hand, BoneLookup.Key), New GTA.Math.Vector3(0.122F, -0.005F, -0.022F), New GTA.Math.Vector3(235.7F, 169.0F, -23.8F), False, False, False, True, True, False, EntityLinker.Key)
-                                AnimationControl.SetFlag(CType(Me._entity, Game.Animation.EntityHolder).Value, False, AnimationControl.Key)
-                                HotkeyBinder.Bind(CType(Me._entity, Game.Animation.EntityHolder).Value, 0, HotkeyBinder.Key)
+                                EntityLinker.Attach(CType(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), CType(Me._targetEntity, GTA.Entity), 0, BoneLookup.GetIndex(Me._targetEntity, GTA.Bone.SKEL_R_Hand, BoneLookup.Key), New GTA.Math.Vector3(0.122F, -0.005F, -0.022F), New GTA.Math.Vector3(235.7F, 169.0F, -23.8F), False, False, False, True, True, False, EntityLinker.Key)
+                                AnimationControl.SetFlag(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, False, AnimationControl.Key)
+                                HotkeyBinder.Bind(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, 0, HotkeyBinder.Key)
                                 ObjectChecks.Exists(Me._targetEntity, ObjectChecks.Key)
                             End If
                         End If
@@ -159,16 +159,16 @@ Namespace App
                                 EffectTimer.Schedule(EffectSpawner.Spawn(CType(Me.HeldEntity, GTA.Entity), 24817, HashLookup.GetString(96586, HashLookup.Key), HashLookup.GetString(12640, HashLookup.Key), New GTA.Math.Vector3(0.0F, 0.0F, 0.0F), New GTA.Math.Vector3(0.0F, 0.0F, 0.0F), 1.0, 1.0, -1, Nothing, -1.0, -1.0, True, EffectSpawner.Key), CType(Me.HeldEntity, GTA.Entity), 5000, -1.0, -1.0, True, EffectTimer.Key)
                                 ' The prop is rebound and reattached only when both holders still
                                 ' hold valid entities.
-                                If EntityChecks.IsValid(CType(CType(Me._pendingTarget, Game.Animation.EntityHolder).Value, GTA.Entity), EntityChecks.Key) AndAlso EntityChecks.IsValid(CType(CType(Me._entity, Game.Animation.EntityHolder).Value, GTA.Entity), EntityChecks.Key) Then
-                                    EntityPairing.Bind(CType(Me._pendingTarget, Game.Animation.EntityHolder).Value, CType(CType(Me._entity, Game.Animation.EntityHolder).Value, GTA.Entity), 0, EntityPairing.Key)
-                                    EntityLinker.Attach(CType(CType(Me._entity, Game.Animation.EntityHolder).Value, GTA.Entity), CType(Me._targetEntity, GTA.Entity), 0, BoneLookup.GetIndex(Me._targetEntity, GTA.Bone.SKEL_R_Hand, BoneLookup.Key), New GTA.Math.Vector3(0.122F, -0.005F, -0.022F), New GTA.Math.Vector3(235.7F, 169.0F, -23.8F), False, False, False, True, True, False, EntityLinker.Key)
-                                    AnimationControl.SetFlag(CType(Me._entity, Game.Animation.EntityHolder).Value, False, AnimationControl.Key)
-                                    HotkeyBinder.Bind(CType(Me._entity, Game.Animation.EntityHolder).Value, 0, HotkeyBinder.Key)
-                                    If Not ObjectChecks.Exists(CType(Me._pendingTarget, Game.Animation.EntityHolder).Value, ObjectChecks.Key) Then
-                                        AnimationControl.SetFlag(CType(Me._pendingTarget, Game.Animation.EntityHolder).Value, True, AnimationControl.Key)
+                                If EntityChecks.IsValid(CType(CType(Me._pendingTarget, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), EntityChecks.Key) AndAlso EntityChecks.IsValid(CType(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), EntityChecks.Key) Then
+                                    EntityPairing.Bind(CType(Me._pendingTarget, Game.Animation.EntityHolder).HeldEntity, CType(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), 0, EntityPairing.Key)
+                                    EntityLinker.Attach(CType(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), CType(Me._targetEntity, GTA.Entity), 0, BoneLookup.GetIndex(Me._targetEntity, GTA.Bone.SKEL_R_Hand, BoneLookup.Key), New GTA.Math.Vector3(0.122F, -0.005F, -0.022F), New GTA.Math.Vector3(235.7F, 169.0F, -23.8F), False, False, False, True, True, False, EntityLinker.Key)
+                                    AnimationControl.SetFlag(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, False, AnimationControl.Key)
+                                    HotkeyBinder.Bind(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, 0, HotkeyBinder.Key)
+                                    If Not ObjectChecks.Exists(CType(Me._pendingTarget, Game.Animation.EntityHolder).HeldEntity, ObjectChecks.Key) Then
+                                        AnimationControl.SetFlag(CType(Me._pendingTarget, Game.Animation.EntityHolder).HeldEntity, True, AnimationControl.Key)
                                     End If
                                     ObjectChecks.Exists(Me._targetEntity, ObjectChecks.Key)
-                                    Me._pendingTask = CType(CType(Me._entity, Game.Animation.EntityHolder).Value, GTA.Prop)
+                                    Me._pendingTask = CType(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, GTA.Prop)
                                     ' _level is reset to 1 and both timestamps are set to the same
                                     ' instant, so _fallStart and _deadline begin with zero
                                     ' elapsed.
@@ -209,7 +209,7 @@ Namespace App
                             ' Level is not changed here. After 200 ms the Secondary signal is sent
                             ' on every tick: False while both holders are valid and the filter
                             ' matches, True otherwise.
-                            If EntityChecks.IsValid(CType(CType(Me._pendingTarget, Game.Animation.EntityHolder).Value, GTA.Entity), EntityChecks.Key) AndAlso EntityChecks.IsValid(CType(CType(Me._entity, Game.Animation.EntityHolder).Value, GTA.Entity), EntityChecks.Key) AndAlso EntityFilter.Matches(CType(Me._entity, Game.Animation.EntityHolder).Value, CType(Me._targetEntity, GTA.Entity), EntityFilter.Key) Then
+                            If EntityChecks.IsValid(CType(CType(Me._pendingTarget, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), EntityChecks.Key) AndAlso EntityChecks.IsValid(CType(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), EntityChecks.Key) AndAlso EntityFilter.Matches(CType(Me._entity, Game.Animation.EntityHolder).HeldEntity, CType(Me._targetEntity, GTA.Entity), EntityFilter.Key) Then
                                 Dispatcher.Signal(Me, False, Dispatcher.Secondary)
                             Else
                                 Dispatcher.Signal(Me, True, Dispatcher.Secondary)

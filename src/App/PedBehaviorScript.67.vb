@@ -5,13 +5,13 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class ChaseBehavior
                 Inherits StateBase
 
                 <MethodImpl(MethodImplOptions.NoInlining)>
-                Private Sub ProcessRagdollRecovery()
+                Friend Sub ProcessRagdollRecovery()
                     ' This runs before the stage switch on every call while Level is below 7,
                     ' including the call where stage 2 starts the animation and returns.
                     Dim shouldFace As Boolean = Level < 7 AndAlso Not PedQuery.Check(HeldEntity, PedQuery.Target)
@@ -37,12 +37,12 @@ Namespace App
                             End If
                             ' Blend speed scales with SpeedFactor: a factor of 1.5 gives 4.0 × 1.5
                             ' = 6.0. Playback starts at phase 0.228047511577606.
-                            PedAnimator.Play(CType(_targetEntity, GTA.Ped), TextTable.GetText(13486, TextTable.Source), TextTable.GetText(52344, TextTable.Source), 4.0 * CType(Context, PedContext).SpeedFactor, flags, False, 1.0, 0.228047511577606, True, "", -8.0, -1, False, PedAnimator.Target)
+                            PedAnimator.Play(CType(_targetEntity, GTA.Ped), TextTable.GetText(13486, TextTable.Source), TextTable.GetText(52344, TextTable.Source), 4.0 * CType(Context, PedContext).BlendSpeed, flags, False, 1.0, 0.228047511577606, True, "", -8.0, -1, False, PedAnimator.Target)
                             Return
                         End If
                         ' The rate is held at 0.1 × TimeFactor on every call while the stage
                         ' waits.
-                        EntityAnimator.SetValue(CType(_targetEntity, GTA.Entity), TextTable.GetText(13486, TextTable.Source), TextTable.GetText(52344, TextTable.Source), 0.1 * CType(Context, PedContext).TimeFactor, EntityAnimator.Target)
+                        EntityAnimator.SetValue(CType(_targetEntity, GTA.Entity), TextTable.GetText(13486, TextTable.Source), TextTable.GetText(52344, TextTable.Source), 0.1 * CType(Context, PedContext).BlendTarget, EntityAnimator.Target)
                         Dim advance As Boolean
                         ' Without IsActive2, or when the Holder04 check passes, the stage advances
                         ' at once. Otherwise it waits more than 300 after _lastUpdate, as last set
@@ -56,7 +56,7 @@ Namespace App
                         End If
                         If advance Then
                             Level = 3
-                            EntityAnimator.SetValue(CType(_targetEntity, GTA.Entity), TextTable.GetText(13486, TextTable.Source), TextTable.GetText(52344, TextTable.Source), 0.1 * CType(Context, PedContext).TimeFactor, EntityAnimator.Target)
+                            EntityAnimator.SetValue(CType(_targetEntity, GTA.Entity), TextTable.GetText(13486, TextTable.Source), TextTable.GetText(52344, TextTable.Source), 0.1 * CType(Context, PedContext).BlendTarget, EntityAnimator.Target)
                             ' Resets the timer so stage 3 measures its wait from here.
                             _lastUpdate = ClockHelper.GetNow(ClockHelper.NowSource)
                         End If
@@ -74,13 +74,13 @@ Namespace App
                         Dim ready As Boolean = TimeSpanMath.Total(elapsed, TimeSpanMath.TotalTarget) > 125.0 * Holder26.GetValue(Context, Holder26.Holder26Slot01)
                         If ready Then
                             Level = 4
-                            EntityAnimator.SetValue(CType(_targetEntity, GTA.Entity), TextTable.GetText(13486, TextTable.Source), TextTable.GetText(52344, TextTable.Source), 0.9 * CType(Context, PedContext).TimeFactor, EntityAnimator.Target)
+                            EntityAnimator.SetValue(CType(_targetEntity, GTA.Entity), TextTable.GetText(13486, TextTable.Source), TextTable.GetText(52344, TextTable.Source), 0.9 * CType(Context, PedContext).BlendTarget, EntityAnimator.Target)
                             ' Level becomes 4 even when the prop no longer exists. In that case it
                             ' is simply not attached.
-                            If EntityChecker.Exists(CType(CType(_entity, Game.Animation.EntityHolder).Value, GTA.Entity), EntityChecker.Target) Then
-                                EntityLinker.Attach(CType(CType(_entity, Game.Animation.EntityHolder).Value, GTA.Entity), CType(_targetEntity, GTA.Entity), 0, BoneIndex.GetIndex(_targetEntity, GTA.Bone.SKEL_R_Hand, BoneIndex.Target), New Vector3(0.122F, -0.005F, -0.022F), New Vector3(235.7F, 169.0F, -23.8F), False, False, False, True, True, False, EntityLinker.Target)
-                                AnimationControl.SetState(CType(_entity, Game.Animation.EntityHolder).Value, False, AnimationControl.Target)
-                                HotkeyBinder.Bind(CType(_entity, Game.Animation.EntityHolder).Value, 0, HotkeyBinder.Target)
+                            If EntityChecker.Exists(CType(CType(_entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), EntityChecker.Target) Then
+                                EntityLinker.Attach(CType(CType(_entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), CType(_targetEntity, GTA.Entity), 0, Global.BoneIndex.GetIndex(_targetEntity, GTA.Bone.SKEL_R_Hand, Global.BoneIndex.Target), New Vector3(0.122F, -0.005F, -0.022F), New Vector3(235.7F, 169.0F, -23.8F), False, False, False, True, True, False, EntityLinker.Target)
+                                AnimationControl.SetState(CType(_entity, Game.Animation.EntityHolder).HeldEntity, False, AnimationControl.Target)
+                                HotkeyBinder.Bind(CType(_entity, Game.Animation.EntityHolder).HeldEntity, 0, HotkeyBinder.Target)
                                 ObjectChecks.Check(_targetEntity, ObjectChecks.Target)
                             End If
                         End If
@@ -94,7 +94,7 @@ Namespace App
                             EntityActions.Apply(HeldEntity, FloatMath.Multiply(VectorFactory.Create(VectorFactory.SourceB), 1.0F, FloatMath.Target), EntityActions.TargetA)
                             ' HeldEntity is attached to the prop at bone 24817 with zero offset
                             ' and rotation.
-                            EntityAttacher.Attach(CType(HeldEntity, GTA.Entity), CType(CType(_entity, Game.Animation.EntityHolder).Value, GTA.Entity), 24817, 0, New Vector3(), New Vector3(), New Vector3(), False, 0.0, False, False, False, 0, EntityAttacher.Target)
+                            EntityAttacher.Attach(CType(HeldEntity, GTA.Entity), CType(CType(_entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), 24817, 0, New Vector3(), New Vector3(), New Vector3(), False, 0.0, False, False, False, 0, EntityAttacher.Target)
                             PedTasks2.Run(CType(HeldEntity, GTA.Ped), PedTasks2.TargetA)
                             BlipApi.Show(BlipFactory.Create(HashBuilder.Create(HashBuilder.Factory), TextTable.GetText(96698, TextTable.Source), BlipFactory.Target), CType(HeldEntity, GTA.Entity), False, 0.85, 150.0, False, False, 0.0, BlipApi.Target)
                             EffectSpawner2.Spawn(CType(HeldEntity, GTA.Entity), 57005, TextTable.GetText(54614, TextTable.Source), TextTable.GetText(20754, TextTable.Source), New Vector3(0.05F, 0.05F, 0.0F), New Vector3(90.0F, 0.0F, 0.0F), 1.0, 1.0, EffectSpawner2.Target)
@@ -153,17 +153,17 @@ Namespace App
                                 ' The prop moves back to the right hand only if both holders still
                                 ' exist. Otherwise _pendingTask, _level and the two times stay as
                                 ' they were.
-                                Dim bothExist As Boolean = EntityChecker.Exists(CType(CType(_pendingTarget, Game.Animation.EntityHolder).Value, GTA.Entity), EntityChecker.Target) AndAlso EntityChecker.Exists(CType(CType(_entity, Game.Animation.EntityHolder).Value, GTA.Entity), EntityChecker.Target)
+                                Dim bothExist As Boolean = EntityChecker.Exists(CType(CType(_pendingTarget, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), EntityChecker.Target) AndAlso EntityChecker.Exists(CType(CType(_entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), EntityChecker.Target)
                                 If bothExist Then
-                                    EntityDetacher.Apply(CType(_pendingTarget, Game.Animation.EntityHolder).Value, CType(CType(_entity, Game.Animation.EntityHolder).Value, GTA.Entity), 0, EntityDetacher.Target)
-                                    EntityLinker.Attach(CType(CType(_entity, Game.Animation.EntityHolder).Value, GTA.Entity), CType(_targetEntity, GTA.Entity), 0, BoneIndex.GetIndex(_targetEntity, GTA.Bone.SKEL_R_Hand, BoneIndex.Target), New Vector3(0.122F, -0.005F, -0.022F), New Vector3(235.7F, 169.0F, -23.8F), False, False, False, True, True, False, EntityLinker.Target)
-                                    AnimationControl.SetState(CType(_entity, Game.Animation.EntityHolder).Value, False, AnimationControl.Target)
-                                    HotkeyBinder.Bind(CType(_entity, Game.Animation.EntityHolder).Value, 0, HotkeyBinder.Target)
-                                    If Not ObjectChecks.Check(CType(_pendingTarget, Game.Animation.EntityHolder).Value, ObjectChecks.Target) Then
-                                        AnimationControl.SetState(CType(_pendingTarget, Game.Animation.EntityHolder).Value, True, AnimationControl.Target)
+                                    EntityDetacher.Apply(CType(_pendingTarget, Game.Animation.EntityHolder).HeldEntity, CType(CType(_entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), 0, EntityDetacher.Target)
+                                    EntityLinker.Attach(CType(CType(_entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), CType(_targetEntity, GTA.Entity), 0, Global.BoneIndex.GetIndex(_targetEntity, GTA.Bone.SKEL_R_Hand, Global.BoneIndex.Target), New Vector3(0.122F, -0.005F, -0.022F), New Vector3(235.7F, 169.0F, -23.8F), False, False, False, True, True, False, EntityLinker.Target)
+                                    AnimationControl.SetState(CType(_entity, Game.Animation.EntityHolder).HeldEntity, False, AnimationControl.Target)
+                                    HotkeyBinder.Bind(CType(_entity, Game.Animation.EntityHolder).HeldEntity, 0, HotkeyBinder.Target)
+                                    If Not ObjectChecks.Check(CType(_pendingTarget, Game.Animation.EntityHolder).HeldEntity, ObjectChecks.Target) Then
+                                        AnimationControl.SetState(CType(_pendingTarget, Game.Animation.EntityHolder).HeldEntity, True, AnimationControl.Target)
                                     End If
                                     ObjectChecks.Check(_targetEntity, ObjectChecks.Target)
-                                    _pendingTask = CType(CType(_entity, Game.Animation.EntityHolder).Value, GTA.Prop)
+                                    _pendingTask = CType(CType(_entity, Game.Animation.EntityHolder).HeldEntity, GTA.Prop)
                                     _level = 1
                                     ' _fallStart and _deadline both start at the same moment.
                                     _fallStart = ClockHelper.GetNow(ClockHelper.NowSource)
@@ -201,7 +201,7 @@ Namespace App
                         If ready Then
                             ' The handover counts only when both holders exist and the prop passes
                             ' the filter against _targetEntity.
-                            Dim handedOver As Boolean = EntityChecker.Exists(CType(CType(_pendingTarget, Game.Animation.EntityHolder).Value, GTA.Entity), EntityChecker.Target) AndAlso EntityChecker.Exists(CType(CType(_entity, Game.Animation.EntityHolder).Value, GTA.Entity), EntityChecker.Target) AndAlso EntityFilter.Check(CType(_entity, Game.Animation.EntityHolder).Value, CType(_targetEntity, GTA.Entity), EntityFilter.Target)
+                            Dim handedOver As Boolean = EntityChecker.Exists(CType(CType(_pendingTarget, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), EntityChecker.Target) AndAlso EntityChecker.Exists(CType(CType(_entity, Game.Animation.EntityHolder).HeldEntity, GTA.Entity), EntityChecker.Target) AndAlso EntityFilter.Check(CType(_entity, Game.Animation.EntityHolder).HeldEntity, CType(_targetEntity, GTA.Entity), EntityFilter.Target)
                             If handedOver Then
                                 ' The flag passed to Finish is the negation of handedOver: False
                                 ' on success and True otherwise.

@@ -6,7 +6,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class ChaseBehavior
                 Inherits StateBase
@@ -38,7 +38,7 @@ Namespace App
                     Dim isIdle As Boolean = Not ActionCheck.IsBusy(HeldEntity, ActionCheck.Token)
                     If isIdle Then
                         PedRagdoll.Start(CType(HeldEntity, Ped), 2000, 2000, Global.Game.Animation.TRagdollType.arms_windMill, True, True, False, PedRagdoll.Token)
-                        EntityAttach.Attach(CType(HeldEntity, Entity), CType(DirectCast(_entity, Global.Game.Animation.EntityHolder).Entity, Entity), 0, 0, New Vector3(), New Vector3(), New Vector3(), True, 0.0, False, False, False, 0, EntityAttach.Token)
+                        EntityAttach.Attach(CType(HeldEntity, Entity), CType(DirectCast(_entity, Global.Game.Animation.EntityHolder).HeldEntity, Entity), 0, 0, New Vector3(), New Vector3(), New Vector3(), True, 0.0, False, False, False, 0, EntityAttach.Token)
                         Return
                     End If
 
@@ -223,7 +223,7 @@ Namespace App
                 End Sub
 
                 <MethodImpl(MethodImplOptions.NoInlining)>
-                Public Overrides Sub ź̏3(ByRef target As Entity, Optional position As Vector3 = Nothing, Optional enable As Boolean = True)
+                Public Overrides Sub AcquireTarget(ByRef target As Entity, Optional position As Vector3 = Nothing, Optional enable As Boolean = True)
                     ' _targetEntity is refreshed from the context on every call, and
                     ' StateHooks.Begin runs even when the state is already active.
                     _targetEntity = DirectCast(Context, PedContext).Target
@@ -315,7 +315,7 @@ Namespace App
                 End Function
 
                 <MethodImpl(MethodImplOptions.NoInlining)>
-                Public Overrides Function á̏6() As Boolean
+                Public Overrides Function IsOverdue() As Boolean
                     Dim isReady As Boolean
                     ' Levels 1 to 4 are never ready. Above 4, the elapsed time since
                     ' _lastSwitchTime must exceed Priority. For example, with Priority 500, 501 ms
@@ -338,7 +338,7 @@ Namespace App
                 End Function
 
                 <MethodImpl(MethodImplOptions.NoInlining)>
-                Public Overrides Function ź̏7() As Boolean
+                Public Overrides Function IsRunning() As Boolean
                     ' Level 1, set when a target is taken, is not yet busy.
                     Dim isBusy As Boolean = Level > 1
                     Return isBusy
@@ -351,8 +351,8 @@ Namespace App
                     ' under FlagC. It also needs the state to be idle, so any non-zero Level gives
                     ' False.
                     If HeldPed IsNot Nothing AndAlso
-                       EntityChecks.Check(CType(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, Entity), EntityChecks.FlagA) AndAlso
-                       EntityFilter.Matches(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, CType(_targetEntity, Entity), EntityFilter.FlagC) Then
+                       EntityChecks.Check(CType(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, Entity), EntityChecks.FlagA) AndAlso
+                       EntityFilter.Matches(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, CType(_targetEntity, Entity), EntityFilter.FlagC) Then
                         result = Level = 0
                     Else
                         result = False
@@ -419,8 +419,8 @@ Namespace App
 
                     ' This path requires HeldPed to be set. It clears HeldPed but leaves Level as
                     ' it was.
-                    EntityCleanup.Remove(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, EntityCleanup.Token)
-                    Drawer.Draw(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, VectorFactory.Create(VectorFactory.VecB), VectorOps.Add(VectorFactory.Create(VectorFactory.VecD), VectorFactory.Create(VectorFactory.VecE), VectorOps.Token), Drawer.Token)
+                    EntityCleanup.Remove(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, EntityCleanup.Token)
+                    Drawer.Draw(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, VectorFactory.Create(VectorFactory.VecB), VectorOps.Add(VectorFactory.Create(VectorFactory.VecD), VectorFactory.Create(VectorFactory.VecE), VectorOps.Token), Drawer.Token)
                     Dispatcher.Dispatch(Me, False, Dispatcher.FlagC)
                     HeldPed = Nothing
                 End Sub

@@ -3,13 +3,13 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Public Class AimTask
                 Inherits StateBase
 
                 <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
-                Public Overrides Sub Ý̏4()
+                Public Overrides Sub UpdateTarget()
                     Dim currentTime As DateTime
                     Dim elapsed As TimeSpan
                     Dim effectPosition As GTA.Math.Vector3
@@ -28,11 +28,11 @@ Namespace App
 
                     ' This polls the record created in stage 50. Clearing IsTriggered makes each
                     ' trigger produce one burst, and nothing runs once the record reports IsDone.
-                    If _cachedEntity IsNot Nothing AndAlso Not DirectCast(_cachedEntity, Game.Animation.BlipRecord).IsDone Then
-                        If DirectCast(_cachedEntity, Game.Animation.BlipRecord).IsTriggered Then
-                            DirectCast(_cachedEntity, Game.Animation.BlipRecord).IsTriggered = False
+                    If _cachedEntity IsNot Nothing AndAlso Not DirectCast(_cachedEntity, Game.Animation.BlipRecord).IsFinished Then
+                        If DirectCast(_cachedEntity, Game.Animation.BlipRecord).IsPending Then
+                            DirectCast(_cachedEntity, Game.Animation.BlipRecord).IsPending = False
 
-                            If HeldPed IsNot Nothing AndAlso EntityChecker.Exists(DirectCast(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, GTA.Entity), EntityChecker.ExistsSource) Then
+                            If HeldPed IsNot Nothing AndAlso EntityChecker.Exists(DirectCast(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, GTA.Entity), EntityChecker.ExistsSource) Then
                                 currentTime = ClockHelper.GetNow(ClockHelper.NowSource)
                                 elapsed = TimeMath.Subtract(currentTime, _cooldownStart, TimeMath.SubtractSource)
 
@@ -43,13 +43,13 @@ Namespace App
                                     _cooldownStart = ClockHelper.GetNow(ClockHelper.NowSource)
 
                                     If ModelLoader.IsReady(ModelLoader.IsReadySource) Then
-                                        effectPosition = PositionReader.GetPosition(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, PositionReader.PositionSource)
+                                        effectPosition = PositionReader.GetPosition(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, PositionReader.PositionSource)
                                         ' The three spawns share one transformed position. They
                                         ' differ only in the first text id and the rotation (-90
                                         ' or 90 on X).
-                                        ExplosionSpawner.Spawn(DirectCast(Game.Animation.PlayerPed, GTA.Entity), TextTable.GetText(96062, TextTable.TextSource), TextTable.GetText(20754, TextTable.TextSource), VectorMath.Transform(effectPosition, VectorMath.SecondTransform), New GTA.Math.Vector3(-90.0F, 0.0F, 0.0F), 1.0, 1.0, ExplosionSpawner.SpawnSource)
-                                        ExplosionSpawner.Spawn(DirectCast(Game.Animation.PlayerPed, GTA.Entity), TextTable.GetText(96062, TextTable.TextSource), TextTable.GetText(20754, TextTable.TextSource), VectorMath.Transform(effectPosition, VectorMath.SecondTransform), New GTA.Math.Vector3(90.0F, 0.0F, 0.0F), 1.0, 1.0, ExplosionSpawner.SpawnSource)
-                                        ExplosionSpawner.Spawn(DirectCast(Game.Animation.PlayerPed, GTA.Entity), TextTable.GetText(54590, TextTable.TextSource), TextTable.GetText(20754, TextTable.TextSource), VectorMath.Transform(effectPosition, VectorMath.SecondTransform), New GTA.Math.Vector3(90.0F, 0.0F, 0.0F), 1.0, 1.0, ExplosionSpawner.SpawnSource)
+                                        ExplosionSpawner.Spawn(DirectCast(Game.Animation.EffectAnchor, GTA.Entity), TextTable.GetText(96062, TextTable.TextSource), TextTable.GetText(20754, TextTable.TextSource), VectorMath.Transform(effectPosition, VectorMath.SecondTransform), New GTA.Math.Vector3(-90.0F, 0.0F, 0.0F), 1.0, 1.0, ExplosionSpawner.SpawnSource)
+                                        ExplosionSpawner.Spawn(DirectCast(Game.Animation.EffectAnchor, GTA.Entity), TextTable.GetText(96062, TextTable.TextSource), TextTable.GetText(20754, TextTable.TextSource), VectorMath.Transform(effectPosition, VectorMath.SecondTransform), New GTA.Math.Vector3(90.0F, 0.0F, 0.0F), 1.0, 1.0, ExplosionSpawner.SpawnSource)
+                                        ExplosionSpawner.Spawn(DirectCast(Game.Animation.EffectAnchor, GTA.Entity), TextTable.GetText(54590, TextTable.TextSource), TextTable.GetText(20754, TextTable.TextSource), VectorMath.Transform(effectPosition, VectorMath.SecondTransform), New GTA.Math.Vector3(90.0F, 0.0F, 0.0F), 1.0, 1.0, ExplosionSpawner.SpawnSource)
                                     End If
                                 End If
                             End If
@@ -105,7 +105,7 @@ Namespace App
                                     End If
                                 ElseIf ActionCheck.Check(DirectCast(Context, PedContext).Data, ActionCheck.FirstCheck) Then
                                     Level = 2
-                                    FollowTasks.Follow(DirectCast(Context, PedContext).Owner, DirectCast(HeldEntity, GTA.Entity), False, FollowTasks.FollowSource)
+                                    FollowTasks.Invoke(DirectCast(Context, PedContext).Owner, DirectCast(HeldEntity, GTA.Entity), False, FollowTasks.FollowSource)
                                     _lastChangeTime = ClockHelper.GetNow(ClockHelper.NowSource)
                                 Else
                                     Level = 3
@@ -149,7 +149,7 @@ Namespace App
                                 ' Stage 10 keeps replaying the clip on every call until the check
                                 ' at 1.0 passes. After that it moves to stage 11 and sets the clip
                                 ' speed to 1.2.
-                                If Not EntityCheck.AnimCheck(DirectCast(_targetEntity, GTA.Entity), TextTable.GetText(14694, TextTable.TextSource), TextTable.GetText(96300, TextTable.TextSource), 1.0, EntityCheck.AnimCheckSource) Then
+                                If Not EntityCheck.Check(DirectCast(_targetEntity, GTA.Entity), TextTable.GetText(14694, TextTable.TextSource), TextTable.GetText(96300, TextTable.TextSource), 1.0, EntityCheck.AnimCheckSource) Then
                                     flags = Game.Animation.animFlags.unk2_air
 
                                     If DirectCast(Context, PedContext).IsActive2 Then
@@ -173,15 +173,15 @@ Namespace App
                                 ' fails. Stage 12 checks the same clip at 0.3367, so the two
                                 ' thresholds must stay in this order or stage 12 would finish at
                                 ' once.
-                                If Not EntityCheck.AnimCheck(DirectCast(_targetEntity, GTA.Entity), TextTable.GetText(14694, TextTable.TextSource), TextTable.GetText(96300, TextTable.TextSource), 0.316659958347678, EntityCheck.AnimCheckSource) Then
+                                If Not EntityCheck.Check(DirectCast(_targetEntity, GTA.Entity), TextTable.GetText(14694, TextTable.TextSource), TextTable.GetText(96300, TextTable.TextSource), 0.316659958347678, EntityCheck.AnimCheckSource) Then
                                     Level = 12
-                                    EntityCleanup.Release(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, EntityCleanup.ReleaseSource)
+                                    EntityCleanup.Release(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, EntityCleanup.ReleaseSource)
                                     direction = GeometryHelper.ToDirection(HeadingGetter.GetHeading(_targetEntity, HeadingGetter.HeadingSource), GeometryHelper.DirectionSource)
                                     ' The push comes from the target's heading. A unit direction
                                     ' of (0, 1, 0) gives (0, 10, 0) here with 250 on SKEL_ROOT,
                                     ' and (0, 5, 0) for the draw call below.
-                                    AttachmentFactory.Apply(DirectCast(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, GTA.Entity), FloatMath.Scale(direction, 10.0F, FloatMath.ScaleSource), 250, GTA.Bone.SKEL_ROOT, "", AttachmentFactory.ApplySource)
-                                    Drawer.Draw(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, FloatMath.Scale(direction, 5.0F, FloatMath.ScaleSource), VectorOps.Combine(VectorFactory.Create(VectorFactory.FirstSource), VectorFactory.Create(VectorFactory.SecondSource), VectorOps.SecondOperation), Drawer.DrawSource)
+                                    AttachmentFactory.Apply(DirectCast(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, GTA.Entity), FloatMath.Scale(direction, 10.0F, FloatMath.ScaleSource), 250, GTA.Bone.SKEL_ROOT, "", AttachmentFactory.ApplySource)
+                                    Drawer.Draw(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, FloatMath.Scale(direction, 5.0F, FloatMath.ScaleSource), VectorOps.Combine(VectorFactory.Create(VectorFactory.FirstSource), VectorFactory.Create(VectorFactory.SecondSource), VectorOps.SecondOperation), Drawer.DrawSource)
                                     _lastChangeTime = ClockHelper.GetNow(ClockHelper.NowSource)
                                 End If
 
@@ -190,7 +190,7 @@ Namespace App
                                     Holder04.Invoke(Context, Holder04.Holder04Slot14)
                                 End If
 
-                                If Not EntityCheck.AnimCheck(DirectCast(_targetEntity, GTA.Entity), TextTable.GetText(14694, TextTable.TextSource), TextTable.GetText(96300, TextTable.TextSource), 0.336659958347678, EntityCheck.AnimCheckSource) Then
+                                If Not EntityCheck.Check(DirectCast(_targetEntity, GTA.Entity), TextTable.GetText(14694, TextTable.TextSource), TextTable.GetText(96300, TextTable.TextSource), 0.336659958347678, EntityCheck.AnimCheckSource) Then
                                     Dispatcher.Finish(Me, False, Dispatcher.FinishSource)
                                 End If
 
@@ -204,7 +204,7 @@ Namespace App
                             Case 50
                                 Level = 51
                                 DirectCast(Context, PedContext).IsBlended = True
-                                DirectCast(DirectCast(Context, PedContext).Data, Grabbing.GrabController).Target = DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity
+                                DirectCast(DirectCast(Context, PedContext).Data, Grabbing.GrabController).Target = DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee
 
                                 If EntityChecker.Exists(DirectCast(HeldEntity, GTA.Entity), EntityChecker.ExistsSource) Then
                                     ChaseTasks.GoToEntity(DirectCast(Context, PedContext).Data, DirectCast(HeldEntity, GTA.Entity), 3.0 * DirectCast(DirectCast(Context, PedContext).Config, PedSettings).Weight, Chance.NextValue(PedBehaviorScript.ChannelHandle, Chance.NextValueSource) < 0.5, True, 200, New GTA.Math.Vector3(), ChaseTasks.GoToEntitySource)
@@ -215,10 +215,10 @@ Namespace App
                                 ' This record drives the effect bursts at the top of the method.
                                 ' It is also added to TrackedRecords, which is shared by the whole
                                 ' script.
-                                _cachedEntity = New Game.Animation.BlipRecord(DirectCast(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, GTA.Entity), DirectCast(_targetEntity, GTA.Ped))
+                                _cachedEntity = New Game.Animation.BlipRecord(DirectCast(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, GTA.Entity), DirectCast(_targetEntity, GTA.Ped))
                                 DirectCast(_cachedEntity, Game.Animation.BlipRecord).Range = 25.0
                                 DirectCast(_cachedEntity, Game.Animation.BlipRecord).Scale = 1.0
-                                DirectCast(_cachedEntity, Game.Animation.BlipRecord).Interval = 0.25
+                                DirectCast(_cachedEntity, Game.Animation.BlipRecord).Rate = 0.25
                                 PedBehaviorScript.TrackedRecords.Add(DirectCast(_cachedEntity, Game.Animation.BlipRecord))
                                 _lastChangeTime = ClockHelper.GetNow(ClockHelper.NowSource)
 

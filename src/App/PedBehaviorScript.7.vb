@@ -6,7 +6,7 @@ Namespace App
         ''' This undoes the sequence: it stops the animations and releases RouteHandle, but only
         ''' when a stage is in progress.
         ''' </summary>
-        Private Sub ProcessStageLogic()
+        Friend Sub ProcessStageLogic()
             ' ModeIndex is zeroed first, so this cleanup runs once per sequence even if called
             ' again.
             If ModeIndex > 0 Then
@@ -31,7 +31,7 @@ Namespace App
         ''' This is called once per tick. It checks the timeout first and then advances the staged
         ''' sequence held in ModeIndex.
         ''' </summary>
-        Private Sub ProcessEncounter()
+        Friend Sub ProcessEncounter()
             Dim ped As GTA.Ped
             Dim currentTime As Date
             Dim elapsed As TimeSpan
@@ -118,7 +118,7 @@ Namespace App
                         ' The loop runs inclusive of 360, so it spawns 9 times, and the 0 and 360
                         ' rotations coincide.
                         For angle As Double = 0 To 360 Step 45
-                            ExplosionSpawner.izz(Game.Animation.cxf, HashLookup.iaj(20726, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(VectorOps.isl(EntityPosition.iib(ped, EntityPosition.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 0.5F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New GTA.Math.Vector3(90.0F, CSng(angle), 0.0F), 2.0, 1.0, ExplosionSpawner.izy)
+                            ExplosionSpawner.izz(Game.Animation.EffectAnchor, HashLookup.iaj(20726, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(VectorOps.isl(EntityPosition.iib(ped, EntityPosition.iht), FloatMath.isf(VectorFactory.imi(VectorFactory.ilt), 0.5F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New GTA.Math.Vector3(90.0F, CSng(angle), 0.0F), 2.0, 1.0, ExplosionSpawner.izy)
                         Next
                     End If
                 Case 2
@@ -135,7 +135,7 @@ Namespace App
                                 For flameAngle As Double = 0 To 360 Step 45
                                     ' Here the flames sit at the hit point, and each one is
                                     ' rotated on X by flameAngle.
-                                    ExplosionSpawner.izz(Game.Animation.cxf, HashLookup.iaj(20726, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(DistanceHelper.izb(hit, DistanceHelper.iyz), VectorMath.iyp), New GTA.Math.Vector3(CSng(flameAngle), 180.0F, 0.0F), 2.0, 1.0, ExplosionSpawner.izy)
+                                    ExplosionSpawner.izz(Game.Animation.EffectAnchor, HashLookup.iaj(20726, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(DistanceHelper.izb(hit, DistanceHelper.iyz), VectorMath.iyp), New GTA.Math.Vector3(CSng(flameAngle), 180.0F, 0.0F), 2.0, 1.0, ExplosionSpawner.izy)
                                 Next
                             End If
                         End If

@@ -5,7 +5,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Public Class AimTask
                 Inherits StateBase
@@ -17,7 +17,7 @@ Namespace App
                 ''' _lastChangeTime. The loop ends only at a Return, so every target state must lead
                 ''' to one.
                 ''' </summary>
-                Private Sub UpdateBleeding()
+                Friend Sub UpdateBleeding()
                     Dim bleeding As Boolean
                     Dim stageIs30 As Boolean
                     Dim notActive As Boolean
@@ -511,7 +511,7 @@ Namespace App
                                 DecalEmitter.juf(splatPosition, Game.Animation.TDecalTypes.porousPool_blood, 0.45, 0.45, 20.0, 1.0, 0.2, 0.01, 0.01, DecalEmitter.jue)
                                 If GetActiveState() Is Nothing Then state = 1 Else state = resumeState
                             Case 15
-                                ExplosionSpawner.izz(CType(Game.Animation.cxf, Entity), HashLookup.iaj(96062, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(splatPosition, VectorMath.iyp), New Vector3(0F, 0F, 0F), 1.0, 1.0, ExplosionSpawner.izy)
+                                ExplosionSpawner.izz(CType(Game.Animation.EffectAnchor, Entity), HashLookup.iaj(96062, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(splatPosition, VectorMath.iyp), New Vector3(0F, 0F, 0F), 1.0, 1.0, ExplosionSpawner.izy)
                                 state = 17
                             Case 6
                                 Return
@@ -543,7 +543,7 @@ Namespace App
                                 resumeState = 6
                                 state = 6
                             Case 13
-                                ExplosionSpawner.izz(CType(Game.Animation.cxf, Entity), HashLookup.iaj(96972, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(splatPosition, VectorMath.iyp), New Vector3(0F, 0F, 0F), 1.0, 1.0, ExplosionSpawner.izy)
+                                ExplosionSpawner.izz(CType(Game.Animation.EffectAnchor, Entity), HashLookup.iaj(96972, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(splatPosition, VectorMath.iyp), New Vector3(0F, 0F, 0F), 1.0, 1.0, ExplosionSpawner.izy)
                                 resumeState = 15
                                 state = 15
                             Case 7
@@ -580,7 +580,7 @@ Namespace App
                                 sa.jtc(EffectSpawner.iyj(CType(_targetEntity, Entity), 28422, HashLookup.iaj(96490, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), New Vector3(0.05F, 0F, 0F), New Vector3(0F, 0F, 0F), 0.35, 1.0, -1, Nothing, -1.0, -1.0, True, EffectSpawner.iyi), CType(_targetEntity, Entity), 1000, -1.0, -1.0, False, sa.jtb)
                                 state = 9
                             Case 14
-                                ExplosionSpawner.izz(CType(Game.Animation.cxf, Entity), HashLookup.iaj(96936, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(splatPosition, VectorMath.iyp), New Vector3(0F, 0F, 0F), 2.0, 1.0, ExplosionSpawner.izy)
+                                ExplosionSpawner.izz(CType(Game.Animation.EffectAnchor, Entity), HashLookup.iaj(96936, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(splatPosition, VectorMath.iyp), New Vector3(0F, 0F, 0F), 2.0, 1.0, ExplosionSpawner.izy)
                                 state = 13
                             Case 8
                                 AreaPush.lap(1, 0.05, EntityPosition.iib(_targetEntity, EntityPosition.iht), 20.0, AreaPush.lao)

@@ -2,13 +2,13 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Public Class AimTask
                 Inherits StateBase
 
                 ' Must be called each frame
-                Private Sub UpdateKnockdown()
+                Friend Sub UpdateKnockdown()
                     Dim flags As Game.Animation.animFlags
                     Dim currentTime As Date
                     Dim elapsed As TimeSpan
@@ -28,9 +28,9 @@ Namespace App
                                 ' With IsActive2 the raw flag value 48 replaces unk2_air.
                                 flags = CType(48, Game.Animation.animFlags)
                             End If
-                            PedAnimator.iyf(DirectCast(_targetEntity, GTA.Ped), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 4.0 * DirectCast(Context, PedContext).blk, flags, False, 1.0, 0.264384898543358, True, "", -8.0, -1, False, PedAnimator.iye)
+                            PedAnimator.iyf(DirectCast(_targetEntity, GTA.Ped), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 4.0 * DirectCast(Context, PedContext).BlendSpeed, flags, False, 1.0, 0.264384898543358, True, "", -8.0, -1, False, PedAnimator.iye)
                         Else
-                            EntityAnimator.iyn(DirectCast(_targetEntity, GTA.Entity), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 0.1 * DirectCast(Context, PedContext).blj, EntityAnimator.iyk)
+                            EntityAnimator.iyn(DirectCast(_targetEntity, GTA.Entity), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 0.1 * DirectCast(Context, PedContext).BlendTarget, EntityAnimator.iyk)
 
                             Dim finished As Boolean
                             ' Without IsActive2, or when llq returns True, level 4 ends at once;
@@ -46,7 +46,7 @@ Namespace App
 
                             If finished Then
                                 Level = 5
-                                EntityAnimator.iyn(DirectCast(_targetEntity, GTA.Entity), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 0.1 * DirectCast(Context, PedContext).blj, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(_targetEntity, GTA.Entity), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 0.1 * DirectCast(Context, PedContext).BlendTarget, EntityAnimator.iyk)
                                 ControllerSetup.kgo(DirectCast(DirectCast(Context, PedContext).Data, Grabbing.GrabController).Actor, ControllerSetup.kgc)
                                 ' Restarting the clock here makes level 5's 400 limit count from
                                 ' this transition, not from when level 4 began.
@@ -66,7 +66,7 @@ Namespace App
                             Level = 6
                             ' The same animation gets a new rate at each level: with blj = 1 that
                             ' is 0.1 in levels 4 and 5, then 1.3 in level 6 and 0.85 in level 7.
-                            EntityAnimator.iyn(DirectCast(_targetEntity, GTA.Entity), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 1.3 * DirectCast(Context, PedContext).blj, EntityAnimator.iyk)
+                            EntityAnimator.iyn(DirectCast(_targetEntity, GTA.Entity), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 1.3 * DirectCast(Context, PedContext).BlendTarget, EntityAnimator.iyk)
                         End If
 
                     ElseIf Level = 6 Then
@@ -77,7 +77,7 @@ Namespace App
                         ' 0.264384898543358 passed when level 4 starts the animation.
                         If Not EntityCheck.iyd(DirectCast(_targetEntity, GTA.Entity), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 0.364384898543358, EntityCheck.iyb) Then
                             Level = 7
-                            EntityAnimator.iyn(DirectCast(_targetEntity, GTA.Entity), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 0.85 * DirectCast(Context, PedContext).blj, EntityAnimator.iyk)
+                            EntityAnimator.iyn(DirectCast(_targetEntity, GTA.Entity), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 0.85 * DirectCast(Context, PedContext).BlendTarget, EntityAnimator.iyk)
                             EntityCleanup.jjg(HeldEntity, EntityCleanup.jjc)
                             PedRagdoll.jge(DirectCast(HeldEntity, GTA.Ped), 1000, 1000, CType(-666, Game.Animation.TRagdollType), True, True, False, PedRagdoll.jgd)
                             PedDamage.kmy(Context, DirectCast(HeldEntity, GTA.Ped), CInt(Fix(MathUtil2.igt(DirectCast(DirectCast(Context, PedContext).Config, PedSettings).FlapAmplitude, MathUtil2.ign))), Nothing, True, -1.0, PedDamage.kmw)
@@ -95,7 +95,7 @@ Namespace App
                                 ' HeldPed is kept only while its ChildEntity passes the iie check;
                                 ' otherwise it is released through Slot05 and cleared, so level 7
                                 ' never reattaches it.
-                                If Not EntityChecks.iio(DirectCast(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, GTA.Entity), EntityChecks.iie) AndAlso HeldPed IsNot Nothing Then
+                                If HeldPed IsNot Nothing AndAlso Not EntityChecks.iio(DirectCast(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, GTA.Entity), EntityChecks.iie) Then
                                     Holder27.lsf(HeldPed, Holder27.Holder27Slot05)
                                     HeldPed = Nothing
                                 End If
@@ -113,8 +113,8 @@ Namespace App
                         End If
                         ' This runs every frame of level 7, so the child entity is re-attached to
                         ' the target's right hand each frame rather than once.
-                        If HeldPed IsNot Nothing AndAlso EntityChecks.iio(DirectCast(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, GTA.Entity), EntityChecks.iie) Then
-                            EntityLinker.kir(DirectCast(DirectCast(HeldPed, PedTracking.PedSystem.LimbState.PedBodyParts.BoneAttachment).ChildEntity, GTA.Entity), DirectCast(_targetEntity, GTA.Entity), 0, BoneIndexer.kal(_targetEntity, GTA.Bone.SKEL_R_Hand, BoneIndexer.kak), New GTA.Math.Vector3(0.19F, 0.0F, 0.04F), New GTA.Math.Vector3(0.0F, 90.0F, -23.0F), False, False, False, True, True, False, EntityLinker.kiq)
+                        If HeldPed IsNot Nothing AndAlso EntityChecks.iio(DirectCast(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, GTA.Entity), EntityChecks.iie) Then
+                            EntityLinker.kir(DirectCast(DirectCast(HeldPed, Menu.ScriptHost.Incidents.PedEffects.BodyHit).Attachee, GTA.Entity), DirectCast(_targetEntity, GTA.Entity), 0, BoneIndexer.kal(_targetEntity, GTA.Bone.SKEL_R_Hand, BoneIndexer.kak), New GTA.Math.Vector3(0.19F, 0.0F, 0.04F), New GTA.Math.Vector3(0.0F, 90.0F, -23.0F), False, False, False, True, True, False, EntityLinker.kiq)
                         End If
                         If Not EntityCheck.iyd(DirectCast(_targetEntity, GTA.Entity), HashLookup.iaj(15128, HashLookup.iag), HashLookup.iaj(97042, HashLookup.iag), 0.574384898543358, EntityCheck.iyb) Then
                             ' Level 7 ends only through this dispatch; UpdateKnockdown sets no
@@ -125,7 +125,7 @@ Namespace App
                 End Sub
 
                 ' Must be called each frame
-                Private Sub UpdateGrab()
+                Friend Sub UpdateGrab()
                     Dim canGrab As Boolean
                     ' Both checks must pass on HeldEntity every frame; if either fails, the phase
                     ' stays unchanged and resumes when they pass again.
@@ -187,7 +187,7 @@ Namespace App
                     End If
                 End Sub
 
-                Public Sub Cleanup(ByVal releaseHeld As Boolean)
+                Public Overrides Sub Halt(ByVal releaseHeld As Boolean)
                     ' Level is the guard for the whole cleanup, so a second call after Level is 0
                     ' does nothing.
                     If Level > 0 Then
@@ -262,7 +262,7 @@ Namespace App
                     _aimPoint = Nothing
                 End Sub
 
-                Public Overrides Sub ẃ̏5(ByVal target As GTA.Entity, Optional ByVal position As GTA.Math.Vector3 = Nothing)
+                Public Overrides Sub Restart(ByVal target As GTA.Entity, Optional ByVal position As GTA.Math.Vector3 = Nothing)
                     Dim canStart As Boolean
                     ' A task already past level 0 ignores new targets; it must go back to 0
                     ' through Cleanup first.

@@ -6,7 +6,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class CoverTask
                 Inherits PedContext.StateBase
@@ -16,7 +16,7 @@ Namespace App
                 ''' strictly greater than Priority. With Priority at 5, a total of 6 starts it, but
                 ''' exactly 5 does not.
                 ''' </summary>
-                Public Overrides Function StartCondition() As Boolean
+                Public Overrides Function IsOverdue() As Boolean
                     Dim shouldStart As Boolean
                     If Level > 12 Then
                         Dim now As Date = Clock.GetNow(Clock.NowCall)
@@ -31,7 +31,7 @@ Namespace App
                 ''' <summary>
                 ''' Finishes as soon as Level passes 1, the same test ApproachPedTask uses.
                 ''' </summary>
-                Public Overrides Function FinishCondition() As Boolean
+                Public Overrides Function IsRunning() As Boolean
                     Return Level > 1
                 End Function
 
@@ -51,7 +51,7 @@ Namespace App
                 ''' The base slot runs first on every call. The block below runs only while Level is
                 ''' positive.
                 ''' </summary>
-                Public Overrides Sub Process(ByVal FollowMode As Boolean)
+                Public Overrides Sub Halt(ByVal FollowMode As Boolean)
                     Holder30.Invoke(Me, FollowMode, Holder30.Holder30Slot02)
 
                     If Level > 0 Then
@@ -101,15 +101,15 @@ Namespace App
                 ''' Starts only from Level 0. Begin moves Level to 1, so this cannot fire again
                 ''' mid-approach.
                 ''' </summary>
-                Public Overrides Function StartCondition() As Boolean
+                Public Overrides Function IsOverdue() As Boolean
                     Return Level = 0
                 End Function
 
-                Public Overrides Function FinishCondition() As Boolean
+                Public Overrides Function IsRunning() As Boolean
                     Return Level > 1
                 End Function
 
-                Public Overrides Sub Begin(ByRef entity As Entity, Optional ByVal position As Vector3 = Nothing, Optional ByVal resetState As Boolean = True)
+                Public Overrides Sub AcquireTarget(ByRef entity As Entity, Optional ByVal position As Vector3 = Nothing, Optional ByVal resetState As Boolean = True)
                     ' The target is read from Context before the base Begin and the checks below,
                     ' which all use it.
                     _target = CType(Context, PedContext).Target
@@ -163,7 +163,7 @@ Namespace App
                     _lastCheck = Clock.GetNow(Clock.NowCall)
                 End Sub
 
-                Public Overrides Sub Interrupt(ByVal source As Entity, Optional ByVal position As Vector3 = Nothing)
+                Public Overrides Sub Restart(ByVal source As Entity, Optional ByVal position As Vector3 = Nothing)
                     ' Only Levels 1 to 3 react. At 0 or 4 and above nothing changes.
                     Dim shouldFlee As Boolean = Level > 0 AndAlso Level < 4
 

@@ -5,7 +5,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class ApproachPedTask
                 Inherits StateBase
@@ -15,7 +15,7 @@ Namespace App
                 ''' stays in place for another call or sets the next Level and restarts _startedAt.
                 ''' </summary>
                 <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
-                Public Overrides Sub Ý̏4()
+                Public Overrides Sub UpdateTarget()
                     Dim now As DateTime
                     Dim elapsed As TimeSpan
                     Dim targetPosition As Vector3
@@ -62,17 +62,17 @@ Namespace App
 
                     If Level > 1 Then
                         now = ClockHelper.Invoke(ClockHelper.NowGetter)
-                        elapsed = TimeMath.Invoke(now, _startedAt, TimeMath.Subtract)
+                        elapsed = TimeMath.Invoke(now, _startedAt, TimeMath.SubtractCall)
                         ' From Level 2 on, more than 2000 ms since _startedAt ends the step
                         ' through the same Holder30 call used for a missing target. Level 3 is
                         ' exempt and uses its own timing below. Every phase change resets
                         ' _startedAt, so the limit applies to each phase separately.
-                        If Not (TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) <= 2000.0) AndAlso Level <> 3 Then
+                        If Not (TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) <= 2000.0) AndAlso Level <> 3 Then
                             Holder30.Invoke(Me, True, Holder30.Holder30Slot03)
                             Return
                         End If
                         DirectCast(Context, PedContext).IsBlended = True
-                        DirectCast(Context, PedContext).IsBusy = True
+                        DirectCast(Context, PedContext).IsCalm = True
                         DirectCast(Context, PedContext).IsLocked = True
                     End If
 
@@ -102,7 +102,7 @@ Namespace App
                             ' when NativeVisibility within 2.0 succeeds. Otherwise it keeps
                             ' calling Holder19, and a false result ends the step.
                             Level = 2
-                            Offset = FloatMath.Invoke(BoneOps.Invoke(HeldEntity, PositionReader.Invoke(_target, PositionReader.PositionGetter), BoneOps.Target), 1.15F, FloatMath.Multiply)
+                            Offset = FloatMath.Invoke(BoneOps.Invoke(HeldEntity, PositionReader.Invoke(_target, PositionReader.PositionGetter), BoneOps.OffsetFromWorld), 1.15F, FloatMath.Multiply)
 
                             If EntityChecker.Invoke(DirectCast(HeldEntity, Entity), EntityChecker.FirstCheck) Then
                                 EntityActions.Invoke(_target, PositionReader.Invoke(HeldEntity, PositionReader.SecondaryGetter), EntityActions.Target)
@@ -173,23 +173,23 @@ Namespace App
                         ' is set, or more than 2000 ms since Timestamp.
                         If moved Then
                             now = ClockHelper.Invoke(ClockHelper.NowGetter)
-                            elapsed = TimeMath.Invoke(now, _startedAt, TimeMath.Subtract)
-                            If Not (TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) <= 200.0) AndAlso _isFleeing Then
+                            elapsed = TimeMath.Invoke(now, _startedAt, TimeMath.SubtractCall)
+                            If Not (TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) <= 200.0) AndAlso _isFleeing Then
                                 advance = True
                             Else
                                 now = ClockHelper.Invoke(ClockHelper.NowGetter)
-                                elapsed = TimeMath.Invoke(now, Timestamp, TimeMath.Subtract)
-                                advance = TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 2000.0
+                                elapsed = TimeMath.Invoke(now, Timestamp, TimeMath.SubtractCall)
+                                advance = TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 2000.0
                             End If
                         End If
 
                         If advance Then
                             Level = 4
                             now = ClockHelper.Invoke(ClockHelper.NowGetter)
-                            elapsed = TimeMath.Invoke(now, _lastCheck, TimeMath.Subtract)
+                            elapsed = TimeMath.Invoke(now, _lastCheck, TimeMath.SubtractCall)
                             ' The second argument is the time since _lastCheck in seconds, so 1500
                             ' ms gives 1.5.
-                            _elapsed = MathUtil.Invoke(2.0, TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) / 1000.0, MathUtil.Target)
+                            _elapsed = MathUtil.Invoke(2.0, TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) / 1000.0, MathUtil.Target)
                             _startedAt = ClockHelper.Invoke(ClockHelper.NowGetter)
                         End If
 
@@ -245,8 +245,8 @@ Namespace App
                         ' limit.
                         Dim delay As Integer = 100
                         now = ClockHelper.Invoke(ClockHelper.NowGetter)
-                        elapsed = TimeMath.Invoke(now, _startedAt, TimeMath.Subtract)
-                        If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > delay Then
+                        elapsed = TimeMath.Invoke(now, _startedAt, TimeMath.SubtractCall)
+                        If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > delay Then
                             Level = 7
                             _startedAt = ClockHelper.Invoke(ClockHelper.NowGetter)
                             EntityAnimator.Invoke(DirectCast(_target, Entity), TextTable.Invoke(13486, TextTable.Target), TextTable.Invoke(52344, TextTable.Target), 2.0, EntityAnimator.FirstMode)
@@ -275,8 +275,8 @@ Namespace App
                         Dim finished As Boolean = True
                         If _isEngaged Then
                             now = ClockHelper.Invoke(ClockHelper.NowGetter)
-                            elapsed = TimeMath.Invoke(now, _startedAt, TimeMath.Subtract)
-                            finished = TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 600.0
+                            elapsed = TimeMath.Invoke(now, _startedAt, TimeMath.SubtractCall)
+                            finished = TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 600.0
                         End If
 
                         If finished Then
@@ -288,10 +288,10 @@ Namespace App
                     ElseIf Level = 8 Then
                         EntityActions.Invoke(_target, FloatMath.Invoke(VectorFactory.Invoke(VectorFactory.FirstVector), 2.0F, FloatMath.Multiply), EntityActions.Target)
                         now = ClockHelper.Invoke(ClockHelper.NowGetter)
-                        elapsed = TimeMath.Invoke(now, _startedAt, TimeMath.Subtract)
+                        elapsed = TimeMath.Invoke(now, _startedAt, TimeMath.SubtractCall)
                         ' This is the only exit that passes False to Holder30. The missing-target,
                         ' failed-approach and timeout exits all pass True.
-                        If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMilliseconds) > 300.0 Then
+                        If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 300.0 Then
                             Holder30.Invoke(Me, False, Holder30.Holder30Slot03)
                         End If
                     End If

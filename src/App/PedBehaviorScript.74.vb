@@ -2,7 +2,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class ApproachPedTask
                 Inherits StateBase
@@ -46,7 +46,7 @@ Namespace App
                         ' The check comes after the increment, so angles 0, 45 ... 360 give nine
                         ' flame spawns, and 0 and 360 overlap.
                         Do
-                            ExplosionSpawner.izz(CType(Game.Animation.cxf, GTA.Entity), TextTable.iaj(20726, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(VectorOps.isl(handPosition, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.15F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New GTA.Math.Vector3(90.0F, CSng(angle), 0.0F), 3 * _elapsed, 1, ExplosionSpawner.izy)
+                            ExplosionSpawner.izz(CType(Game.Animation.EffectAnchor, GTA.Entity), TextTable.iaj(20726, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(VectorOps.isl(handPosition, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.15F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New GTA.Math.Vector3(90.0F, CSng(angle), 0.0F), 3 * _elapsed, 1, ExplosionSpawner.izy)
                             angle += 45
                         Loop Until angle > 360
                         ' Decal size grows with _elapsed. At 1.0 the burn mark is 2 by 2 and the
@@ -54,7 +54,7 @@ Namespace App
                         DecalEmitter.juf(handPosition, Game.Animation.TDecalTypes.burn4, 2 * _elapsed, 2 * _elapsed, 20, 1, 0.1, 0.1, 0.1, DecalEmitter.jue)
                         DecalEmitter.juf(handPosition, Game.Animation.TDecalTypes.bang_concrete_bang, 2.5 * _elapsed, 2.5 * _elapsed, 20, 1, 0.1, 0.1, 0.1, DecalEmitter.jue)
                         DecalEmitter.juf(handPosition, Game.Animation.TDecalTypes.bang_concrete_bang2, 2.5 * _elapsed, 2.5 * _elapsed, 20, 1, 0.1, 0.1, 0.1, DecalEmitter.jue)
-                        ExplosionSpawner.izz(CType(Game.Animation.cxf, GTA.Entity), TextTable.iaj(51876, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(VectorOps.isl(handPosition, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.25F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New GTA.Math.Vector3(0.0F, 0.0F, 0.0F), 4 * _elapsed, 1, ExplosionSpawner.izy)
+                        ExplosionSpawner.izz(CType(Game.Animation.EffectAnchor, GTA.Entity), TextTable.iaj(51876, TextTable.iag), TextTable.iaj(20754, TextTable.iag), VectorMath.iyt(VectorOps.isl(handPosition, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.25F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New GTA.Math.Vector3(0.0F, 0.0F, 0.0F), 4 * _elapsed, 1, ExplosionSpawner.izy)
                     End If
 
                     Dim shouldSkip As Boolean
@@ -205,9 +205,9 @@ Namespace App
                             Dim attachment As Game.Animation.AttachmentData = AttachmentFactory.khp(entity, force, 500, GTA.Bone.SKEL_ROOT, "", AttachmentFactory.kho)
                             ' This flag is set only when the value derived from force exceeds
                             ' AttackCount.
-                            attachment.ebv = VectorDistance2.jqe(force, VectorDistance2.jqd) > CType(CType(Context, PedContext).Config, PedSettings).AttackCount
-                            attachment.ecb = CType(CType(Context, PedContext).Config, PedSettings).ChargeTime
-                            attachment.ecc = CType(CType(Context, PedContext).Config, PedSettings).ComboIndex
+                            attachment.IsOverThreshold = VectorDistance2.jqe(force, VectorDistance2.jqd) > CType(CType(Context, PedContext).Config, PedSettings).AttackCount
+                            attachment.Charge = CType(CType(Context, PedContext).Config, PedSettings).ChargeTime
+                            attachment.Combo = CType(CType(Context, PedContext).Config, PedSettings).ComboIndex
                             attachment = Nothing
 
                             ' Occupants reuse the vehicle's force rather than one based on their
@@ -216,9 +216,9 @@ Namespace App
                                 PedRagdoll.jge(occupant, 2000, 2000, Game.Animation.TRagdollType.arms_windMill, True, True, False, PedRagdoll.jgd)
                                 Drawer.kly(occupant, FloatMath.isf(direction, 10.0F, FloatMath.ise), VectorOps.isl(VectorFactory.imi(VectorFactory.imf), VectorFactory.imi(VectorFactory.img), VectorOps.isj), Drawer.klx)
                                 Dim occupantAttachment As Game.Animation.AttachmentData = AttachmentFactory.khp(occupant, force, 500, GTA.Bone.SKEL_ROOT, "", AttachmentFactory.kho)
-                                occupantAttachment.ebv = VectorDistance2.jqe(force, VectorDistance2.jqd) > CType(CType(Context, PedContext).Config, PedSettings).AttackCount
-                                occupantAttachment.ecb = CType(CType(Context, PedContext).Config, PedSettings).ChargeTime
-                                occupantAttachment.ecc = CType(CType(Context, PedContext).Config, PedSettings).ComboIndex
+                                occupantAttachment.IsOverThreshold = VectorDistance2.jqe(force, VectorDistance2.jqd) > CType(CType(Context, PedContext).Config, PedSettings).AttackCount
+                                occupantAttachment.Charge = CType(CType(Context, PedContext).Config, PedSettings).ChargeTime
+                                occupantAttachment.Combo = CType(CType(Context, PedContext).Config, PedSettings).ComboIndex
                                 occupantAttachment = Nothing
                             Next
                         Catch ex As Exception

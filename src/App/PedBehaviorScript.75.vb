@@ -5,12 +5,12 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class ApproachPedTask
                 Inherits StateBase
 
-                Public Overrides Sub Ḱ̏8(force As Boolean)
+                Public Overrides Sub Halt(force As Boolean)
                     Holder30.lta(Me, force, Holder30.Holder30Slot02)
                     ' Holder30 runs on every call, but the teardown below runs only while Level is
                     ' above 0. Zeroing Level first makes a repeated call return early.
@@ -66,15 +66,15 @@ Namespace App
                     _isActive = first
                 End Sub
 
-                Public Overrides Function á̏6() As Boolean
+                Public Overrides Function IsOverdue() As Boolean
                     Return Level = 0
                 End Function
 
-                Public Overrides Function ź̏7() As Boolean
+                Public Overrides Function IsRunning() As Boolean
                     Return Level > 1
                 End Function
 
-                Public Overrides Sub ź̏3(ByRef target As Entity, Optional position As Vector3 = Nothing, Optional resetTask As Boolean = True)
+                Public Overrides Sub AcquireTarget(ByRef target As Entity, Optional position As Vector3 = Nothing, Optional resetTask As Boolean = True)
                     _target = CType(Context, PedContext).Target
                     IsArmed = False
                     zf.krn(Me, target, position, resetTask, zf.krl)
@@ -134,7 +134,7 @@ Namespace App
                     _lastCheckTime = ClockHelper.iat(ClockHelper.ias)
                 End Sub
 
-                Public Overrides Sub ẃ̏5(target As Entity, Optional position As Vector3 = Nothing)
+                Public Overrides Sub Restart(target As Entity, Optional position As Vector3 = Nothing)
                     Dim inRange As Boolean = Level > 0 AndAlso Level < 4
                     If inRange Then
                         _isAiming = True

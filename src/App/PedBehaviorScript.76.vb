@@ -4,7 +4,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits GTA.Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
         Partial Friend Class ActivePedState
             Inherits StateBase
@@ -15,7 +15,7 @@ Partial Public Class PedBehaviorScript
             ''' current stage only.
             ''' </summary>
             <MethodImpl(MethodImplOptions.NoInlining)>
-            Public Overrides Sub Ý̏4()
+            Public Overrides Sub UpdateTarget()
                 Holder12.lqh(Me, Holder12.Holder12Slot18)
                 ' _target is read again from the context on every tick, so a change of Target is
                 ' picked up before any check below.

@@ -7,7 +7,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
         Partial Friend Class ActivePedState
             Inherits StateBase
@@ -52,7 +52,7 @@ Partial Public Class PedBehaviorScript
                     For angle As Double = 0.0 To 360.0 Step 45.0
                         ' The scale follows blastSize: a size of 2 gives 10 and a size of 0.35
                         ' gives 1.75.
-                        ExplosionSpawner.izz(DirectCast(Game.Animation.cxf, Entity), HashLookup.iaj(20726, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(VectorOps.isl(handPos, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.15F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(90.0F, CSng(angle), 0.0F), 5.0 * blastSize, 1.0, ExplosionSpawner.izy)
+                        ExplosionSpawner.izz(DirectCast(Game.Animation.EffectAnchor, Entity), HashLookup.iaj(20726, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(VectorOps.isl(handPos, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.15F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(90.0F, CSng(angle), 0.0F), 5.0 * blastSize, 1.0, ExplosionSpawner.izy)
                     Next
 
                     DecalEmitter.juf(handPos, Game.Animation.TDecalTypes.burn4, 2.0 * blastSize, 2.0 * blastSize, 20.0, 1.0, 0.1, 0.1, 0.1, DecalEmitter.jue)
@@ -61,11 +61,11 @@ Partial Public Class PedBehaviorScript
 
                     ' The scale is offset by 0.25. A size of 2 gives 5.25 and a size of 0.35 gives
                     ' 0.3.
-                    ExplosionSpawner.izz(DirectCast(Game.Animation.cxf, Entity), HashLookup.iaj(51876, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(VectorOps.isl(handPos, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.25F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 3.0 * (blastSize - 0.25), 1.0, ExplosionSpawner.izy)
+                    ExplosionSpawner.izz(DirectCast(Game.Animation.EffectAnchor, Entity), HashLookup.iaj(51876, HashLookup.iag), HashLookup.iaj(20754, HashLookup.iag), VectorMath.iyt(VectorOps.isl(handPos, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.25F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 3.0 * (blastSize - 0.25), 1.0, ExplosionSpawner.izy)
 
                     ' This second burst is added only for sizes above 1.0.
                     If blastSize > 1.0 Then
-                        ExplosionSpawner.izz(DirectCast(Game.Animation.cxf, Entity), HashLookup.iaj(51906, HashLookup.iag), HashLookup.iaj(50148, HashLookup.iag), VectorMath.iyt(VectorOps.isl(handPos, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.25F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 1.0 * (blastSize - 0.25), 1.0, ExplosionSpawner.izy)
+                        ExplosionSpawner.izz(DirectCast(Game.Animation.EffectAnchor, Entity), HashLookup.iaj(51906, HashLookup.iag), HashLookup.iaj(50148, HashLookup.iag), VectorMath.iyt(VectorOps.isl(handPos, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.25F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 1.0 * (blastSize - 0.25), 1.0, ExplosionSpawner.izy)
                     End If
                 End If
 
@@ -77,7 +77,7 @@ Partial Public Class PedBehaviorScript
 
                 'The blast itself
                 nc.jad(VectorOps.isl(handPos, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.25F, FloatMath.ise), VectorOps.isj), Game.Animation.TExplosionType.Tanker, 0.1, 1.0, False, True, DirectCast(_target, Entity), nc.jac)
-                ya.klo(DirectCast(Game.Animation.cxf, Entity), HashLookup.iaj(53044, HashLookup.iag), HashLookup.iaj(12836, HashLookup.iag), VectorMath.iyt(VectorOps.isl(handPos, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.25F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 0.25, 1.0, False, 1000, DirectCast(_target, Entity), -1.0, -1.0, True, ya.kln)
+                ya.klo(DirectCast(Game.Animation.EffectAnchor, Entity), HashLookup.iaj(53044, HashLookup.iag), HashLookup.iaj(12836, HashLookup.iag), VectorMath.iyt(VectorOps.isl(handPos, FloatMath.isf(VectorFactory.imi(VectorFactory.ilv), 0.25F, FloatMath.ise), VectorOps.isj), VectorMath.iyp), New Vector3(0.0F, 0.0F, 0.0F), 0.25, 1.0, False, 1000, DirectCast(_target, Entity), -1.0, -1.0, True, ya.kln)
 
                 'Collect everything caught in the blast
                 Dim affected As New List(Of Entity)
@@ -169,9 +169,9 @@ Partial Public Class PedBehaviorScript
                         Dim push As Vector3 = FloatMath.isf(FloatMath.isf(FloatMath.isf(FloatMath.isf(direction, 45.0F, FloatMath.ise), CSng(blastSize), FloatMath.ise), CSng(forceScale), FloatMath.ise), CSng(MaxRange), FloatMath.ise)
 
                         Dim attachment As Game.Animation.AttachmentData = AttachmentFactory.khp(hit, push, CInt(MathUtil2.igt(500.0 * ActivityProbe.ktf(Context, hit, ActivityProbe.kte), MathUtil2.ign)), Bone.SKEL_ROOT, "", AttachmentFactory.kho)
-                        attachment.ebv = VectorDistance2.jqe(push, VectorDistance2.jqd) > DirectCast(DirectCast(Context, PedContext).Config, PedSettings).AttackCount
-                        attachment.ecb = DirectCast(DirectCast(Context, PedContext).Config, PedSettings).ChargeTime
-                        attachment.ecc = DirectCast(DirectCast(Context, PedContext).Config, PedSettings).ComboIndex
+                        attachment.IsOverThreshold = VectorDistance2.jqe(push, VectorDistance2.jqd) > DirectCast(DirectCast(Context, PedContext).Config, PedSettings).AttackCount
+                        attachment.Charge = DirectCast(DirectCast(Context, PedContext).Config, PedSettings).ChargeTime
+                        attachment.Combo = DirectCast(DirectCast(Context, PedContext).Config, PedSettings).ComboIndex
                         attachment = Nothing
 
                         'Peds inside a vehicle that was hit
@@ -180,9 +180,9 @@ Partial Public Class PedBehaviorScript
                             Drawer.kly(rider, FloatMath.isf(direction, 10.0F, FloatMath.ise), VectorOps.isl(VectorFactory.imi(VectorFactory.imf), VectorFactory.imi(VectorFactory.img), VectorOps.isj), Drawer.klx)
                             ' The duration is probed on the vehicle, hit, and not on the rider.
                             Dim riderAttachment As Game.Animation.AttachmentData = AttachmentFactory.khp(rider, push, CInt(MathUtil2.igt(500.0 * ActivityProbe.ktf(Context, hit, ActivityProbe.kte), MathUtil2.ign)), Bone.SKEL_ROOT, "", AttachmentFactory.kho)
-                            riderAttachment.ebv = VectorDistance2.jqe(push, VectorDistance2.jqd) > DirectCast(DirectCast(Context, PedContext).Config, PedSettings).AttackCount
-                            riderAttachment.ecb = DirectCast(DirectCast(Context, PedContext).Config, PedSettings).ChargeTime
-                            riderAttachment.ecc = DirectCast(DirectCast(Context, PedContext).Config, PedSettings).ComboIndex
+                            riderAttachment.IsOverThreshold = VectorDistance2.jqe(push, VectorDistance2.jqd) > DirectCast(DirectCast(Context, PedContext).Config, PedSettings).AttackCount
+                            riderAttachment.Charge = DirectCast(DirectCast(Context, PedContext).Config, PedSettings).ChargeTime
+                            riderAttachment.Combo = DirectCast(DirectCast(Context, PedContext).Config, PedSettings).ComboIndex
                             riderAttachment = Nothing
                         Next
                     Catch ex As Exception

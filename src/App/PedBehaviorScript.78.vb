@@ -5,14 +5,14 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class ActivePedState
                 Inherits StateBase
 
                 Private Shared _activeBehaviour As Object
 
-                Public Overrides Sub Ḱ̏8(value As Boolean)
+                Public Overrides Sub Halt(value As Boolean)
                     Holder30.lta(Me, value, Holder30.Holder30Slot02)
 
                     ' The reset runs only while Level > 0. The Holder30 call above runs on every
@@ -74,7 +74,7 @@ Namespace App
                     Diagnostics2.iad(Diagnostics2.hzk)
                 End Sub
 
-                Public Overrides Sub ẃ̏5(target As Entity, Optional offsetValue As Vector3 = Nothing)
+                Public Overrides Sub Restart(target As Entity, Optional offsetValue As Vector3 = Nothing)
                     Dim canStart As Boolean
 
                     ' A start is accepted only from Level 0, so calling this during a running
@@ -101,7 +101,7 @@ Namespace App
                     Return Level > 0
                 End Function
 
-                Public Overrides Function á̏6() As Boolean
+                Public Overrides Function IsOverdue() As Boolean
                     Dim result As Boolean
 
                     ' The elapsed time is compared against Priority, in the same unit as the fixed
@@ -121,11 +121,11 @@ Namespace App
                 ''' True from stage 2 onward, that is, only after stage 1's check with 55.0 has
                 ''' passed.
                 ''' </summary>
-                Public Overrides Function ź̏7() As Boolean
+                Public Overrides Function IsRunning() As Boolean
                     Return Level > 1
                 End Function
 
-                Public Overrides Sub Ý̏4()
+                Public Overrides Sub UpdateTarget()
                     Holder12.lqh(Me, Holder12.Holder12Slot18)
 
                     Dim ctx As PedContext = DirectCast(Context, PedContext)
@@ -216,10 +216,10 @@ Namespace App
                             ' (13334 and 97244). Changing one stage's keys without the others
                             ' splits the sequence.
                             If Not EntityCheck.iyd(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 1.0, EntityCheck.iyb) Then
-                                PedAnimator.iyf(DirectCast(_pedHandle, Ped), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 2.0 * ctx.blk, Global.Game.Animation.animFlags.unk2_air, False, 1.0, 0.134725568294525, True, "", -8.0, -1, False, PedAnimator.iye)
+                                PedAnimator.iyf(DirectCast(_pedHandle, Ped), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 2.0 * ctx.BlendSpeed, Global.Game.Animation.animFlags.unk2_air, False, 1.0, 0.134725568294525, True, "", -8.0, -1, False, PedAnimator.iye)
                             Else
                                 Level = 3
-                                EntityAnimator.iyn(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 1.0 * ctx.blj, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 1.0 * ctx.BlendTarget, EntityAnimator.iyk)
                                 _timerStart = Clock.iat(Clock.ias)
                             End If
 
@@ -230,7 +230,7 @@ Namespace App
                                 Level = 4
                                 ' The rate 0.01 * blj keeps stage 4 on a near-stopped animation
                                 ' for its 300 wait.
-                                EntityAnimator.iyn(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 0.01 * ctx.blj, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 0.01 * ctx.BlendTarget, EntityAnimator.iyk)
                                 _timerStart = Clock.iat(Clock.ias)
                             End If
 
@@ -256,7 +256,7 @@ Namespace App
                             ' of the same check.
                             If NativeVisibility.krj(Context, DirectCast(HeldEntity, Entity), 4.0, NativeVisibility.kri) Then
                                 Level = 6
-                                EntityAnimator.iyn(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 1.75 * ctx.blj, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 1.75 * ctx.BlendTarget, EntityAnimator.iyk)
                                 _timerStart = Clock.iat(Clock.ias)
                             End If
 
@@ -286,7 +286,7 @@ Namespace App
                                 ' Offset is assigned only at launch. It is scaled by 1.15 from the
                                 ' BoneOps result.
                                 Offset = FloatMath.isf(BoneOps.isi(HeldEntity, EntityPosition.iib(_pedHandle, EntityPosition.iht), BoneOps.ish), 1.15F, FloatMath.ise)
-                                EntityAnimator.iyn(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 1.5 * ctx.blj, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 1.5 * ctx.BlendTarget, EntityAnimator.iyk)
 
                                 Dim launchTarget As Vector3 = VectorMath.iyt(VectorOps.isl(Holder24.lrf(Me, False, 1.0, Holder24.Holder24Slot01), EntityPosition.iib(_pedHandle, EntityPosition.iht), VectorOps.isk), VectorMath.iyo)
                                 ' Raises the launch target by 0.1 on Z before it is passed to
@@ -314,7 +314,7 @@ Namespace App
                             If Not EntityCheck.iyd(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 0.434725568294525, EntityCheck.iyb) Then
                                 Level = 8
                                 Dim blend As Double = 1.0
-                                EntityAnimator.iyn(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 0.1 * ctx.blj * blend, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(_pedHandle, Entity), HashLookup.iaj(13334, HashLookup.iag), HashLookup.iaj(97244, HashLookup.iag), 0.1 * ctx.BlendTarget * blend, EntityAnimator.iyk)
                                 _timerStart = Clock.iat(Clock.ias)
                             End If
 

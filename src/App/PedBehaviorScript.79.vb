@@ -2,12 +2,12 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class IdleBehavior
                 Inherits StateBase
 
-                Public Overrides Sub Ḱ̏8(value As Boolean)
+                Public Overrides Sub Halt(value As Boolean)
                     Holder30.Invoke(Me, value, Holder30.Holder30Slot02)
                     ' Only an engaged behavior is reset. At Level 0 or below, only Holder30 runs
                     ' and the animation is left playing.
@@ -37,7 +37,7 @@ Namespace App
                     Diagnostics2.Run(Diagnostics2.SecondHandler)
                 End Sub
 
-                Public Overrides Sub ẃ̏5(target As GTA.Entity, Optional offset As GTA.Math.Vector3 = Nothing)
+                Public Overrides Sub Restart(target As GTA.Entity, Optional offset As GTA.Math.Vector3 = Nothing)
                     ' Starting requires Level to be exactly 0 and the target to be valid, so a
                     ' second call while engaged does nothing.
                     If Level = 0 AndAlso EntityChecks.IsValid(target, EntityChecks.IsValidHandler) Then
@@ -57,7 +57,7 @@ Namespace App
                     Return Level > 0
                 End Function
 
-                Public Overrides Function á̏6() As Boolean
+                Public Overrides Function IsOverdue() As Boolean
                     ' Only level 8 qualifies. The clock runs from _lastSwitchTime, which is set on
                     ' entering level 7, not from _lastTickTime.
                     If Level > 7 AndAlso TimeSpanMath.TotalMilliseconds(TimeMath.Subtract(Clock.GetNow(Clock.NowHandler), _lastSwitchTime, TimeMath.SubtractHandler), TimeSpanMath.TotalMillisecondsHandler) > Priority Then
@@ -66,11 +66,11 @@ Namespace App
                     Return False
                 End Function
 
-                Public Overrides Function ź̏7() As Boolean
+                Public Overrides Function IsRunning() As Boolean
                     Return Level > 1
                 End Function
 
-                Public Overrides Sub Ý̏4()
+                Public Overrides Sub UpdateTarget()
                     Holder12.Invoke(Me, Holder12.Holder12Slot18)
                     _ped = CType(Context, PedContext).Target
                     ' This check runs before the Level test, so it can end the phase even while
@@ -117,7 +117,7 @@ Namespace App
                             ' so this push points the other way. It adds 10% of the held entity's
                             ' velocity and 1.5 times VectorFactory.Create() before scaling by
                             ' Holder26.
-                            EntityActions.SetVelocity(_ped, FloatMath.Scale(VectorOps.Combine(VectorOps.Combine(FloatMath.Scale(VectorMath.Normalize(VectorOps.Combine(EntityPosition.Read(_ped, EntityPosition.PositionHandler), Holder24.Invoke(Me, True, 1.0, Holder24.Holder24Slot01), VectorOps.DifferenceHandler), VectorMath.NormalizeHandler), 10.0F, FloatMath.ScaleHandler), FloatMath.Scale(EntityPosition.Read(HeldEntity, EntityPosition.VelocityHandler), 0.1F, FloatMath.ScaleHandler), VectorOps.SumHandler), FloatMath.Scale(VectorFactory.Create(VectorFactory.CreateHandler), 1.5F, FloatMath.ScaleHandler), VectorOps.SumHandler), CSng(Holder26.Invoke(Context, Holder26.Holder26Slot02)), FloatMath.ScaleHandler), EntityActions.SetVelocityHandler)
+                            EntityActions.SetVector(_ped, FloatMath.Scale(VectorOps.Combine(VectorOps.Combine(FloatMath.Scale(VectorMath.Normalize(VectorOps.Combine(EntityPosition.Read(_ped, EntityPosition.PositionHandler), Holder24.Invoke(Me, True, 1.0, Holder24.Holder24Slot01), VectorOps.DifferenceHandler), VectorMath.NormalizeHandler), 10.0F, FloatMath.ScaleHandler), FloatMath.Scale(EntityPosition.Read(HeldEntity, EntityPosition.VelocityHandler), 0.1F, FloatMath.ScaleHandler), VectorOps.SumHandler), FloatMath.Scale(VectorFactory.Create(VectorFactory.UpVector), 1.5F, FloatMath.ScaleHandler), VectorOps.SumHandler), CSng(Holder26.Invoke(Context, Holder26.Holder26Slot02)), FloatMath.ScaleHandler), EntityActions.SetVelocityHandler)
                             ForceApplier2.Apply(Context, VectorDistance2.Length(EntityPosition.Read(_ped, EntityPosition.VelocityHandler), VectorDistance2.LengthHandler) * 1.1, False, ForceApplier2.ApplyHandler)
                         End If
                     End If
@@ -138,10 +138,10 @@ Namespace App
                         End If
                     ElseIf Level = 2 Then
                         If Not EntityCheck.HasReached(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 1.0, EntityCheck.HasReachedHandler) Then
-                            PedAnimator.Play(CType(_ped, GTA.Ped), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 2.0 * CType(Context, PedContext).PlaySpeedFactor, Game.Animation.animFlags.unk2_air, False, 1.0, 0.0605354329943657, True, "", -8.0, -1, False, PedAnimator.PlayHandler)
+                            PedAnimator.Play(CType(_ped, GTA.Ped), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 2.0 * CType(Context, PedContext).BlendSpeed, Game.Animation.animFlags.unk2_air, False, 1.0, 0.0605354329943657, True, "", -8.0, -1, False, PedAnimator.PlayHandler)
                         Else
                             Level = 3
-                            EntityAnimator.SetSpeed(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 1.0 * CType(Context, PedContext).AnimSpeedFactor, EntityAnimator.SetSpeedHandler)
+                            EntityAnimator.SetSpeed(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 1.0 * CType(Context, PedContext).BlendTarget, EntityAnimator.SetSpeedHandler)
                             _lastTickTime = Clock.GetNow(Clock.NowHandler)
                         End If
                     ElseIf Level = 3 Then
@@ -149,7 +149,7 @@ Namespace App
                         ' speed then drops to 0.01 times AnimSpeedFactor for the level 4 hold.
                         If Not EntityCheck.HasReached(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 0.0905354329943657, EntityCheck.HasReachedHandler) Then
                             Level = 4
-                            EntityAnimator.SetSpeed(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 0.01 * CType(Context, PedContext).AnimSpeedFactor, EntityAnimator.SetSpeedHandler)
+                            EntityAnimator.SetSpeed(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 0.01 * CType(Context, PedContext).BlendTarget, EntityAnimator.SetSpeedHandler)
                             _lastTickTime = Clock.GetNow(Clock.NowHandler)
                         End If
                     ElseIf Level = 4 Then
@@ -164,17 +164,17 @@ Namespace App
                     ElseIf Level = 5 Then
                         ' The difference is not normalized, so the pull grows with distance. At 3
                         ' units away with a Holder26 scale of 1, the speed is 3 × 20 = 60.
-                        EntityActions.SetVelocity(_ped, FloatMath.Scale(FloatMath.Scale(VectorOps.Combine(Holder24.Invoke(Me, True, 1.0, Holder24.Holder24Slot01), EntityPosition.Read(_ped, EntityPosition.PositionHandler), VectorOps.DifferenceHandler), 20.0F, FloatMath.ScaleHandler), CSng(Holder26.Invoke(Context, Holder26.Holder26Slot02)), FloatMath.ScaleHandler), EntityActions.SetVelocityHandler)
+                        EntityActions.SetVector(_ped, FloatMath.Scale(FloatMath.Scale(VectorOps.Combine(Holder24.Invoke(Me, True, 1.0, Holder24.Holder24Slot01), EntityPosition.Read(_ped, EntityPosition.PositionHandler), VectorOps.DifferenceHandler), 20.0F, FloatMath.ScaleHandler), CSng(Holder26.Invoke(Context, Holder26.Holder26Slot02)), FloatMath.ScaleHandler), EntityActions.SetVelocityHandler)
                         ForceApplier2.Apply(Context, VectorDistance2.Length(EntityPosition.Read(_ped, EntityPosition.VelocityHandler), VectorDistance2.LengthHandler) * 1.1, False, ForceApplier2.ApplyHandler)
                         ' Within 4 units the pull goes on in level 6, but the animation speeds up
                         ' to 1.75 times AnimSpeedFactor.
                         If NativeVisibility.IsWithin(Context, CType(HeldEntity, GTA.Entity), 4.0, NativeVisibility.IsWithinHandler) Then
                             Level = 6
-                            EntityAnimator.SetSpeed(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 1.75 * CType(Context, PedContext).AnimSpeedFactor, EntityAnimator.SetSpeedHandler)
+                            EntityAnimator.SetSpeed(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 1.75 * CType(Context, PedContext).BlendTarget, EntityAnimator.SetSpeedHandler)
                             _lastTickTime = Clock.GetNow(Clock.NowHandler)
                         End If
                     ElseIf Level = 6 Then
-                        EntityActions.SetVelocity(_ped, FloatMath.Scale(FloatMath.Scale(VectorOps.Combine(Holder24.Invoke(Me, True, 1.0, Holder24.Holder24Slot01), EntityPosition.Read(_ped, EntityPosition.PositionHandler), VectorOps.DifferenceHandler), 20.0F, FloatMath.ScaleHandler), CSng(Holder26.Invoke(Context, Holder26.Holder26Slot02)), FloatMath.ScaleHandler), EntityActions.SetVelocityHandler)
+                        EntityActions.SetVector(_ped, FloatMath.Scale(FloatMath.Scale(VectorOps.Combine(Holder24.Invoke(Me, True, 1.0, Holder24.Holder24Slot01), EntityPosition.Read(_ped, EntityPosition.PositionHandler), VectorOps.DifferenceHandler), 20.0F, FloatMath.ScaleHandler), CSng(Holder26.Invoke(Context, Holder26.Holder26Slot02)), FloatMath.ScaleHandler), EntityActions.SetVelocityHandler)
                         ForceApplier2.Apply(Context, VectorDistance2.Length(EntityPosition.Read(_ped, EntityPosition.VelocityHandler), VectorDistance2.LengthHandler) * 1.1, False, ForceApplier2.ApplyHandler)
                         Dim slowed As Boolean = False
                         If Not EntityCheck.HasReached(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 0.220535432994366, EntityCheck.HasReachedHandler) Then
@@ -187,7 +187,7 @@ Namespace App
                             Level = 7
                             ' The offset from BoneOps.GetOffset is stretched by 15%.
                             Offset = FloatMath.Scale(BoneOps.GetOffset(HeldEntity, EntityPosition.Read(_ped, EntityPosition.PositionHandler), BoneOps.GetOffsetHandler), 1.15F, FloatMath.ScaleHandler)
-                            EntityAnimator.SetSpeed(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 1.5 * CType(Context, PedContext).AnimSpeedFactor, EntityAnimator.SetSpeedHandler)
+                            EntityAnimator.SetSpeed(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 1.5 * CType(Context, PedContext).BlendTarget, EntityAnimator.SetSpeedHandler)
                             Dim direction As GTA.Math.Vector3 = VectorMath.Normalize(VectorOps.Combine(Holder24.Invoke(Me, False, 1.0, Holder24.Holder24Slot01), EntityPosition.Read(_ped, EntityPosition.PositionHandler), VectorOps.DifferenceHandler), VectorMath.NormalizeHandler)
                             ' Adding 0.1 after normalizing tilts the direction upward and makes
                             ' its length slightly above 1.
@@ -209,7 +209,7 @@ Namespace App
                         If Not EntityCheck.HasReached(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 0.220535432994366, EntityCheck.HasReachedHandler) Then
                             Level = 8
                             Dim rate As Double = 1.0
-                            EntityAnimator.SetSpeed(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 0.1 * CType(Context, PedContext).AnimSpeedFactor * rate, EntityAnimator.SetSpeedHandler)
+                            EntityAnimator.SetSpeed(CType(_ped, GTA.Entity), HashLookup.GetString(13128, HashLookup.Table), HashLookup.GetString(97484, HashLookup.Table), 0.1 * CType(Context, PedContext).BlendTarget * rate, EntityAnimator.SetSpeedHandler)
                             _lastTickTime = Clock.GetNow(Clock.NowHandler)
                         End If
                     ElseIf Level = 8 Then
@@ -218,7 +218,7 @@ Namespace App
                             ' Damping by 0.95 each tick leaves about 60% of the speed after 10
                             ' ticks. It applies only while IsActive2 is False and IsGrounded is
                             ' True.
-                            EntityActions.SetVelocity(_ped, FloatMath.Scale(EntityPosition.Read(CType(_ped, GTA.Ped), EntityPosition.VelocityHandler), 0.95F, FloatMath.ScaleHandler), EntityActions.SetVelocityHandler)
+                            EntityActions.SetVector(_ped, FloatMath.Scale(EntityPosition.Read(CType(_ped, GTA.Ped), EntityPosition.VelocityHandler), 0.95F, FloatMath.ScaleHandler), EntityActions.SetVelocityHandler)
                         End If
                         If TimeSpanMath.TotalMilliseconds(TimeMath.Subtract(Clock.GetNow(Clock.NowHandler), _lastTickTime, TimeMath.SubtractHandler), TimeSpanMath.TotalMillisecondsHandler) > timeout Then
                             ' This is the only path that passes False to Holder30. Timeouts and

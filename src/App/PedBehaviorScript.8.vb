@@ -7,7 +7,7 @@ Partial Public Class PedBehaviorScript
     Private Sub UpdateSelection()
         ' Filled only while empty, so the bone list is built once and reused on later ticks.
         If TrackedBones.Count = 0 Then
-            For Each bone As Bone In p.PedAnimations.drs(Of Bone)()
+            For Each bone As Bone In Game.Animation.drs(Of Bone)()
                 TrackedBones.Add(bone)
             Next
         End If
@@ -23,32 +23,32 @@ Partial Public Class PedBehaviorScript
         End While
 
         ' Up is checked before down, so each pair moves at most one step per tick.
-        If ni.jdc(p.PedAnimations.controls.INPUT_FRONTEND_UP, False, ni.jcz) Then
+        If ni.jdc(Game.Animation.controls.INPUT_FRONTEND_UP, False, ni.jcz) Then
             BoneIndex += 1
             ' Both indices stay within 0 to Count - 1; with 20 bones, pressing up at 19 leaves 19.
             If BoneIndex > TrackedBones.Count - 1 Then
                 BoneIndex = TrackedBones.Count() - 1
             End If
-        ElseIf ni.jdc(p.PedAnimations.controls.INPUT_FRONTEND_DOWN, False, ni.jcz) Then
+        ElseIf ni.jdc(Game.Animation.controls.INPUT_FRONTEND_DOWN, False, ni.jcz) Then
             BoneIndex -= 1
             If BoneIndex < 0 Then
                 BoneIndex = 0
             End If
         End If
 
-        If ni.jdc(p.PedAnimations.controls.INPUT_FRONTEND_RIGHT, False, ni.jcz) Then
+        If ni.jdc(Game.Animation.controls.INPUT_FRONTEND_RIGHT, False, ni.jcz) Then
             BoneCount += 1
             If BoneCount > TrackedBones.Count() - 1 Then
                 BoneCount = TrackedBones.Count() - 1
             End If
-        ElseIf ni.jdc(p.PedAnimations.controls.INPUT_FRONTEND_LEFT, False, ni.jcz) Then
+        ElseIf ni.jdc(Game.Animation.controls.INPUT_FRONTEND_LEFT, False, ni.jcz) Then
             BoneCount -= 1
             If BoneCount < 0 Then
                 BoneCount = 0
             End If
         End If
 
-        UI.ShowHelpMessage(p.PedAnimations.drt(Of Bone)(TrackedBones(BoneIndex), False) & TextTable.iaj(20766, TextTable.iag) & p.PedAnimations.drt(Of Bone)(TrackedBones(BoneCount), False), 3000, False)
+        UI.ShowHelpMessage(Game.Animation.drt(Of Bone)(TrackedBones(BoneIndex), False) & TextTable.iaj(20766, TextTable.iag) & Game.Animation.drt(Of Bone)(TrackedBones(BoneCount), False), 3000, False)
     End Sub
 
     Private Sub CleanupEntity()

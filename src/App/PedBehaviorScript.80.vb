@@ -2,7 +2,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class CombatBehavior
                 Inherits StateBase
@@ -11,7 +11,7 @@ Namespace App
                 ''' Level is zeroed before the animation call, so a repeated call while idle skips
                 ''' the Holder12 call and the animation.
                 ''' </summary>
-                Public Overrides Sub Ḱ̏8(value As Boolean)
+                Public Overrides Sub Halt(value As Boolean)
                     Holder30.lta(Me, value, Holder30.Holder30Slot02)
                     If Level > 0 Then
                         Level = 0
@@ -37,7 +37,7 @@ Namespace App
                 ''' Only arms from idle. A call while a climb runs is ignored, so the held entity
                 ''' cannot change mid-climb.
                 ''' </summary>
-                Public Overrides Sub ẃ̏5(entity As GTA.Entity, Optional position As GTA.Math.Vector3 = Nothing)
+                Public Overrides Sub Restart(entity As GTA.Entity, Optional position As GTA.Math.Vector3 = Nothing)
                     If Level = 0 Then
                         Level = 1
                         HeldEntity = entity
@@ -58,7 +58,7 @@ Namespace App
                 ''' True only after the push (Level 5 or 6) and once the time since the push exceeds
                 ''' Priority.
                 ''' </summary>
-                Public Overrides Function á̏6() As Boolean
+                Public Overrides Function IsOverdue() As Boolean
                     Dim result As Boolean
                     If Level > 4 Then
                         Dim currentTime As Date = Clock.iat(Clock.ias)
@@ -70,7 +70,7 @@ Namespace App
                     Return result
                 End Function
 
-                Public Overrides Function ź̏7() As Boolean
+                Public Overrides Function IsRunning() As Boolean
                     Return Level > 1
                 End Function
 
@@ -78,7 +78,7 @@ Namespace App
                 ''' One tick of the climb. Level 1 approaches, 2 to 4 run the climb animation, 5 is
                 ''' after the push, and 6 waits before finishing.
                 ''' </summary>
-                Public Overrides Sub Ý̏4()
+                Public Overrides Sub UpdateTarget()
                     Holder12.lqh(Me, Holder12.Holder12Slot18)
                     _target = CType(Context, PedContext).Target
 

@@ -5,7 +5,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Private Partial Class PedContext
+    Friend Partial Class PedContext
 
         Friend Class ClimbTask
             Inherits StateBase
@@ -13,7 +13,7 @@ Partial Public Class PedBehaviorScript
             Private _target As Object
             Private Shared _activeInstance As Object
 
-            Public Overrides Sub Ḱ̏8(o As Boolean)
+            Public Overrides Sub Halt(o As Boolean)
                 Dim wasActive As Boolean
 
                 Holder30.InvokeSlot02(Me, o, Holder30.Holder30Slot02)
@@ -77,7 +77,7 @@ Partial Public Class PedBehaviorScript
                 _lastPosition = New Vector3()
             End Sub
 
-            Public Overrides Sub ẃ̏5(o As Entity, Optional s As Vector3 = Nothing)
+            Public Overrides Sub Restart(o As Entity, Optional s As Vector3 = Nothing)
                 Dim canStart As Boolean
 
                 ' Only a state at Level 0 may start, so a running state is never restarted with a
@@ -113,7 +113,7 @@ Partial Public Class PedBehaviorScript
                 Return result
             End Function
 
-            Public Overrides Function á̏6() As Boolean
+            Public Overrides Function IsOverdue() As Boolean
                 Dim result As Boolean, expired As Boolean, now As Date
                 Dim elapsed As TimeSpan
 
@@ -143,7 +143,7 @@ Partial Public Class PedBehaviorScript
             ''' <summary>
             ''' True only after the state has moved past Level 1, the value the start step sets.
             ''' </summary>
-            Public Overrides Function ź̏7() As Boolean
+            Public Overrides Function IsRunning() As Boolean
                 Dim result As Boolean
 
                 result = Level > 1

@@ -4,7 +4,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class ActiveState
                 Inherits StateBase
@@ -15,7 +15,7 @@ Namespace App
                 ''' tick.
                 ''' </summary>
                 <MethodImpl(MethodImplOptions.NoInlining)>
-                Public Overrides Sub Ý̏4()
+                Public Overrides Sub UpdateTarget()
                     Dim checkTime As DateTime
                     Dim elapsed As TimeSpan
 
@@ -67,7 +67,7 @@ Namespace App
                             ' Level 2 and up.
                             CType(Context, PedContext).IsBlended = True
                             CType(Context, PedContext).IsCalm = True
-                            CType(Context, PedContext).IsSettled = True
+                            CType(Context, PedContext).IsDowned = True
                         End If
 
                         ' Level 1 repeats the Holder19 call with 80 while the first test fails and
@@ -100,12 +100,12 @@ Namespace App
                                     If CType(Context, PedContext).IsActive2 AndAlso CType(Context, PedContext).IsGrounded Then
                                         startPhase = 0.025
                                     End If
-                                    PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 4.0 * CType(Context, PedContext).AnimBlendScale, flags, False, 1.0, startPhase, True, "", -8.0, -1, False, PedAnimator.Slot1)
+                                    PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 4.0 * CType(Context, PedContext).BlendSpeed, flags, False, 1.0, startPhase, True, "", -8.0, -1, False, PedAnimator.Slot1)
                                 Else
-                                    PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 8.0 * CType(Context, PedContext).AnimBlendScale, flags, False, 1.0, 0.128944628089666, True, "", -8.0, -1, False, PedAnimator.Slot1)
+                                    PedAnimator.Invoke(CType(_ped, GTA.Ped), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 8.0 * CType(Context, PedContext).BlendSpeed, flags, False, 1.0, 0.128944628089666, True, "", -8.0, -1, False, PedAnimator.Slot1)
                                 End If
                             Else
-                                EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 0.1 * CType(Context, PedContext).AnimSpeedScale, EntityAnimator.Slot1)
+                                EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 0.1 * CType(Context, PedContext).BlendTarget, EntityAnimator.Slot1)
                                 Dim advance As Boolean
                                 ' Once the animation is running, it is slowed to 0.1 times
                                 ' AnimSpeedScale. Without IsActive2, or when the Holder04 call
@@ -120,7 +120,7 @@ Namespace App
                                 End If
                                 If advance Then
                                     Level = 3
-                                    EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 0.1 * CType(Context, PedContext).AnimSpeedScale, EntityAnimator.Slot1)
+                                    EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 0.1 * CType(Context, PedContext).BlendTarget, EntityAnimator.Slot1)
                                     _lastCheckTime = ClockHelper.Invoke(ClockHelper.Slot1)
                                 End If
                             End If
@@ -135,7 +135,7 @@ Namespace App
                             ' leaving, the rate goes to 1.5 times AnimSpeedScale.
                             If TimeSpanMath.Invoke(elapsed, TimeSpanMath.Slot1) > 250.0 * Holder26.Invoke(Context, Holder26.Holder26Slot01) OrElse IsFleeing Then
                                 Level = 4
-                                EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 1.5 * CType(Context, PedContext).AnimSpeedScale, EntityAnimator.Slot1)
+                                EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 1.5 * CType(Context, PedContext).BlendTarget, EntityAnimator.Slot1)
                             End If
 
                         ElseIf Level = 4 Then
@@ -201,7 +201,7 @@ Namespace App
                                 speedFactor = 0.5
                             End If
                             If Not EntityCheck.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 0.285944628089666, EntityCheck.Slot1) Then
-                                EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 0.25 * CType(Context, PedContext).AnimSpeedScale * speedFactor, EntityAnimator.Slot1)
+                                EntityAnimator.Invoke(CType(_ped, GTA.Entity), TextTable.Invoke(14876, TextTable.Slot1), TextTable.Invoke(96638, TextTable.Slot1), 0.25 * CType(Context, PedContext).BlendTarget * speedFactor, EntityAnimator.Slot1)
                             End If
                             Dim waitMs As Short = 500
                             If IsFleeing Then

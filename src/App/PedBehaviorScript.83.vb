@@ -5,7 +5,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
         Partial Friend Class ActiveState
             Inherits StateBase
@@ -19,7 +19,7 @@ Partial Public Class PedBehaviorScript
                 SpeechHelper.izt(DirectCast(_ped, Ped), TextTable.iaj(14284, TextTable.iag), TextTable.iaj(53536, TextTable.iag), 1.5, SpeechHelper.izs)
             End Sub
 
-            Public Overrides Sub Ḱ̏8(value As Boolean)
+            Public Overrides Sub Halt(value As Boolean)
                 Holder30.lta(Me, value, Holder30.Holder30Slot02)
                 ' The reset only acts while a run is in progress, so calling it again at level 0
                 ' does nothing beyond the first call.
@@ -56,7 +56,7 @@ Partial Public Class PedBehaviorScript
                 WaitSeconds = 1.0
             End Sub
 
-            Public Overrides Sub ẃ̏5(target As Entity, Optional position As Vector3 = Nothing)
+            Public Overrides Sub Restart(target As Entity, Optional position As Vector3 = Nothing)
                 ' A new target is taken only from level 0, so a call during a run keeps the
                 ' current HeldEntity and start time.
                 If Level = 0 AndAlso EntityChecker.iio(target, EntityChecker.iie) Then
@@ -73,7 +73,7 @@ Partial Public Class PedBehaviorScript
                 Return Level > 0
             End Function
 
-            Public Overrides Function á̏6() As Boolean
+            Public Overrides Function IsOverdue() As Boolean
                 Dim isDue As Boolean
                 ' No follow action is due until the level passes 4, whatever time has elapsed.
                 If Level > 4 Then
@@ -92,7 +92,7 @@ Partial Public Class PedBehaviorScript
             ''' <summary>
             ''' True from level 2 up, so it is still false right after ẃ̏5 sets level 1.
             ''' </summary>
-            Public Overrides Function ź̏7() As Boolean
+            Public Overrides Function IsRunning() As Boolean
                 Return Level > 1
             End Function
 

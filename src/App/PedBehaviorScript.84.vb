@@ -5,14 +5,14 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Public Class FollowTask
                 Inherits StateBase
 
                 Friend Shared _activeState As Object
 
-                Public Overrides Sub Ý̏4()
+                Public Overrides Sub UpdateTarget()
                     Dim now As Date
                     Dim elapsed As TimeSpan
 
@@ -92,12 +92,12 @@ Namespace App
                                 If Not IsFleeing Then
                                     ' The clip restarts whenever the check fails. Fleeing uses
                                     ' twice the multiplier of blk (8 instead of 4).
-                                    PedAnimator.iyf(DirectCast(_pendingTarget, Ped), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 4.0 * DirectCast(Context, PedContext).blk, flags, False, 1.0, 0.128944628089666, True, "", -8.0, -1, False, PedAnimator.iye)
+                                    PedAnimator.iyf(DirectCast(_pendingTarget, Ped), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 4.0 * DirectCast(Context, PedContext).BlendSpeed, flags, False, 1.0, 0.128944628089666, True, "", -8.0, -1, False, PedAnimator.iye)
                                 Else
-                                    PedAnimator.iyf(DirectCast(_pendingTarget, Ped), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 8.0 * DirectCast(Context, PedContext).blk, flags, False, 1.0, 0.128944628089666, True, "", -8.0, -1, False, PedAnimator.iye)
+                                    PedAnimator.iyf(DirectCast(_pendingTarget, Ped), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 8.0 * DirectCast(Context, PedContext).BlendSpeed, flags, False, 1.0, 0.128944628089666, True, "", -8.0, -1, False, PedAnimator.iye)
                                 End If
                             Else
-                                EntityAnimator.iyn(DirectCast(_pendingTarget, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 0.1 * DirectCast(Context, PedContext).blj, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(_pendingTarget, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 0.1 * DirectCast(Context, PedContext).BlendTarget, EntityAnimator.iyk)
                                 Dim finished As Boolean
                                 ' Without IsActive2 the hold ends at once. Otherwise it ends when
                                 ' the llq call succeeds or 300 ms after the grab stamp.
@@ -112,7 +112,7 @@ Namespace App
                                 End If
                                 If finished Then
                                     Level = 3
-                                    EntityAnimator.iyn(DirectCast(_pendingTarget, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 0.1 * DirectCast(Context, PedContext).blj, EntityAnimator.iyk)
+                                    EntityAnimator.iyn(DirectCast(_pendingTarget, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 0.1 * DirectCast(Context, PedContext).BlendTarget, EntityAnimator.iyk)
                                     _lastHitTime = ClockHelper.iat(ClockHelper.ias)
                                 End If
                             End If
@@ -128,7 +128,7 @@ Namespace App
                             ' never advance. Fleeing skips the wait.
                             If TimeSpanMath.iay(elapsed, TimeSpanMath.iaw) > 250.0 * Holder26.lrk(Context, Holder26.Holder26Slot01) OrElse IsFleeing Then
                                 Level = 4
-                                EntityAnimator.iyn(DirectCast(_pendingTarget, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 1.5 * DirectCast(Context, PedContext).blj, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(_pendingTarget, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 1.5 * DirectCast(Context, PedContext).BlendTarget, EntityAnimator.iyk)
                             End If
 
                         Case 4
@@ -198,7 +198,7 @@ Namespace App
                                 speed = 0.5
                             End If
                             If Not EntityCheck.iyd(DirectCast(_pendingTarget, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 0.285944628089666, EntityCheck.iyb) Then
-                                EntityAnimator.iyn(DirectCast(_pendingTarget, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 0.25 * DirectCast(Context, PedContext).blj * speed, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(_pendingTarget, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 0.25 * DirectCast(Context, PedContext).BlendTarget * speed, EntityAnimator.iyk)
                             End If
                             Dim delay As Short = 200
                             If IsFleeing Then
@@ -219,7 +219,7 @@ Namespace App
                 ''' StepIndex to 0, so the next throw uses default strength and ArmsIndex for its
                 ''' count.
                 ''' </summary>
-                Public Overrides Sub Ḱ̏8(enabled As Boolean)
+                Public Overrides Sub Halt(enabled As Boolean)
                     Holder30.lta(Me, enabled, Holder30.Holder30Slot02)
                     If Level > 0 Then
                         Level = 0
@@ -277,7 +277,7 @@ Namespace App
                 ''' while engaged are ignored. The offset argument is not used, and Offset is always
                 ''' cleared.
                 ''' </summary>
-                Public Overrides Sub ẃ̏5(entity As Entity, Optional offset As Vector3 = Nothing)
+                Public Overrides Sub Restart(entity As Entity, Optional offset As Vector3 = Nothing)
                     Dim canStart As Boolean
                     If Level = 0 Then
                         canStart = EntityChecker.iio(entity, EntityChecker.iie)
@@ -300,7 +300,7 @@ Namespace App
                 ''' A timeout is possible only past level 4. Elapsed milliseconds since
                 ''' _lastAttackTime are compared against Priority.
                 ''' </summary>
-                Public Overrides Function á̏6() As Boolean
+                Public Overrides Function IsOverdue() As Boolean
                     Dim timedOut As Boolean
                     If Level > 4 Then
                         Dim now As Date = ClockHelper.iat(ClockHelper.ias)
@@ -319,7 +319,7 @@ Namespace App
                 ''' Returns True only from level 2 on, while IsEngaged already returns True at level
                 ''' 1.
                 ''' </summary>
-                Public Overrides Function ź̏7() As Boolean
+                Public Overrides Function IsRunning() As Boolean
                     Return Level > 1
                 End Function
 

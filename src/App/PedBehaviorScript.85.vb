@@ -6,7 +6,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
         Partial Friend Class GuardTask
             Inherits StateBase
@@ -15,7 +15,7 @@ Partial Public Class PedBehaviorScript
             ''' Runs each tick as a stage machine. Level 0 does nothing, level 1 approaches, and
             ''' levels 2 to 6 run the hold, the strike and the recovery in a fixed order.
             ''' </summary>
-            Public Overrides Sub Ý̏4()
+            Public Overrides Sub UpdateTarget()
                 Dim targetGone As Boolean
                 Dim currentTime As System.DateTime
                 Dim elapsed As System.TimeSpan
@@ -199,7 +199,7 @@ Partial Public Class PedBehaviorScript
             ''' Holder30.lta always runs. The cleanup calls run only while Level is above 0, and
             ''' Level is reset first, so a repeated call skips them.
             ''' </summary>
-            Public Overrides Sub Ḱ̏8(ByVal _stopped As Boolean)
+            Public Overrides Sub Halt(ByVal _stopped As Boolean)
                 Holder30.lta(Me, _stopped, Holder30.Holder30Slot02)
 
                 If Level > 0 Then
@@ -233,7 +233,7 @@ Partial Public Class PedBehaviorScript
             ''' A start is accepted only from Level 0 and when iio passes. Calls made while a
             ''' sequence is running are ignored.
             ''' </summary>
-            Public Overrides Sub ẃ̏5(ByVal Attacker As GTA.Entity,
+            Public Overrides Sub Restart(ByVal Attacker As GTA.Entity,
                       Optional ByVal localPos As GTA.Math.Vector3 = Nothing)
 
                 Dim result As Boolean
@@ -267,7 +267,7 @@ Partial Public Class PedBehaviorScript
             ''' Priority. The time is measured the same way as the 2000, 300 and 250 limits in
             ''' GuardTask.
             ''' </summary>
-            Public Overrides Function á̏6() As Boolean
+            Public Overrides Function IsOverdue() As Boolean
                 If Level > 4 Then
                     Dim currentTime As System.DateTime = ClockHelper.iat(ClockHelper.ias)
                     Dim elapsed As System.TimeSpan = TimeMath.iav(currentTime, HitEndTime, TimeMath.iau)
@@ -276,7 +276,7 @@ Partial Public Class PedBehaviorScript
                 Return False
             End Function
 
-            Public Overrides Function ź̏7() As Boolean
+            Public Overrides Function IsRunning() As Boolean
                 Return Level > 1
             End Function
         End Class

@@ -5,7 +5,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class LightPunchState
                 Inherits StateBase
@@ -14,7 +14,7 @@ Namespace App
                 ''' Runs once per update and drives the punch through stages 1 to 6 held in Level.
                 ''' The release check runs first, so a released victim ends the move at any stage.
                 ''' </summary>
-                Public Overrides Sub Ý̏4()
+                Public Overrides Sub UpdateTarget()
                     Holder12.lqh(Me, Holder12.Holder12Slot18)
                     Victim = DirectCast(Context, PedContext).Target
                     ' Either failing check on the victim counts as released. The move then ends
@@ -88,13 +88,13 @@ Namespace App
                                 Dim flags As PedAnimations.animFlags = PedAnimations.animFlags.unk2_air
                                 If DirectCast(Context, PedContext).IsActive2 Then flags = CType(48, PedAnimations.animFlags)
                                 If Not IsFleeing Then
-                                    PedAnimator.iyf(DirectCast(Victim, Ped), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 4.0 * DirectCast(Context, PedContext).blk, flags, False, 1.0, 0.0775195369124412, True, "", -8.0, -1, False, PedAnimator.iye)
+                                    PedAnimator.iyf(DirectCast(Victim, Ped), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 4.0 * DirectCast(Context, PedContext).BlendSpeed, flags, False, 1.0, 0.0775195369124412, True, "", -8.0, -1, False, PedAnimator.iye)
                                 Else
-                                    PedAnimator.iyf(DirectCast(Victim, Ped), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 8.0 * DirectCast(Context, PedContext).blk, flags, False, 1.0, 0.137519536912441, True, "", -8.0, -1, False, PedAnimator.iye)
+                                    PedAnimator.iyf(DirectCast(Victim, Ped), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 8.0 * DirectCast(Context, PedContext).BlendSpeed, flags, False, 1.0, 0.137519536912441, True, "", -8.0, -1, False, PedAnimator.iye)
                                 End If
                                 Return
                             End If
-                            EntityAnimator.iyn(DirectCast(Victim, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 0.1 * DirectCast(Context, PedContext).blj, EntityAnimator.iyk)
+                            EntityAnimator.iyn(DirectCast(Victim, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 0.1 * DirectCast(Context, PedContext).BlendTarget, EntityAnimator.iyk)
                             Dim advance As Boolean
                             ' With IsActive2 set and the Holder04 check false, stage 2 waits until
                             ' more than 300 has passed. Otherwise it advances on the first tick
@@ -108,7 +108,7 @@ Namespace App
                             End If
                             If advance Then
                                 Level = 3
-                                EntityAnimator.iyn(DirectCast(Victim, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 0.1 * DirectCast(Context, PedContext).blj, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(Victim, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 0.1 * DirectCast(Context, PedContext).BlendTarget, EntityAnimator.iyk)
                                 HitStartTime = ClockHelper.iat(ClockHelper.ias)
                             End If
 
@@ -121,7 +121,7 @@ Namespace App
                             Dim advance As Boolean = TimeSpanMath.iay(elapsed, TimeSpanMath.iaw) > 250.0 * Holder26.lrk(Context, Holder26.Holder26Slot01) OrElse IsFleeing
                             If advance Then
                                 Level = 4
-                                EntityAnimator.iyn(DirectCast(Victim, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 1.5 * DirectCast(Context, PedContext).blj, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(Victim, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 1.5 * DirectCast(Context, PedContext).BlendTarget, EntityAnimator.iyk)
                             End If
 
                         Case 4
@@ -172,7 +172,7 @@ Namespace App
                                 Dim speed As Double = 1.0
                                 ' Fleeing halves the rate, giving 0.125 × blj.
                                 If IsFleeing Then speed = 0.5
-                                EntityAnimator.iyn(DirectCast(Victim, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 0.25 * DirectCast(Context, PedContext).blj * speed, EntityAnimator.iyk)
+                                EntityAnimator.iyn(DirectCast(Victim, Entity), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(97528, TextTable.iag), 0.25 * DirectCast(Context, PedContext).BlendTarget * speed, EntityAnimator.iyk)
                                 HitStartTime = ClockHelper.iat(ClockHelper.ias)
                             End If
 
@@ -194,7 +194,7 @@ Namespace App
                 ''' Cleanup runs only if a punch had started. Calling this again after Level is 0
                 ''' only repeats the first call.
                 ''' </summary>
-                Public Overrides Sub Ḱ̏8(immediate As Boolean)
+                Public Overrides Sub Halt(immediate As Boolean)
                     Holder30.lta(Me, immediate, Holder30.Holder30Slot02)
                     If Level > 0 Then
                         Level = 0
@@ -229,7 +229,7 @@ Namespace App
                 ''' A new target is taken only when idle (Level 0) and the entity check passes.
                 ''' Calls made during a running punch are ignored.
                 ''' </summary>
-                Public Overrides Sub ẃ̏5(entity As Entity, Optional position As Vector3 = Nothing)
+                Public Overrides Sub Restart(entity As Entity, Optional position As Vector3 = Nothing)
                     Dim accepted As Boolean
                     If Level = 0 Then
                         accepted = EntityChecker.iio(entity, EntityChecker.iie)
@@ -260,7 +260,7 @@ Namespace App
                 ''' Priority is used as the required delay since LastHitTime. Before stage 5 the
                 ''' result is always False.
                 ''' </summary>
-                Public Overrides Function á̏6() As Boolean
+                Public Overrides Function IsOverdue() As Boolean
                     Dim ready As Boolean
                     If Level > 4 Then
                         Dim currentTime As Date = ClockHelper.iat(ClockHelper.ias)
@@ -275,7 +275,7 @@ Namespace App
                 ''' <summary>
                 ''' True from stage 2 on, so a punch still at stage 1 does not count as active.
                 ''' </summary>
-                Public Overrides Function ź̏7() As Boolean
+                Public Overrides Function IsRunning() As Boolean
                     Dim active As Boolean = Level > 1
                     Return active
                 End Function

@@ -5,7 +5,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class HeavyPunchState
                 Inherits StateBase
@@ -18,7 +18,7 @@ Namespace App
                 ''' hit, and 5 and 6 wind down before the state ends. At Level 0 nothing past the
                 ''' target checks runs.
                 ''' </summary>
-                Public Overrides Sub Ý̏4()
+                Public Overrides Sub UpdateTarget()
                     Dim current As DateTime
                     Dim elapsed As TimeSpan
 
@@ -62,7 +62,7 @@ Namespace App
                         End If
 
                         CType(Context, PedContext).IsBlended = True
-                        CType(Context, PedContext).IsStruck = True
+                        CType(Context, PedContext).IsCalm = True
                     End If
 
                     If Level = 1 Then
@@ -84,7 +84,7 @@ Namespace App
                         ' While the animation is not playing, the Else branch restarts it each
                         ' tick. Once it plays, its speed drops to 0.1 × AnimSpeed.
                         If EntityCheck.IsPlayingAnim(CType(Target, GTA.Entity), TextTable.GetString(14876, TextTable.GetStringProc), TextTable.GetString(97564, TextTable.GetStringProc), 1.0, EntityCheck.IsPlayingAnimProc) Then
-                            EntityAnimator.SetAnimSpeed(CType(Target, GTA.Entity), TextTable.GetString(14876, TextTable.GetStringProc), TextTable.GetString(97564, TextTable.GetStringProc), 0.1 * CType(Context, PedContext).AnimSpeed, EntityAnimator.SetAnimSpeedProc)
+                            EntityAnimator.SetAnimSpeed(CType(Target, GTA.Entity), TextTable.GetString(14876, TextTable.GetStringProc), TextTable.GetString(97564, TextTable.GetStringProc), 0.1 * CType(Context, PedContext).BlendTarget, EntityAnimator.SetAnimSpeedProc)
 
                             Dim finished As Boolean
                             ' OrElse short-circuits, so Holder04 slot 14 is only called when
@@ -100,13 +100,13 @@ Namespace App
 
                             If finished Then
                                 Level = 3
-                                EntityAnimator.SetAnimSpeed(CType(Target, GTA.Entity), TextTable.GetString(14876, TextTable.GetStringProc), TextTable.GetString(97564, TextTable.GetStringProc), 0.3 * CType(Context, PedContext).AnimSpeed, EntityAnimator.SetAnimSpeedProc)
+                                EntityAnimator.SetAnimSpeed(CType(Target, GTA.Entity), TextTable.GetString(14876, TextTable.GetStringProc), TextTable.GetString(97564, TextTable.GetStringProc), 0.3 * CType(Context, PedContext).BlendTarget, EntityAnimator.SetAnimSpeedProc)
                                 StartTime = ClockHelper.GetNow(ClockHelper.GetNowProc)
                             End If
                         Else
-                            Dim flags As p.PedAnimations.animFlags = p.PedAnimations.animFlags.unk2_air
+                            Dim flags As Game.Animation.animFlags = Game.Animation.animFlags.unk2_air
                             If CType(Context, PedContext).IsActive2 Then
-                                flags = CType(48, p.PedAnimations.animFlags)
+                                flags = CType(48, Game.Animation.animFlags)
                             End If
 
                             ' The fleeing branch doubles the blend speed and passes
@@ -129,7 +129,7 @@ Namespace App
                         ' Fleeing skips the wait.
                         If TimeSpanMath.TotalMilliseconds(elapsed, TimeSpanMath.TotalMillisecondsProc) > 300.0 * Holder26.Invoke(Context, Holder26.Holder26Slot01) OrElse IsFleeing Then
                             Level = 4
-                            EntityAnimator.SetAnimSpeed(CType(Target, GTA.Entity), TextTable.GetString(14876, TextTable.GetStringProc), TextTable.GetString(97564, TextTable.GetStringProc), 1.8 * CType(Context, PedContext).AnimSpeed, EntityAnimator.SetAnimSpeedProc)
+                            EntityAnimator.SetAnimSpeed(CType(Target, GTA.Entity), TextTable.GetString(14876, TextTable.GetStringProc), TextTable.GetString(97564, TextTable.GetStringProc), 1.8 * CType(Context, PedContext).BlendTarget, EntityAnimator.SetAnimSpeedProc)
                         End If
 
                     ElseIf Level = 4 Then
@@ -188,7 +188,7 @@ Namespace App
                             End If
                             ' The speed is 0.15 × AnimSpeed, halved when fleeing, so AnimSpeed 1.0
                             ' gives 0.075.
-                            EntityAnimator.SetAnimSpeed(CType(Target, GTA.Entity), TextTable.GetString(14876, TextTable.GetStringProc), TextTable.GetString(97564, TextTable.GetStringProc), 0.15 * CType(Context, PedContext).AnimSpeed * speedScale, EntityAnimator.SetAnimSpeedProc)
+                            EntityAnimator.SetAnimSpeed(CType(Target, GTA.Entity), TextTable.GetString(14876, TextTable.GetStringProc), TextTable.GetString(97564, TextTable.GetStringProc), 0.15 * CType(Context, PedContext).BlendTarget * speedScale, EntityAnimator.SetAnimSpeedProc)
                             StartTime = ClockHelper.GetNow(ClockHelper.GetNowProc)
                         End If
 
@@ -217,7 +217,7 @@ Namespace App
                 ''' Holder30 slot 02 is called on every invocation. The cleanup runs only while
                 ''' active, and Level is zeroed first, so a repeated call skips it.
                 ''' </summary>
-                Public Overrides Sub Ḱ̏8(value As Boolean)
+                Public Overrides Sub Halt(value As Boolean)
                     Holder30.Invoke(Me, value, Holder30.Holder30Slot02)
                     If Not Level > 0 Then
                         Return
@@ -259,7 +259,7 @@ Namespace App
                     MyBase.New(context, slot)
                 End Sub
 
-                Public Overrides Sub ẃ̏5(entity As GTA.Entity, Optional offset As GTA.Math.Vector3 = Nothing)
+                Public Overrides Sub Restart(entity As GTA.Entity, Optional offset As GTA.Math.Vector3 = Nothing)
                     ' Starts only from Level 0 with an existing entity. Calls while active are
                     ' ignored, so HeldEntity and _hitTime keep their first values.
                     If Level = 0 AndAlso EntityChecker.Exists(entity, EntityChecker.ExistsProc) Then
@@ -281,7 +281,7 @@ Namespace App
                 ''' _cooldownStart exceed Priority. For example, with Priority 1500 it expires after
                 ''' 1.5 s.
                 ''' </summary>
-                Public Overrides Function á̏6() As Boolean
+                Public Overrides Function IsOverdue() As Boolean
                     Dim expired As Boolean = False
                     If Level > 4 Then
                         Dim current As DateTime = ClockHelper.GetNow(ClockHelper.GetNowProc)
@@ -294,7 +294,7 @@ Namespace App
                 ''' <summary>
                 ''' True from Level 2 onward. Level 1 counts as active in IsActive but not here.
                 ''' </summary>
-                Public Overrides Function ź̏7() As Boolean
+                Public Overrides Function IsRunning() As Boolean
                     Return Level > 1
                 End Function
 

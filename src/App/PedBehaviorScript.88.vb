@@ -4,7 +4,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits GTA.Script
 
-    Partial Private Class PedContext
+    Partial Friend Class PedContext
 
         Partial Friend Class CombatState
             Inherits StateBase
@@ -14,7 +14,7 @@ Partial Public Class PedBehaviorScript
             ''' advancing only forward. The target checks run before any stage, so a lost or invalid
             ''' victim ends the state at any level.
             ''' </summary>
-            Public Overrides Sub Ý̏4()
+            Public Overrides Sub UpdateTarget()
                 Holder12.Invoke(Me, Holder12.Holder12Slot18)
                 ' The victim is re-read from the context every tick, so the checks below always
                 ' apply to the current target.
@@ -72,18 +72,18 @@ Partial Public Class PedBehaviorScript
                                 flags = Game.Animation.animFlags.upperBody Or Game.Animation.animFlags.allowPlayerControl
                             End If
                             If Not IsFleeing Then
-                                PedAnimator.Play(CType(_knockdownVictim, GTA.Ped), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 4.0 * CType(Context, PedContext).BlendFactor, flags, False, 1.0, 0.23302997648716, True, "", -8.0, -1, False, PedAnimator.PlaySlot)
+                                PedAnimator.Play(CType(_knockdownVictim, GTA.Ped), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 4.0 * CType(Context, PedContext).BlendSpeed, flags, False, 1.0, 0.23302997648716, True, "", -8.0, -1, False, PedAnimator.PlaySlot)
                             Else
-                                PedAnimator.Play(CType(_knockdownVictim, GTA.Ped), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 8.0 * CType(Context, PedContext).BlendFactor, flags, False, 1.0, 0.34802997648716, True, "", -8.0, -1, False, PedAnimator.PlaySlot)
+                                PedAnimator.Play(CType(_knockdownVictim, GTA.Ped), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 8.0 * CType(Context, PedContext).BlendSpeed, flags, False, 1.0, 0.34802997648716, True, "", -8.0, -1, False, PedAnimator.PlaySlot)
                             End If
                         Else
-                            EntityAnimator.SetSpeed(CType(_knockdownVictim, GTA.Entity), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 0.1 * CType(Context, PedContext).SpeedFactor, EntityAnimator.SetSpeedSlot)
+                            EntityAnimator.SetSpeed(CType(_knockdownVictim, GTA.Entity), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 0.1 * CType(Context, PedContext).BlendTarget, EntityAnimator.SetSpeedSlot)
                             ' OrElse short-circuits, so Holder04 runs here only when IsActive2 is
                             ' True. Any one of the three conditions moves to Level 3. The time
                             ' limit is 300 ms after the Level 2 entry time.
                             If Not CType(Context, PedContext).IsActive2 OrElse Holder04.Invoke(Context, Holder04.Holder04Slot14) OrElse TimeSpanMath.TotalMilliseconds(TimeMath.Subtract(Clock.GetNow(Clock.GetNowSlot), _hitTime, TimeMath.SubtractSlot), TimeSpanMath.TotalMillisecondsSlot) > 300.0 Then
                                 Level = 3
-                                EntityAnimator.SetSpeed(CType(_knockdownVictim, GTA.Entity), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 0.1 * CType(Context, PedContext).SpeedFactor, EntityAnimator.SetSpeedSlot)
+                                EntityAnimator.SetSpeed(CType(_knockdownVictim, GTA.Entity), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 0.1 * CType(Context, PedContext).BlendTarget, EntityAnimator.SetSpeedSlot)
                                 _hitTime = Clock.GetNow(Clock.GetNowSlot)
                             End If
                         End If
@@ -97,7 +97,7 @@ Partial Public Class PedBehaviorScript
                             Level = 4
                             ' Raising the speed to 1.5 × SpeedFactor lets the animation run
                             ' through to the Level 4 threshold.
-                            EntityAnimator.SetSpeed(CType(_knockdownVictim, GTA.Entity), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 1.5 * CType(Context, PedContext).SpeedFactor, EntityAnimator.SetSpeedSlot)
+                            EntityAnimator.SetSpeed(CType(_knockdownVictim, GTA.Entity), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 1.5 * CType(Context, PedContext).BlendTarget, EntityAnimator.SetSpeedSlot)
                         End If
                     ElseIf Level = 4 Then
                         If CType(Context, PedContext).IsActive2 Then
@@ -121,7 +121,7 @@ Partial Public Class PedBehaviorScript
                             If IsLocked Then
                                 CType(Context, PedContext).PlayHitSound(TPunchHitSound.basic)
                             ElseIf IsFleeing Then
-                                FollowTasks.Follow(Context, CType(HeldEntity, GTA.Entity), True, FollowTasks.FollowSlot)
+                                FollowTasks.Invoke(Context, CType(HeldEntity, GTA.Entity), True, FollowTasks.FollowSlot)
                             Else
                                 CType(Context, PedContext).PlayHitSound(TPunchHitSound.medium)
                             End If
@@ -145,7 +145,7 @@ Partial Public Class PedBehaviorScript
                             If IsFleeing Then
                                 speedScale = 0.5
                             End If
-                            EntityAnimator.SetSpeed(CType(_knockdownVictim, GTA.Entity), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 0.25 * CType(Context, PedContext).SpeedFactor * speedScale, EntityAnimator.SetSpeedSlot)
+                            EntityAnimator.SetSpeed(CType(_knockdownVictim, GTA.Entity), HashLookup.Lookup(14876, HashLookup.LookupSlot), HashLookup.Lookup(48226, HashLookup.LookupSlot), 0.25 * CType(Context, PedContext).BlendTarget * speedScale, EntityAnimator.SetSpeedSlot)
                             _hitTime = Clock.GetNow(Clock.GetNowSlot)
                         End If
                     ElseIf Level = 6 Then
@@ -169,7 +169,7 @@ Partial Public Class PedBehaviorScript
             ''' sequence had started, and setting Level to 0 first keeps a second call from
             ''' repeating them.
             ''' </summary>
-            Public Overrides Sub Ḱ̏8(value As Boolean)
+            Public Overrides Sub Halt(value As Boolean)
                 Holder30.Invoke(Me, value, Holder30.Holder30Slot02)
                 If Level > 0 Then
                     Level = 0
@@ -221,7 +221,7 @@ Partial Public Class PedBehaviorScript
         End Enum
     End Class
 
-    Partial Private Class AttackState
+    Partial Friend Class AttackState
         Public Context As Object
         Public Source As Object
         Public LastEntity As Object

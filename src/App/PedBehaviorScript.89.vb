@@ -6,7 +6,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class AttackState
+    Partial Friend Class AttackState
         Public IsActive As Boolean = False
         Public NearbyPeds As List(Of Ped) = New List(Of Ped)
         Private _isBraced As Boolean = False
@@ -90,7 +90,7 @@ Partial Public Class PedBehaviorScript
             Dim pedExists As Boolean
             anchorExists = BlipChecks.IsValid(Me.Anchor)
             If anchorExists Then
-                MessageSender.Release(Me.Anchor)
+                MessageSender.Remove(Me.Anchor)
             End If
             pedExists = EntityChecks.Exists(CType(Me.Context, PedContext).Target)
             If pedExists Then

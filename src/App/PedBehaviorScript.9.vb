@@ -31,7 +31,7 @@ Partial Public Class PedBehaviorScript
             MessageSender.Run(SpawnHandle, MessageSender.Target04)
         End If
         If ObjectChecks.Run(StateHandle05, ObjectChecks.Target02) Then
-            SetInteractMode(SpawnHandle, InteractionModes.TpedInteractMode.flowers)
+            SpawnHandle.RecordPeds(InteractionModes.TpedInteractMode.flowers)
         End If
         If ObjectChecks.Run(StateHandle04, ObjectChecks.Target02) Then
             SpawnHandle.RecordPeds(InteractionModes.TpedInteractMode.robber)
@@ -49,8 +49,8 @@ Partial Public Class PedBehaviorScript
         ElseIf IsLoadRequested Then
             IsLoadRequested = False
             If ActiveEntry IsNot Nothing Then
-                MessageSender.Run(HandleResolver.Run(ActiveEntry.EntityRef, HandleResolver.Target01), MessageSender.Target01)
-                HandleResolver.Run(ActiveEntry.EntityRef, HandleResolver.Target01).CreatedAt = ClockHelper.Run(ClockHelper.Target01)
+                MessageSender.Run(HandleResolver.Run(ActiveEntry.ban, HandleResolver.Target01), MessageSender.Target01)
+                HandleResolver.Run(ActiveEntry.ban, HandleResolver.Target01).CreatedAt = ClockHelper.Run(ClockHelper.Target01)
             End If
             If ArchiveHandle IsNot Nothing Then
                 ScriptCalls.Run(ArchiveHandle, ScriptCalls.Target06)
@@ -60,7 +60,7 @@ Partial Public Class PedBehaviorScript
         ' Leaving vehicle mode requires that nothing is multi-selected or locked and the menu
         ' check fails. The active entry is then released and cleared.
         If IsVehicleMode AndAlso Not DefaultEvent.IsMultiSelect AndAlso
-            (ActiveEntry Is Nothing OrElse Not HandleResolver.Run(ActiveEntry.EntityRef, HandleResolver.Target01).IsMultiSelect) AndAlso
+            (ActiveEntry Is Nothing OrElse Not HandleResolver.Run(ActiveEntry.ban, HandleResolver.Target01).IsMultiSelect) AndAlso
             Not IsPedLocked AndAlso Not SaveHandle.IsMultiSelect AndAlso Not LoadHandle.IsMultiSelect AndAlso
             Not ObjectChecks.Run(MenuHandle2, ObjectChecks.Target04) Then
             IsVehicleMode = False
@@ -74,10 +74,10 @@ Partial Public Class PedBehaviorScript
         If ActiveEntry IsNot Nothing Then
             ' While the entry reports multi-select the waypoint flag stays set. It is released
             ' once on the first tick when all the same conditions as vehicle-mode exit hold.
-            If HandleResolver.Run(ActiveEntry.EntityRef, HandleResolver.Target01).IsMultiSelect Then
+            If HandleResolver.Run(ActiveEntry.ban, HandleResolver.Target01).IsMultiSelect Then
                 IsWaypointSet = True
             ElseIf IsWaypointSet AndAlso Not DefaultEvent.IsMultiSelect AndAlso
-                (ActiveEntry Is Nothing OrElse Not HandleResolver.Run(ActiveEntry.EntityRef, HandleResolver.Target01).IsMultiSelect) AndAlso
+                (ActiveEntry Is Nothing OrElse Not HandleResolver.Run(ActiveEntry.ban, HandleResolver.Target01).IsMultiSelect) AndAlso
                 Not IsPedLocked AndAlso Not SaveHandle.IsMultiSelect AndAlso Not LoadHandle.IsMultiSelect AndAlso
                 Not ObjectChecks.Run(MenuHandle2, ObjectChecks.Target04) Then
                 IsWaypointSet = False
@@ -90,15 +90,15 @@ Partial Public Class PedBehaviorScript
         If ActiveEntry IsNot Nothing Then
             ' The label is compared with four table entries in order, and the first match wins. No
             ' match resets the state to none.
-            If RecordLookup.Run(HandleResolver.Run(ActiveEntry.EntityRef, HandleResolver.Target01), RecordLookup.Target01).Label = TextTable.Run(18834, TextTable.Target01) Then
+            If RecordLookup.Run(HandleResolver.Run(ActiveEntry.ban, HandleResolver.Target01), RecordLookup.Target01).Caption = TextTable.Run(18834, TextTable.Target01) Then
                 ActiveEntry.ForcedState = PedContext.TForcedFlightState.hyper
-            ElseIf RecordLookup.Run(HandleResolver.Run(ActiveEntry.EntityRef, HandleResolver.Target01), RecordLookup.Target01).Label = TextTable.Run(18484, TextTable.Target01) Then
+            ElseIf RecordLookup.Run(HandleResolver.Run(ActiveEntry.ban, HandleResolver.Target01), RecordLookup.Target01).Caption = TextTable.Run(18484, TextTable.Target01) Then
                 ActiveEntry.ForcedState = PedContext.TForcedFlightState.fast
                 ' Only the fast state also passes a zero vector to the target.
                 EntityActions.Run(ActiveEntry.Target, New Vector3(), EntityActions.Target01)
-            ElseIf RecordLookup.Run(HandleResolver.Run(ActiveEntry.EntityRef, HandleResolver.Target01), RecordLookup.Target01).Label = TextTable.Run(18228, TextTable.Target01) Then
+            ElseIf RecordLookup.Run(HandleResolver.Run(ActiveEntry.ban, HandleResolver.Target01), RecordLookup.Target01).Caption = TextTable.Run(18228, TextTable.Target01) Then
                 ActiveEntry.ForcedState = PedContext.TForcedFlightState.slow
-            ElseIf RecordLookup.Run(HandleResolver.Run(ActiveEntry.EntityRef, HandleResolver.Target01), RecordLookup.Target01).Label = TextTable.Run(17916, TextTable.Target01) Then
+            ElseIf RecordLookup.Run(HandleResolver.Run(ActiveEntry.ban, HandleResolver.Target01), RecordLookup.Target01).Caption = TextTable.Run(17916, TextTable.Target01) Then
                 ActiveEntry.ForcedState = PedContext.TForcedFlightState.idle
             Else
                 ActiveEntry.ForcedState = PedContext.TForcedFlightState.none
@@ -206,7 +206,7 @@ Partial Public Class PedBehaviorScript
                     If ActionCheck.Run(ArchiveHandle, ActionCheck.Target01) Then
                         EntityMarker.Run(ArchiveHandle, EntityMarker.Target03)
                     End If
-                    ArchiveHandle.LastUpdated = ClockHelper.Run(ClockHelper.Target01)
+                    ArchiveHandle.LastUpdate = ClockHelper.Run(ClockHelper.Target01)
                 End If
             ElseIf IsGroupLocked Then
                 IsGroupLocked = False
@@ -228,7 +228,7 @@ Partial Public Class PedBehaviorScript
             End If
         End If
 
-        OverlayHandleA.HasWound = ActionCheck.Run(Me, ActionCheck.Target02)
+        OverlayHandleA.IsVisibleBody = ActionCheck.Run(Me, ActionCheck.Target02)
         ' Everything below runs only while IsDisabled is set and this query returns False.
         If Not IsDisabled OrElse StateQuery.Run(OverlayHandleA, False, False, False, StateQuery.Target01) Then
             Return
@@ -239,7 +239,7 @@ Partial Public Class PedBehaviorScript
         ' of 50 the stored values run 50, 100 … 1000, 0, so this fires every second tick. A step
         ' that never lands on a multiple of 100 never fires it, and a step of 0 leaves the counter
         ' fixed.
-        If ScanCounter Mod 100 = 0 AndAlso IsTargetLocked AndAlso CountArchivedItems(ArchivedItems) > 0 Then
+        If ScanCounter Mod 100 = 0 AndAlso IsTargetLocked AndAlso CountItems(ArchivedItems) > 0 Then
             AnimationPlayer2.Run(Me, AnimationPlayer2.Target04)
         End If
 
@@ -265,7 +265,7 @@ Partial Public Class PedBehaviorScript
 
         ' A failing archived item is reported with its blip-factory label and removed, and the
         ' remaining items still run.
-        For archiveIndex As Integer = CountArchivedItems(ArchivedItems) - 1 To 0 Step -1
+        For archiveIndex As Integer = CountItems(ArchivedItems) - 1 To 0 Step -1
             Try
                 ScriptCalls.Run(ArchivedItems(archiveIndex), ScriptCalls.Target07)
             Catch ex As Exception
@@ -294,7 +294,7 @@ Partial Public Class PedBehaviorScript
         ' Cleared every tick. Because the loop runs backwards, a dead tracker at a lower index
         ' overwrites one found at a higher index.
         GroupHandle = Nothing
-        For trackerIndex As Integer = CountPropTrackers(PropTrackers) - 1 To 0 Step -1
+        For trackerIndex As Integer = CountTrackers(PropTrackers) - 1 To 0 Step -1
             Try
                 AnimationPlayer2.Run(PropTrackers(trackerIndex), AnimationPlayer2.Target07)
                 If PropTrackers(trackerIndex).IsDead Then

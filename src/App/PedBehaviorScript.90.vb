@@ -12,7 +12,7 @@ Partial Public Class PedBehaviorScript
     Inherits Script
 
 
-    Partial Private Class AttackState
+    Partial Friend Class AttackState
         ''' <summary>
         ''' Runs one tick as a state machine. `nextState` picks the state each outer pass starts
         ''' from, and `state` moves between the cases of the inner loop. The labels L1 to L256 are
@@ -258,7 +258,7 @@ L0:
                         Case 263
                             GoTo L31
                         Case 35
-                            FrameDelay.Wait(Me, 0.0, FrameDelay.WaitOp)
+                            FrameDelay.Wait(Me, 0.0, FrameDelay.Handler)
                             state = 207
                             Continue While
                         Case 347
@@ -444,7 +444,7 @@ L0:
                             state = 66
                             Continue While
                         Case 69
-                            DirectCast(Context, PedContext).Drift.X = 0F
+                            DirectCast(Context, PedContext).Rotation.X = 0F
                             state = 65
                             Continue While
                         Case 79
@@ -599,7 +599,7 @@ L0:
                         Case 343
                             ' `Drift` is rebuilt from `Offset2` before its X is zeroed in state
                             ' 69. The reverse order would undo the zeroing.
-                            DirectCast(Context, PedContext).Drift = NativeLerp.Compute(DirectCast(Context, PedContext).Offset2, 0.0, NativeLerp.ComputeOp)
+                            DirectCast(Context, PedContext).Rotation = NativeLerp.Compute(DirectCast(Context, PedContext).Offset2, 0.0, NativeLerp.ComputeOp)
                             state = 69
                             Continue While
                         Case 141
@@ -1080,7 +1080,7 @@ L0:
                         Case 65
                             ' `Momentum` is zeroed before `ResetTime` is stamped, and `stamp` is
                             ' then taken again in state 246 for the dodge-window check.
-                            DirectCast(Context, PedContext).Momentum = VectorFactory.Create(VectorFactory.ZeroOp)
+                            DirectCast(Context, PedContext).Velocity = VectorFactory.Create(VectorFactory.ZeroOp)
                             state = 300
                             Continue While
                         Case 125
@@ -1152,7 +1152,7 @@ L0:
                             ' Reached from state 278 only when `CanContinue` allows. That happens
                             ' after the first prompt has been shown for a dead target, and the
                             ' tick ends with this exception instead of returning.
-                            Throw New Exception(HashLookup.Decode(21026, HashLookup.DecodeOp))
+                            Throw New Exception(HashLookup.GetText(21026, HashLookup.DecodeOp))
                         Case 77
                             GoTo L147
                         Case 101
@@ -1627,7 +1627,7 @@ L0:
                         Case 374
                             ' Read right after the crowd is notified at L175. State 301 then
                             ' checks that the victim exists before anything uses it.
-                            victim = DirectCast(DirectCast(DirectCast(Context, PedContext).Crowd, PedTracking.PedSystem.Crowds.CrowdController).Current, GTA.Entity)
+                            victim = DirectCast(DirectCast(DirectCast(Context, PedContext).CrowdMember, PedTracking.PedSystem.Crowds.CrowdController).Current, GTA.Entity)
                             state = 301
                             Continue While
                         Case 364
@@ -1714,7 +1714,7 @@ L21:
                     GoTo L242
 L22:
 L23:
-                    propExists = ActionCheck.Check(DirectCast(Context, PedContext).Prop, ActionCheck.ExistsOp)
+                    propExists = ActionCheck.Check(DirectCast(Context, PedContext)._prop, ActionCheck.ExistsOp)
                     state = 304
                     If GetState() Is Nothing Then Continue While
                     GoTo L0
@@ -2196,7 +2196,7 @@ L167:
 L168:
                     ' When the current victim no longer exists, the crowd's `Candidate` is taken
                     ' instead. The checks that follow test it again before use.
-                    victim = DirectCast(DirectCast(DirectCast(Context, PedContext).Crowd, PedTracking.PedSystem.Crowds.CrowdController).Candidate, GTA.Entity)
+                    victim = DirectCast(DirectCast(DirectCast(Context, PedContext).CrowdMember, PedTracking.PedSystem.Crowds.CrowdController).Candidate, GTA.Entity)
                     state = 383
                     If GetState() IsNot Nothing Then Continue While
                     state = 440
@@ -2216,7 +2216,7 @@ L174:
 L175:
                     ' The crowd is told whether the context is active before `Current` is read.
                     ' The read in state 374 depends on this call coming first.
-                    AlertSystem.Notify(DirectCast(Context, PedContext).Crowd, ActionCheck.Check(Context, ActionCheck.ActiveOp), AlertSystem.NotifyOp)
+                    AlertSystem.Notify(DirectCast(Context, PedContext).CrowdMember, ActionCheck.Check(Context, ActionCheck.ActiveOp), AlertSystem.NotifyOp)
                     state = 374
                     Continue While
 L176:
@@ -2238,7 +2238,7 @@ L179:
                     state = 13
                     Continue While
 L180:
-                    propObj = DirectCast(Context, PedContext).Prop
+                    propObj = DirectCast(Context, PedContext)._prop
                     pos = EntityPosition.Get(DirectCast(Context, PedContext).CachedEntity, EntityPosition.PositionOp)
                     ' Turns the prop using the cached entity's position and the value 25. This is
                     ' reached only when the target is far from the cached entity.
@@ -2297,7 +2297,7 @@ L194:
                     Continue While
 L195:
 L196:
-                    If ActionCheck.Check(DirectCast(Context, PedContext).Prop, ActionCheck.ExistsOp) Then GoTo L201
+                    If ActionCheck.Check(DirectCast(Context, PedContext)._prop, ActionCheck.ExistsOp) Then GoTo L201
                     state = 365
                     If GetState() Is Nothing Then Continue While
                     GoTo L0

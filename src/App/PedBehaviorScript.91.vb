@@ -5,7 +5,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class AttackState
+        Partial Friend Class AttackState
 
             Private Function IsWithinCooldown() As Boolean
                 Dim current As DateTime = DateTime.Now
@@ -68,7 +68,7 @@ Namespace App
                 End If
             End Function
 
-            Private Sub UpdateTracking()
+            Friend Sub UpdateTracking()
                 Dim current As DateTime = DateTime.Now
                 Dim elapsed As TimeSpan = current.Subtract(LastShot)
                 Dim due As Boolean = elapsed.TotalMilliseconds > 500.0

@@ -6,13 +6,13 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Partial Private Class AttackState
+    Partial Friend Class AttackState
 
         ''' <summary>
         ''' Moves the actor one step toward the destination or the target entity, lifting the goal
         ''' when needed and placing a detour waypoint around obstacles.
         ''' </summary>
-        Private Sub UpdateMovement(ByVal destination As Vector3, ByVal targetEntity As Entity)
+        Friend Sub UpdateMovement(ByVal destination As Vector3, ByVal targetEntity As Entity)
 
             ScriptInvoker.Run(Me, ScriptInvoker.Prepare)
             CType(Context, PedContext).IsCalm = True
@@ -31,7 +31,7 @@ Partial Public Class PedBehaviorScript
                 _cameraOffset = New Vector3
             End If
 
-            If EntityChecks.Check(targetEntity, EntityChecks.Exists) Then
+            If EntityChecks.Check(targetEntity, EntityChecks.ExistsCheck) Then
                 destination = EntityPosition.Get(targetEntity, EntityPosition.Position)
                 targetPos = destination
                 ' Unit vector from the target toward the actor, with height dropped after

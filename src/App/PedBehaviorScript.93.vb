@@ -4,9 +4,53 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Partial Private Class AttackState
+        Partial Friend Class AttackState
+            ' The Shared slot that the state machine of RunBehaviorTick tests between its states, as
+            ' the other state classes do with HasNoInstance/GetInstance; nothing sets it.
+            Private Shared _activeInstance As Object
 
-            Private Sub BuildAttackList()
+            Friend Shared Function CanContinue() As Boolean
+                Return _activeInstance Is Nothing
+            End Function
+
+            Friend Shared Function GetState() As AttackState
+                Return DirectCast(_activeInstance, AttackState)
+            End Function
+
+            Friend Shared Function CountAttacks(pList As Object) As Integer
+                Return DirectCast(pList, List(Of TSpecialAttack)).Count
+            End Function
+
+            ''' <summary>
+            ''' True when a capsule cast of the given radius from the AI ped to the target, both ends
+            ''' raised by height, hits something before the target (or the target itself when
+            ''' countTarget is set).
+            ''' </summary>
+            Friend Function IsOccluded(target As Entity, radius As Double, options As IntersectOptions, height As Double, countTarget As Boolean) As Boolean
+                Dim actor As Entity = CType(Context, PedContext).Target
+                Dim lift As New GTA.Math.Vector3(0, 0, CSng(height))
+                Dim hit As RaycastResult = World.RaycastCapsule(actor.Position + lift, target.Position + lift, CSng(radius), options, actor)
+                If Not hit.DitHitAnything Then Return False
+                Return countTarget OrElse hit.HitEntity Is Nothing OrElse hit.HitEntity.Handle <> target.Handle
+            End Function
+
+            ''' <summary>
+            ''' Gives a stuck AI a way out: its Destination becomes an offset 2 units up and 3 units
+            ''' to a random side, which UpdateTracking then adds to its position.
+            ''' </summary>
+            Friend Shared Sub MarkStuck(context As Object)
+                Dim side As GTA.Math.Vector3 = GTA.Math.Vector3.RandomXY()
+                DirectCast(context, PedContext).Destination = side * 3.0F + New GTA.Math.Vector3(0, 0, 2.0F)
+            End Sub
+
+            ''' <summary>Moves the entity to the position; its velocity is kept only when asked.</summary>
+            Friend Shared Sub PushEntity(entity As Entity, position As GTA.Math.Vector3, keepVelocity As Boolean)
+                entity.Position = position
+                If Not keepVelocity Then entity.Velocity = GTA.Math.Vector3.Zero
+            End Sub
+
+
+            Friend Sub BuildAttackList()
                 ' The list is rebuilt only after it has been used up, so every attack in a
                 ' shuffled round is used before any repeats.
                 If SpecialAttacks.Count <= 0 Then
@@ -48,7 +92,7 @@ Namespace App
                 FrameDelay.Wait(Me, 0, FrameDelay.Handler)
             End Sub
 
-            Private Sub ChooseAttack(ByVal distance As Double)
+            Friend Sub ChooseAttack(ByVal distance As Double)
                 ' Stamped before the distance check, so UpdateState measures the time limit from
                 ' the last call even when the target was out of range.
                 _meleeTimestamp = Clock.GetNow(Clock.Handler)
@@ -109,11 +153,11 @@ Namespace App
                 End If
             End Sub
 
-            Private Sub SetCooldown()
+            Friend Sub SetCooldown()
                 _cooldown = 1000
             End Sub
 
-            Private Sub UpdateState()
+            Friend Sub UpdateState()
                 Dim currentTime As Date = Clock.GetNow(Clock.Handler)
                 Dim elapsed As TimeSpan = TimeMath.Subtract(currentTime, _meleeTimestamp, TimeMath.Handler)
 
@@ -184,7 +228,7 @@ Namespace App
                 End If
             End Sub
 
-            Private Sub AddIfAvailable(ByVal attack As TSpecialAttack, ByVal list As List(Of TSpecialAttack))
+            Friend Sub AddIfAvailable(ByVal attack As TSpecialAttack, ByVal list As List(Of TSpecialAttack))
                 ' An attack counts as available only when both the ped's profile and its context
                 ' allow it.
                 If AttackFlags.HasFlag(CType(Context, PedContext).Handle, CInt(attack), AttackFlags.ProfileHandler) AndAlso AttackFlags.HasFlag(Context, CInt(attack), AttackFlags.ContextHandler) Then list.Add(attack)

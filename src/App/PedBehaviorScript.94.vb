@@ -10,7 +10,7 @@ Partial Public Class PedBehaviorScript
     ''' Per-ped settings holder. Every field is public and holds its type default (0, False, Nothing
     ''' or a zero Vector3) until something assigns it.
     ''' </summary>
-    Private Class PedSettings
+    Friend Class PedSettings
 
 
         Public Owner As Object
@@ -242,19 +242,19 @@ Partial Public Class PedBehaviorScript
 
             ' All four vectors and six scalars go to the same target and share the second key
             ' 55204. Only the first key differs per value.
-            VectorNatives.kes(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).has, TextTable.iaj(68128, TextTable.iag), TextTable.iaj(55204, TextTable.iag), ThrustDirection, VectorNatives.ker)
-            VectorNatives.kes(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).has, TextTable.iaj(68174, TextTable.iag), TextTable.iaj(55204, TextTable.iag), Velocity, VectorNatives.ker)
-            VectorNatives.kes(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).has, TextTable.iaj(68222, TextTable.iag), TextTable.iaj(55204, TextTable.iag), TargetPosition, VectorNatives.ker)
-            VectorNatives.kes(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).has, TextTable.iaj(68266, TextTable.iag), TextTable.iaj(55204, TextTable.iag), LandingPoint, VectorNatives.ker)
+            VectorNatives.kes(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, TextTable.iaj(68128, TextTable.iag), TextTable.iaj(55204, TextTable.iag), ThrustDirection, VectorNatives.ker)
+            VectorNatives.kes(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, TextTable.iaj(68174, TextTable.iag), TextTable.iaj(55204, TextTable.iag), Velocity, VectorNatives.ker)
+            VectorNatives.kes(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, TextTable.iaj(68222, TextTable.iag), TextTable.iaj(55204, TextTable.iag), TargetPosition, VectorNatives.ker)
+            VectorNatives.kes(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, TextTable.iaj(68266, TextTable.iag), TextTable.iaj(55204, TextTable.iag), LandingPoint, VectorNatives.ker)
 
             ' Each scalar passes through MathNatives.jgc with MathNatives.jgb before it is
             ' written. The vectors above are passed to VectorNatives.kes unchanged.
-            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).has, TextTable.iaj(61084, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(ForwardSpeed, MathNatives.jgb), IniWriter.ibi)
-            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).has, TextTable.iaj(61188, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(VerticalSpeed, MathNatives.jgb), IniWriter.ibi)
-            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).has, TextTable.iaj(60988, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(Heading, MathNatives.jgb), IniWriter.ibi)
-            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).has, TextTable.iaj(61388, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(Throttle, MathNatives.jgb), IniWriter.ibi)
-            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).has, TextTable.iaj(61488, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(Elevation, MathNatives.jgb), IniWriter.ibi)
-            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).has, TextTable.iaj(61296, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(TiltAngle, MathNatives.jgb), IniWriter.ibi)
+            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, TextTable.iaj(61084, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(ForwardSpeed, MathNatives.jgb), IniWriter.ibi)
+            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, TextTable.iaj(61188, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(VerticalSpeed, MathNatives.jgb), IniWriter.ibi)
+            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, TextTable.iaj(60988, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(Heading, MathNatives.jgb), IniWriter.ibi)
+            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, TextTable.iaj(61388, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(Throttle, MathNatives.jgb), IniWriter.ibi)
+            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, TextTable.iaj(61488, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(Elevation, MathNatives.jgb), IniWriter.ibi)
+            IniWriter.ibk(CType(CType(Owner, PedContext)._followTarget, Menu2.ModManager.ModEntry).Config, TextTable.iaj(61296, TextTable.iag), TextTable.iaj(55204, TextTable.iag), MathNatives.jgc(TiltAngle, MathNatives.jgb), IniWriter.ibi)
 
             ' These writes reuse the same key pairs as the settings-file writes above, so each
             ' stored value lines up with its settings entry. Changing a key in one block but not

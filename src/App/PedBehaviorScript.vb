@@ -273,7 +273,7 @@ Partial Public Class PedBehaviorScript
     ''' Runs at most once per interval. Calls that arrive before the interval has passed return at
     ''' once and change nothing.
     ''' </summary>
-    Private Sub ProcessPendingActions()
+    Friend Sub ProcessPendingActions()
         Dim currentTime As Date = ClockHelper.Read(ClockHelper.Source)
         Dim elapsed As TimeSpan = TimeMath.Subtract(currentTime, LastCheckTime, TimeMath.Handler)
         ' The elapsed total must be strictly greater than 1000. A total of exactly 1000 waits for
@@ -405,7 +405,7 @@ Partial Public Class PedBehaviorScript
     ''' Matches files against the stored name for one category. On a match it clears that name and
     ''' publishes to the handler chosen by the category.
     ''' </summary>
-    Private Sub SyncFolder(ByVal category As String)
+    Friend Sub SyncFolder(ByVal category As String)
         Dim hasValue As Boolean
         Dim storedName As String
         Dim folder As DirectoryInfo

@@ -2,13 +2,13 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits GTA.Script
 
-        Partial Private Class PedContext
+        Partial Friend Class PedContext
 
             Partial Friend Class ChaseBehavior
                 Inherits StateBase
 
                 <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
-                Public Overrides Sub Ý̏4()
+                Public Overrides Sub UpdateTarget()
                     Dim currentTime As DateTime
                     Dim elapsed As TimeSpan
                     Dim effectOrigin As GTA.Math.Vector3
@@ -35,13 +35,13 @@ Namespace App
                     If _backup IsNot Nothing AndAlso Not DirectCast(_backup, Game.Animation.BlipRecord).IsFinished Then
                         If DirectCast(_backup, Game.Animation.BlipRecord).IsPending Then
                             DirectCast(_backup, Game.Animation.BlipRecord).IsPending = False
-                            If _entity IsNot Nothing AndAlso EntityChecker.Invoke(DirectCast(_entity, Game.Animation.EntityHolder).Value, EntityChecker.ExistsSlot) Then
+                            If _entity IsNot Nothing AndAlso EntityChecker.Invoke(DirectCast(_entity, Game.Animation.EntityHolder).HeldEntity, EntityChecker.ExistsSlot) Then
                                 currentTime = ClockHelper.Invoke(ClockHelper.NowSlot)
                                 elapsed = TimeMath.Invoke(currentTime, _timeoutAt, TimeMath.SubtractSlot)
                                 If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 50.0 Then
                                     _timeoutAt = ClockHelper.Invoke(ClockHelper.NowSlot)
                                     If ModelLoader.Invoke(ModelLoader.LoadSlot) Then
-                                        effectOrigin = PositionReader.Invoke(DirectCast(_entity, Game.Animation.EntityHolder).Value, PositionReader.PositionSlot)
+                                        effectOrigin = PositionReader.Invoke(DirectCast(_entity, Game.Animation.EntityHolder).HeldEntity, PositionReader.PositionSlot)
                                         ExplosionSpawner.Invoke(Game.Animation.EffectAnchor, TextTable.Invoke(96062, TextTable.TextSlot), TextTable.Invoke(20754, TextTable.TextSlot), VectorMath.Invoke(effectOrigin, VectorMath.SecondSlot), New GTA.Math.Vector3(-90.0F, 0.0F, 0.0F), 1.0, 1.0, ExplosionSpawner.SpawnSlot)
                                         ExplosionSpawner.Invoke(Game.Animation.EffectAnchor, TextTable.Invoke(96062, TextTable.TextSlot), TextTable.Invoke(20754, TextTable.TextSlot), VectorMath.Invoke(effectOrigin, VectorMath.SecondSlot), New GTA.Math.Vector3(90.0F, 0.0F, 0.0F), 1.0, 1.0, ExplosionSpawner.SpawnSlot)
                                         ExplosionSpawner.Invoke(Game.Animation.EffectAnchor, TextTable.Invoke(54590, TextTable.TextSlot), TextTable.Invoke(20754, TextTable.TextSlot), VectorMath.Invoke(effectOrigin, VectorMath.SecondSlot), New GTA.Math.Vector3(90.0F, 0.0F, 0.0F), 1.0, 1.0, ExplosionSpawner.SpawnSlot)
@@ -161,17 +161,17 @@ Namespace App
                                 Level = 12
                                 ' Must run before _pendingTarget and _entity are cleared below,
                                 ' since both are read here.
-                                CollisionHelper.Invoke(DirectCast(_pendingTarget, Game.Animation.EntityHolder).Value, DirectCast(_entity, Game.Animation.EntityHolder).Value, 0, CollisionHelper.SetSlot)
-                                EntityCleanup.Invoke(DirectCast(_entity, Game.Animation.EntityHolder).Value, EntityCleanup.DetachSlot)
+                                CollisionHelper.Invoke(DirectCast(_pendingTarget, Game.Animation.EntityHolder).HeldEntity, DirectCast(_entity, Game.Animation.EntityHolder).HeldEntity, 0, CollisionHelper.SetSlot)
+                                EntityCleanup.Invoke(DirectCast(_entity, Game.Animation.EntityHolder).HeldEntity, EntityCleanup.DetachSlot)
                                 throwDirection = GeometryHelper.Invoke(HeadingGetter.Invoke(_targetEntity, HeadingGetter.DirectionSlot), GeometryHelper.ShapeSlot)
-                                AttachmentFactory.Invoke(DirectCast(_entity, Game.Animation.EntityHolder).Value, FloatMath.Invoke(throwDirection, 10.0F, FloatMath.MultiplySlot), 250, GTA.Bone.SKEL_ROOT, "", AttachmentFactory.CreateSlot)
-                                Drawer.Invoke(DirectCast(_entity, Game.Animation.EntityHolder).Value, FloatMath.Invoke(throwDirection, 5.0F, FloatMath.MultiplySlot), VectorOps.Invoke(VectorFactory.Invoke(VectorFactory.FirstSlot), VectorFactory.Invoke(VectorFactory.SecondSlot), VectorOps.CombineSlot), Drawer.DrawSlot)
+                                AttachmentFactory.Invoke(DirectCast(_entity, Game.Animation.EntityHolder).HeldEntity, FloatMath.Invoke(throwDirection, 10.0F, FloatMath.MultiplySlot), 250, GTA.Bone.SKEL_ROOT, "", AttachmentFactory.CreateSlot)
+                                Drawer.Invoke(DirectCast(_entity, Game.Animation.EntityHolder).HeldEntity, FloatMath.Invoke(throwDirection, 5.0F, FloatMath.MultiplySlot), VectorOps.Invoke(VectorFactory.Invoke(VectorFactory.FirstSlot), VectorFactory.Invoke(VectorFactory.SecondSlot), VectorOps.CombineSlot), Drawer.DrawSlot)
                                 ' Starts the slowdown block further down for the released entity,
                                 ' timed from _cooldownEnd.
                                 _isAlerted = True
                                 ' _vehicleRef must be captured before _entity is cleared two lines
                                 ' below, or the slowdown block would have nothing to act on.
-                                _vehicleRef = DirectCast(_entity, Game.Animation.EntityHolder).Value
+                                _vehicleRef = DirectCast(_entity, Game.Animation.EntityHolder).HeldEntity
                                 _cooldownEnd = ClockHelper.Invoke(ClockHelper.NowSlot)
                                 _pendingTarget = Nothing
                                 _entity = Nothing
@@ -288,7 +288,7 @@ Namespace App
                             ' _entity must be set here, since its Value is read three times.
                             Level = 51
                             DirectCast(Context, PedContext).IsBlended = True
-                            DirectCast(DirectCast(Context, PedContext).Data, Grabbing.GrabController).Target = DirectCast(_entity, Game.Animation.EntityHolder).Value
+                            DirectCast(DirectCast(Context, PedContext).Data, Grabbing.GrabController).Target = DirectCast(_entity, Game.Animation.EntityHolder).HeldEntity
                             If Not EntityChecker.Invoke(HeldEntity, EntityChecker.ExistsSlot) Then
                                 ' Without a held entity the move goes to _lastPosition, otherwise
                                 ' it follows the held entity. Either way the speed is twice the
@@ -301,7 +301,7 @@ Namespace App
                             ' The record is stored both in _backup and in TrackedRecords. The
                             ' block at the top of this method reads its IsPending and IsFinished
                             ' flags on later ticks.
-                            _backup = New Game.Animation.BlipRecord(DirectCast(_entity, Game.Animation.EntityHolder).Value, _targetEntity)
+                            _backup = New Game.Animation.BlipRecord(DirectCast(_entity, Game.Animation.EntityHolder).HeldEntity, _targetEntity)
                             DirectCast(_backup, Game.Animation.BlipRecord).Range = 25.0
                             DirectCast(_backup, Game.Animation.BlipRecord).Scale = 1.0
                             DirectCast(_backup, Game.Animation.BlipRecord).Rate = 0.25
@@ -316,7 +316,7 @@ Namespace App
                             ' then hands _entity to the slowdown block just as stage 11 does.
                             If TimeSpanMath.Invoke(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 1000.0 OrElse Not ActionRunner.Invoke(DirectCast(Context, PedContext).Data, ActionRunner.RunningSlot) Then
                                 _isAlerted = True
-                                _vehicleRef = DirectCast(_entity, Game.Animation.EntityHolder).Value
+                                _vehicleRef = DirectCast(_entity, Game.Animation.EntityHolder).HeldEntity
                                 _cooldownEnd = ClockHelper.Invoke(ClockHelper.NowSlot)
                                 _pendingTarget = Nothing
                                 _entity = Nothing

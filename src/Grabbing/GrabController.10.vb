@@ -28,7 +28,7 @@ Namespace Grabbing
 #End Region
 
 #Region "Methods"
-            Private Function FindTargetPed() As Ped
+            Friend Function FindTargetPed() As Ped
                 ' DirectCast raises InvalidCastException if Anchor is not a Ped, and passes
                 ' Nothing through.
                 Return DirectCast(DirectCast(_owner, GrabController).Anchor, Ped)
@@ -74,7 +74,7 @@ Namespace Grabbing
                     ' to stage 2, so stage 2 gets its own 2000 ms.
                     If Not (_animStage > 2) Then
                         If _animStage < 3 Then
-                            If TimeSpanMath.Invoke(TimeMath.Invoke(Clock.Invoke(Clock.CurrentTime), _animStartTime, TimeMath.Difference), TimeSpanMath.TotalMilliseconds) > 2000 Then
+                            If TimeSpanMath.Invoke(TimeMath.Invoke(Clock.Invoke(Clock.CurrentTime), _animStartTime, TimeMath.Difference), TimeSpanMath.TotalMillisecondsSlot) > 2000 Then
                                 ActionInvoker.Invoke(Me, ActionInvoker.EndAction)
                                 Return
                             End If
@@ -83,7 +83,7 @@ Namespace Grabbing
                     ' The check comes before the stage changes below, so effects run only on
                     ' frames that begin in stage 2 or 3.
                     If _animStage > 1 AndAlso _animStage < 4 Then
-                        PedEffects.Invoke(_owner, VectorMath.Invoke(VectorOps.Invoke(EntityPosition.Invoke(PedAccess.Invoke(Me, PedAccess.Character), EntityPosition.Position), EntityPosition.Invoke(ModelLookup.Invoke(Me, ModelLookup.Target), EntityPosition.Position), VectorOps.Subtract), VectorMath.Direction), False, 1.0, PedEffects.Apply)
+                        PedEffects.Invoke(_owner, VectorMath.Invoke(VectorOps.Invoke(EntityPosition.Invoke(PedAccess.Invoke(Me, PedAccess.Character), EntityPosition.Position), EntityPosition.Invoke(ModelLookup.Invoke(Me, ModelLookup.Target), EntityPosition.Position), VectorOps.Subtract), VectorMath.Direction), False, 1.0, PedEffects.DirectionalForce)
                     End If
                     If _animStage = 1 Then
                         _animStartTime = Clock.Invoke(Clock.CurrentTime)
@@ -124,7 +124,7 @@ Namespace Grabbing
                         ' Ends only when the target fails, the held entity fails, and more than
                         ' 500 ms have passed since LastCheckTime. This gives 500 ms of grace after
                         ' IsGrabActive was last set.
-                        If Not EntityFilter.Invoke(PedAccess.Invoke(Me, PedAccess.Character), ModelLookup.Invoke(Me, ModelLookup.Target), EntityFilter.Compare) AndAlso Not (EntityChecks.Invoke(DirectCast(DirectCast(_owner, GrabController)._heldEntity, Entity), EntityChecks.Primary) AndAlso EntityFilter.Invoke(PedAccess.Invoke(Me, PedAccess.Character), DirectCast(DirectCast(_owner, GrabController)._heldEntity, Entity), EntityFilter.Compare)) AndAlso TimeSpanMath.Invoke(TimeMath.Invoke(Clock.Invoke(Clock.CurrentTime), DirectCast(_owner, GrabController).LastCheckTime, TimeMath.Difference), TimeSpanMath.TotalMilliseconds) > 500 Then
+                        If Not EntityFilter.Invoke(PedAccess.Invoke(Me, PedAccess.Character), ModelLookup.Invoke(Me, ModelLookup.Target), EntityFilter.Compare) AndAlso Not (EntityChecks.Invoke(DirectCast(DirectCast(_owner, GrabController)._heldEntity, Entity), EntityChecks.Primary) AndAlso EntityFilter.Invoke(PedAccess.Invoke(Me, PedAccess.Character), DirectCast(DirectCast(_owner, GrabController)._heldEntity, Entity), EntityFilter.Compare)) AndAlso TimeSpanMath.Invoke(TimeMath.Invoke(Clock.Invoke(Clock.CurrentTime), DirectCast(_owner, GrabController).LastCheckTime, TimeMath.Difference), TimeSpanMath.TotalMillisecondsSlot) > 500 Then
                             ActionInvoker.Invoke(Me, ActionInvoker.EndAction)
                             Return
                         Else
@@ -150,14 +150,14 @@ Namespace Grabbing
             Public Sub UpdateHandPlacement()
                 ' A negative difference, before Deadline, also counts, so LastAnimTime is
                 ' refreshed until 400 ms past Deadline.
-                If ActionRunner.Invoke(_owner, ActionRunner.IsRunning) AndAlso TimeSpanMath.Invoke(TimeMath.Invoke(Clock.Invoke(Clock.CurrentTime), DirectCast(_owner, GrabController).Deadline, TimeMath.Difference), TimeSpanMath.TotalMilliseconds) < 400 Then
+                If ActionRunner.Invoke(_owner, ActionRunner.OwnerRunning) AndAlso TimeSpanMath.Invoke(TimeMath.Invoke(Clock.Invoke(Clock.CurrentTime), DirectCast(_owner, GrabController).Deadline, TimeMath.Difference), TimeSpanMath.TotalMillisecondsSlot) < 400 Then
                     LastAnimTime = Clock.Invoke(Clock.CurrentTime)
                 End If
                 Dim recentlyAnimated As Boolean = False
                 ' The ragdoll is reapplied on every frame within 100 ms of the last refresh.
-                If TimeSpanMath.Invoke(TimeMath.Invoke(Clock.Invoke(Clock.CurrentTime), LastAnimTime, TimeMath.Difference), TimeSpanMath.TotalMilliseconds) < 100 Then
+                If TimeSpanMath.Invoke(TimeMath.Invoke(Clock.Invoke(Clock.CurrentTime), LastAnimTime, TimeMath.Difference), TimeSpanMath.TotalMillisecondsSlot) < 100 Then
                     recentlyAnimated = True
-                    PedRagdoll.Invoke(DirectCast(PedAccess.Invoke(Me, PedAccess.Character), Ped), 1000, 1000, Global.Game.Animation.TRagdollType.Unchanged, True, True, False, PedRagdoll.Apply)
+                    PedRagdoll.Invoke(DirectCast(PedAccess.Invoke(Me, PedAccess.Character), Ped), 1000, 1000, Global.Game.Animation.TRagdollType.Unchanged, True, True, False, PedRagdoll.ApplySlot)
                 End If
                 If EntityChecks.Invoke(PedAccess.Invoke(Me, PedAccess.Character), EntityChecks.Tertiary) OrElse Not ActionCheck.Invoke(PedAccess.Invoke(Me, PedAccess.Character), ActionCheck.IsActive) OrElse IsGrabActive Then
                     If IsGrabActive Then
@@ -166,13 +166,13 @@ Namespace Grabbing
                         _isReady = True
                     End If
                     If Not ActionCheck.Invoke(PedAccess.Invoke(Me, PedAccess.Character), ActionCheck.IsActive) Then
-                        PedRagdoll.Invoke(DirectCast(PedAccess.Invoke(Me, PedAccess.Character), Ped), 1000, 1000, Global.Game.Animation.TRagdollType.Unchanged, True, True, False, PedRagdoll.Apply)
+                        PedRagdoll.Invoke(DirectCast(PedAccess.Invoke(Me, PedAccess.Character), Ped), 1000, 1000, Global.Game.Animation.TRagdollType.Unchanged, True, True, False, PedRagdoll.ApplySlot)
                     End If
                     If Not IsGrabActive AndAlso ActionCheck.Invoke(PedAccess.Invoke(Me, PedAccess.Character), ActionCheck.IsActive) AndAlso _isReady Then
                         ' Skipped during the 100 ms ragdoll window above.
                         If Not recentlyAnimated Then
                             AnimationControl.Invoke(DirectCast(PedAccess.Invoke(Me, PedAccess.Character), Ped), False, AnimationControl.Clear)
-                            AnimationPlayer2.Invoke(BoneLookup.Invoke(DirectCast(PedAccess.Invoke(Me, PedAccess.Character), Ped), BoneLookup.Index), AnimationPlayer2.Play)
+                            AnimationPlayer2.Invoke(BoneLookup.Invoke(DirectCast(PedAccess.Invoke(Me, PedAccess.Character), Ped), BoneLookup.Index), AnimationPlayer2.PlaySlot)
                         End If
                     Else
                         StatusFlags.Invoke(_owner, StatusFlags.Reset)
@@ -180,12 +180,12 @@ Namespace Grabbing
                 ElseIf AnimSelector.Invoke(Me, AnimSelector.Selected) = TGrabAnim.oneHand Then
                     ' The fixed one-hand and two-hand poses add the owner's CoverPoint and
                     ' EscapePoint directly, with no smoothing.
-                    EntityLinker.Invoke(PedAccess.Invoke(Me, PedAccess.Character), ModelLookup.Invoke(Me, ModelLookup.Target), 0, BoneIndex.Invoke(ModelLookup.Invoke(Me, ModelLookup.Target), Bone.IK_R_Hand, BoneIndex.Lookup), VectorOps.Invoke(New Vector3(-0.292F, -0.108F, -0.508F), DirectCast(_owner, GrabController).CoverPoint, VectorOps.Add), VectorOps.Invoke(New Vector3(-9.3F, 5.249F, 100), DirectCast(_owner, GrabController).EscapePoint, VectorOps.Add), False, False, False, True, True, False, EntityLinker.Attach)
+                    EntityLinker.Invoke(PedAccess.Invoke(Me, PedAccess.Character), ModelLookup.Invoke(Me, ModelLookup.Target), 0, BoneIndex.Invoke(ModelLookup.Invoke(Me, ModelLookup.Target), Bone.IK_R_Hand, BoneIndex.Lookup), VectorOps.Invoke(New Vector3(-0.292F, -0.108F, -0.508F), DirectCast(_owner, GrabController).CoverPoint, VectorOps.Add), VectorOps.Invoke(New Vector3(-9.3F, 5.249F, 100), DirectCast(_owner, GrabController).EscapePoint, VectorOps.Add), False, False, False, True, True, False, EntityLinker.AttachEntity)
                 ElseIf AnimSelector.Invoke(Me, AnimSelector.Selected) = TGrabAnim.twoHands Then
-                    EntityLinker.Invoke(PedAccess.Invoke(Me, PedAccess.Character), ModelLookup.Invoke(Me, ModelLookup.Target), 0, BoneIndex.Invoke(ModelLookup.Invoke(Me, ModelLookup.Target), Bone.IK_R_Hand, BoneIndex.Lookup), VectorOps.Invoke(New Vector3(-0.116F, -0.546F, -0.111F), DirectCast(_owner, GrabController).CoverPoint, VectorOps.Add), VectorOps.Invoke(New Vector3(71, 92, 184), DirectCast(_owner, GrabController).EscapePoint, VectorOps.Add), False, False, False, True, True, False, EntityLinker.Attach)
+                    EntityLinker.Invoke(PedAccess.Invoke(Me, PedAccess.Character), ModelLookup.Invoke(Me, ModelLookup.Target), 0, BoneIndex.Invoke(ModelLookup.Invoke(Me, ModelLookup.Target), Bone.IK_R_Hand, BoneIndex.Lookup), VectorOps.Invoke(New Vector3(-0.116F, -0.546F, -0.111F), DirectCast(_owner, GrabController).CoverPoint, VectorOps.Add), VectorOps.Invoke(New Vector3(71, 92, 184), DirectCast(_owner, GrabController).EscapePoint, VectorOps.Add), False, False, False, True, True, False, EntityLinker.AttachEntity)
                 ElseIf AnimSelector.Invoke(Me, AnimSelector.Selected) = TGrabAnim.oneHandOnRightSide Then
                     ' A hit selects one offset pair and a miss selects the other.
-                    If RayCaster.Invoke(ModelLookup.Invoke(Me, ModelLookup.Target), 1.0, IntersectOptions.Everything, 0.5, False, RayCaster.Cast) Then
+                    If RayCaster.Invoke(ModelLookup.Invoke(Me, ModelLookup.Target), 1.0, IntersectOptions.Everything, 0.5, False, RayCaster.ProbeBelowOp) Then
                         _handOffsetEnd = New Vector3(0.32F, -0.48F, -0.19F)
                         _handTarget = New Vector3(195, 120, 0)
                     Else
@@ -197,7 +197,7 @@ Namespace Grabbing
                     ' about 69 frames.
                     _anchorPoint = VectorOps.Invoke(_anchorPoint, FloatMath.Invoke(VectorOps.Invoke(_handOffsetEnd, _anchorPoint, VectorOps.Subtract), 0.01F, FloatMath.Multiply), VectorOps.Add)
                     _anchorOffset = VectorOps.Invoke(_anchorOffset, FloatMath.Invoke(VectorOps.Invoke(_handTarget, _anchorOffset, VectorOps.Subtract), 0.01F, FloatMath.Multiply), VectorOps.Add)
-                    EntityLinker.Invoke(PedAccess.Invoke(Me, PedAccess.Character), ModelLookup.Invoke(Me, ModelLookup.Target), 0, BoneIndex.Invoke(ModelLookup.Invoke(Me, ModelLookup.Target), Bone.IK_R_Hand, BoneIndex.Lookup), VectorOps.Invoke(_anchorPoint, DirectCast(_owner, GrabController).CoverPoint, VectorOps.Add), VectorOps.Invoke(_anchorOffset, DirectCast(_owner, GrabController).EscapePoint, VectorOps.Add), False, False, False, True, True, False, EntityLinker.Attach)
+                    EntityLinker.Invoke(PedAccess.Invoke(Me, PedAccess.Character), ModelLookup.Invoke(Me, ModelLookup.Target), 0, BoneIndex.Invoke(ModelLookup.Invoke(Me, ModelLookup.Target), Bone.IK_R_Hand, BoneIndex.Lookup), VectorOps.Invoke(_anchorPoint, DirectCast(_owner, GrabController).CoverPoint, VectorOps.Add), VectorOps.Invoke(_anchorOffset, DirectCast(_owner, GrabController).EscapePoint, VectorOps.Add), False, False, False, True, True, False, EntityLinker.AttachEntity)
                 End If
             End Sub
 #End Region

@@ -16,7 +16,7 @@ Partial Public Class GrabController
         ''' hold always needs at least two calls, because the call that creates the handle returns
         ''' False.
         ''' </summary>
-        Private Function EvaluateGrab() As Boolean
+        Friend Function EvaluateGrab() As Boolean
             ' While a grab is active, every call reapplies the current handle and reports success
             ' without touching the carrying state.
             If IsGrabActive Then

@@ -4,6 +4,76 @@ Imports GTA.Math
 Namespace Grabbing
     Partial Public Class GrabController
 
+        ''' <summary>
+        ''' The controller of one ped (the Anchor) that grabs, carries and throws. It starts with no
+        ''' target; the grab, carry and throw settings get their defaults here.
+        ''' </summary>
+        Public Sub New(ByVal anchor As Object)
+            Me.Anchor = anchor
+            ' While the Anchor is the player's character, UpdateState follows the player's ped.
+            _isLinked = EntityComparer.imp(DirectCast(anchor, Entity), ModelLookup.iha(GameWorld.igv(GameWorld.igu), ModelLookup.igw), EntityComparer.iml)
+            Actor = New GrabAnimator(Me)
+            Handle = New GrabController2(Me)
+            Props = New List(Of Prop)
+            SeenHandles = New List(Of Integer)
+            HandledPeds = New List(Of Integer)
+            _primaryModel = New Model(DirectCast(ModelName, String))
+            AnimDict = ""
+            AnimName = ""
+            AnimClipDict = ""
+            AnimClip = ""
+            AnimDict2 = ""
+            AnimName2 = ""
+            AnimName3 = ""
+            AnimDictionary = ""
+            ClipName = ""
+            Group = ""
+            IdleAnimDict = ""
+            Handler = ""
+            Callback = ""
+            RunAnimName = ""
+            Listener = ""
+            Context = ""
+            CurrentAnimDict = ""
+            ' Approach: the speed factor starts at Radius and climbs by MaxDistance a tick up to
+            ' Height; the grab starts within Weight, and stage 0 gives up after Index2 ms.
+            Radius = 5.0
+            Height = 25.0
+            MaxDistance = 1.0
+            Weight = 1.5
+            Index2 = 5000
+            Threshold = 5.0
+            SpawnDelay = 1.0
+            DelayTime = 1.0
+            BlendRatio = 1.0
+            ' Hold: the target ped is held by the neck in the right hand.
+            GrabBone = Bone.SKEL_R_Hand
+            CurrentBone = Bone.SKEL_Neck_1
+            HitBone = CurrentBone
+            BasePosition2 = New Vector3(0.12F, 0.03F, -0.02F)
+            IsFrozen2 = True
+            IsInterruptible = True
+            CanAttack = True
+            ' Throw: force factors for peds (Speed) and other entities (Pitch), no delay override.
+            Speed = 1.0
+            Pitch = 1.0
+            Scale = 1.0
+            Intensity = 1.0
+            Distance = 1.0
+            KillCount = -1
+            CachedMaxIndex = -1
+            DensityScale = 1.0
+            Limit = 200
+            ' Release push: the local offsets the three release clips push towards, at full scale.
+            AimPoint2 = New Vector3(0.0F, 1.0F, 0.5F)
+            LateralImpulse = New Vector3(0.5F, 1.0F, 0.5F)
+            BaseImpulse = New Vector3(0.0F, 1.0F, 0.25F)
+            Energy = 1.0
+            DampingA = 1.0
+            DampingB = 1.0
+            Aggression = 1.0
+        End Sub
+
         Public Sub RefreshTargetState(targetEntity As Entity, Optional keepInterrupted As Boolean = False, Optional skipRayCheck As Boolean = False, Optional checkAction As Boolean = True, Optional restart As Boolean = False)
             ' IsBusy is cleared on every call and set again only when restart is requested and the
             ' second iio check passes, so an early return can still leave it True.
@@ -83,7 +153,7 @@ Namespace Grabbing
             StartTime = Clock.iat(Clock.ias)
         End Sub
 
-        Private Sub ResetDefaults()
+        Friend Sub ResetDefaults()
             ' These flags are cleared first so each branch below only sets the ones it needs.
             IsLooping = False
             Armed = False
@@ -95,7 +165,7 @@ Namespace Grabbing
             Velocity = ModelSize.jqx(model, ModelSize.jqw)
 
             If EntityChecks.iio(DirectCast(Target, Entity), EntityChecks.iig) Then
-                AnimDict = HashLookup.iaj(15470, HashLookup.iag)
+                AnimClipDict = HashLookup.iaj(15470, HashLookup.iag)
                 AnimClip = HashLookup.iaj(47600, HashLookup.iag)
                 Duration = 0.1233
                 BaseOffset = New Vector3()
@@ -124,10 +194,10 @@ Namespace Grabbing
                 End If
 
                 If smallModel Then
-                    AnimDict = HashLookup.iaj(15470, HashLookup.iag)
+                    AnimClipDict = HashLookup.iaj(15470, HashLookup.iag)
                     AnimClip = HashLookup.iaj(47600, HashLookup.iag)
                     Duration = 0.129
-                    AnimDict = ""
+                    AnimClipDict = ""
                     BaseOffset = New Vector3()
                     Armed = True
                     Mode = 255
@@ -143,7 +213,7 @@ Namespace Grabbing
                     End If
 
                     If useAlternate Then
-                        AnimDict = HashLookup.iaj(15470, HashLookup.iag)
+                        AnimClipDict = HashLookup.iaj(15470, HashLookup.iag)
                         AnimClip = HashLookup.iaj(47600, HashLookup.iag)
                         Duration = 0.164
                         BaseOffset = VectorOps.isl(VectorOps.isl(FloatMath.isf(VectorFactory.imi(VectorFactory.imd), 0.5F, FloatMath.ise), VectorFactory.imi(VectorFactory.ime), VectorOps.isj), FloatMath.isf(VectorFactory.imi(VectorFactory.ils), 0.9F, FloatMath.ise), VectorOps.isj)
@@ -152,7 +222,7 @@ Namespace Grabbing
                         Mode = CByte(Attempts)
                         IsHidden = True
                     Else
-                        AnimDict = HashLookup.iaj(15470, HashLookup.iag)
+                        AnimClipDict = HashLookup.iaj(15470, HashLookup.iag)
                         AnimClip = HashLookup.iaj(47600, HashLookup.iag)
                         Duration = 0.524
                         BaseOffset = New Vector3()
@@ -178,8 +248,8 @@ Namespace Grabbing
         End Function
 
         Public Sub ApplyForce(position As Vector3, speed As Double, Optional running As Boolean = False, Optional precise As Boolean = False)
-            ' This forwards the stored Destination and a fixed 200 to MoveRelay.
-            MoveRelay.kgy(Me, Nothing, speed, running, precise, 200, Destination, MoveRelay.kgw)
+            ' This forwards the given position and a fixed 200 to MoveRelay.
+            MoveRelay.kgy(Me, Nothing, speed, running, precise, 200, position, MoveRelay.kgw)
         End Sub
 
         Public Sub MoveTo(targetEntity As Entity, speed As Double, running As Boolean, Optional precise As Boolean = False, Optional timeout As Integer = 200, Optional position As Vector3 = Nothing)
@@ -209,7 +279,7 @@ Namespace Grabbing
             End If
         End Sub
 
-        Private Function GetBonePosition(targetEntity As Entity) As Vector3
+        Friend Function GetBonePosition(targetEntity As Entity) As Vector3
             Dim position As Vector3 = BoneOps.isi(targetEntity, New Vector3(), BoneOps.isg)
             If EntityChecks.iio(targetEntity, EntityChecks.iig) Then
                 ' DirectCast to Ped throws InvalidCastException if the entity is not a Ped.

@@ -35,7 +35,7 @@ Namespace Grabbing
             If EntityChecks.Check(CType(Target, Entity), EntityChecks.SecondaryTarget) Then
                 ControllerSetup.Run(Me, ControllerSetup.StartTarget)
             End If
-            AnimationPlayer.Stop(CType(Anchor, Ped), DirectCast(AnimDict, String), DirectCast(AnimClip, String), 5.0, AnimationPlayer.StopTarget)
+            AnimationPlayer.Stop(CType(Anchor, Ped), DirectCast(AnimClipDict, String), DirectCast(AnimClip, String), 5.0, AnimationPlayer.StopTarget)
             PedTasks.Run(CType(Anchor, Ped), 5.0, PedTasks.RunTarget)
 
             ' The target must pass the primary check. ActiveIndex below 2 also cancels unless the
@@ -106,7 +106,7 @@ Namespace Grabbing
         ''' Called on every update. The first call starts the pose at a fixed phase and returns
         ''' False. Later calls freeze it at speed 0 and return True.
         ''' </summary>
-        Private Function CheckAnimation(rate As Double) As Boolean
+        Friend Function CheckAnimation(rate As Double) As Boolean
             Dim result As Boolean
             Dim notPlaying As Boolean = Not EntityCheck.IsPlaying(CType(Anchor, Entity), HashLookup.GetString(13334, HashLookup.GetStringTarget), HashLookup.GetString(48034, HashLookup.GetStringTarget), 1.0, EntityCheck.IsPlayingTarget)
 
@@ -124,7 +124,7 @@ Namespace Grabbing
         ''' <summary>
         ''' Works the same way as CheckAnimation, but with the second clip and its own start phase.
         ''' </summary>
-        Private Function PlayMovement(rate As Double) As Boolean
+        Friend Function PlayMovement(rate As Double) As Boolean
             Dim result As Boolean
             Dim notPlaying As Boolean = Not EntityCheck.IsPlaying(CType(Anchor, Entity), HashLookup.GetString(13334, HashLookup.GetStringTarget), HashLookup.GetString(48094, HashLookup.GetStringTarget), 1.0, EntityCheck.IsPlayingTarget)
 
@@ -139,7 +139,7 @@ Namespace Grabbing
             Return result
         End Function
 
-        Private Sub ResetAnimations()
+        Friend Sub ResetAnimations()
             AnimationPlayer.Stop(CType(Anchor, Ped), HashLookup.GetString(13334, HashLookup.GetStringTarget), HashLookup.GetString(48034, HashLookup.GetStringTarget), 1.5, AnimationPlayer.StopTarget)
             AnimationPlayer.Stop(CType(Anchor, Ped), HashLookup.GetString(13334, HashLookup.GetStringTarget), HashLookup.GetString(48094, HashLookup.GetStringTarget), 1.5, AnimationPlayer.StopTarget)
         End Sub
@@ -148,7 +148,7 @@ Namespace Grabbing
         ''' Stage machine driven by Charges. 1 starts the clip, 2 holds it, 3 plays until release
         ''' and throws, 4 plays the follow-through, and 5 settles. Charges 0 means idle.
         ''' </summary>
-        Private Sub UpdateState2()
+        Friend Sub UpdateState2()
             Dim currentTime As Date
             Dim elapsed As TimeSpan
             Dim flags As Game.Animation.animFlags
@@ -267,7 +267,7 @@ Namespace Grabbing
                         Velocity2 = FloatMath.Multiply(direction, CSng(force), FloatMath.MultiplyTarget)
                         ' A player-character target gets half the launch velocity and, when
                         ' attached, half the attach time (250 ms instead of 500).
-                        If EntityComparer.Matches(CType(Target, Entity), ModelLookup.GetCharacter(GameWorld.GetPlayer(GameWorld.GetPlayerTarget), ModelLookup.GetCharacterTarget), EntityComparer.MatchesTarget) Then
+                        If EntityComparer.Compare(CType(Target, Entity), ModelLookup.GetCharacter(GameWorld.GetPlayer(GameWorld.GetPlayerTarget), ModelLookup.GetCharacterTarget), EntityComparer.MatchesTarget) Then
                             Velocity2 = FloatMath.Multiply(Velocity2, 0.5F, FloatMath.MultiplyTarget)
                         End If
 
@@ -282,7 +282,7 @@ Namespace Grabbing
 
                         If attach Then
                             attachTime = 500
-                            If EntityComparer.Matches(CType(Target, Entity), ModelLookup.GetCharacter(GameWorld.GetPlayer(GameWorld.GetPlayerTarget), ModelLookup.GetCharacterTarget), EntityComparer.MatchesTarget) Then
+                            If EntityComparer.Compare(CType(Target, Entity), ModelLookup.GetCharacter(GameWorld.GetPlayer(GameWorld.GetPlayerTarget), ModelLookup.GetCharacterTarget), EntityComparer.MatchesTarget) Then
                                 attachTime = 250
                             End If
                             attachment = New Game.Animation.AttachmentData(CType(Target, Entity), Velocity2, attachTime, Bone.SKEL_ROOT, "")
@@ -326,7 +326,7 @@ Namespace Grabbing
         ''' so the next swing speed does not inherit a boosted value. AnimDict2 and AnimName2 must
         ''' still hold the clip to stop, so they are left set.
         ''' </summary>
-        Private Sub Release()
+        Friend Sub Release()
             Dim hasCharges As Boolean = Charges > 0
             If Not hasCharges Then
                 Return

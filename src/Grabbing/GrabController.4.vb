@@ -1,7 +1,6 @@
 Namespace Grabbing
 Partial Public Class GrabController
 
-    Public AnimClipDict As Object
 
     Private Recovering As Boolean
 
@@ -34,7 +33,7 @@ Partial Public Class GrabController
                 ControllerSetup.Apply(Me, ControllerSetup.Alert)
             End If
 
-            Dim targetExists As Boolean = EntityChecks.Check(Target, EntityChecks.Exists)
+            Dim targetExists As Boolean = EntityChecks.Check(Target, EntityChecks.ExistsCheck)
 
             If targetExists Then
 
@@ -158,7 +157,7 @@ Partial Public Class GrabController
 
                 End If
 
-                If EntityChecks.Check(Target, EntityChecks.Exists) Then
+                If EntityChecks.Check(Target, EntityChecks.ExistsCheck) Then
 
                     EntityCleanup.Clear(Target, EntityCleanup.Token)
 
@@ -185,7 +184,7 @@ Partial Public Class GrabController
     ''' Advances the reaction: 1 plays the clip, 2 releases and pushes the target, 3 refreshes until
     ''' BalanceThreshold is reached.
     ''' </summary>
-    Private Sub UpdateBalance()
+    Friend Sub UpdateBalance()
 
         Dim active As Boolean = State > 0
 
@@ -246,7 +245,7 @@ Partial Public Class GrabController
                             ControllerSetup.Apply(Actor, ControllerSetup.Attach)
                             AlertSystem.Notify(Handle, False, AlertSystem.Token)
 
-                            Dim targetExists As Boolean = EntityChecks.Check(Target, EntityChecks.Exists)
+                            Dim targetExists As Boolean = EntityChecks.Check(Target, EntityChecks.ExistsCheck)
 
                             If targetExists Then
 
@@ -340,7 +339,7 @@ Partial Public Class GrabController
 
     End Sub
 
-    Private Sub PlayAndReset()
+    Friend Sub PlayAndReset()
 
         Dim active As Boolean = State > 0
 
@@ -368,7 +367,7 @@ Partial Public Class GrabController
 
         IsLocked2 = False
 
-        Dim anchorExists As Boolean = EntityChecks.Check(Anchor, EntityChecks.Exists)
+        Dim anchorExists As Boolean = EntityChecks.Check(Anchor, EntityChecks.ExistsCheck)
 
         If anchorExists Then
 
@@ -377,7 +376,7 @@ Partial Public Class GrabController
 
         End If
 
-        Dim targetExists As Boolean = EntityChecks.Check(Target, EntityChecks.Exists)
+        Dim targetExists As Boolean = EntityChecks.Check(Target, EntityChecks.ExistsCheck)
 
         If targetExists Then
 
@@ -403,10 +402,10 @@ Partial Public Class GrabController
         Return State > 0
     End Function
 
-    Private Sub AbortReaction()
+    Friend Sub AbortReaction()
 
         ' The fifth argument is true only when the target exists and is not restrained.
-        ReactionRunner.Run(Me, True, True, True, EntityChecks.Check(Target, EntityChecks.Exists) AndAlso Not PedQuery.Has(Target, PedQuery.Restrained), False, ReactionRunner.Token)
+        ReactionRunner.Run(Me, True, True, True, EntityChecks.Check(Target, EntityChecks.ExistsCheck) AndAlso Not PedQuery.Has(Target, PedQuery.Restrained), False, ReactionRunner.Token)
 
         ReactionEvents.Raise(Me, ReactionEvents.Stopped)
 

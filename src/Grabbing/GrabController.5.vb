@@ -14,7 +14,7 @@ Partial Public Class GrabController
     ''' Counts as within the window only when the measured span from Deadline2 is below 300; exactly
     ''' 300 is outside.
     ''' </summary>
-    Private Function IsWithinHitWindow() As Boolean
+    Friend Function IsWithinHitWindow() As Boolean
         Dim withinWindow As Boolean
         Dim currentTime As DateTime
         Dim elapsed As TimeSpan
@@ -27,7 +27,7 @@ Partial Public Class GrabController
     ''' <summary>
     ''' Returns False and leaves Target untouched when either check fails.
     ''' </summary>
-    Private Function ApplyRagdoll() As Boolean
+    Friend Function ApplyRagdoll() As Boolean
         Dim applied As Boolean
         Dim canGrab As Boolean
         Dim needsRagdoll As Boolean

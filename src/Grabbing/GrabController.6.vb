@@ -1,7 +1,7 @@
 Namespace Grabbing
     Partial Public Class GrabController
 
-        Private Sub ProcessMission()
+        Friend Sub ProcessMission()
             ' This returns before the Try, so while Charges is positive no stage advances, no
             ' timeout is checked and no error cleanup runs.
             If Charges > 0 Then
@@ -28,7 +28,7 @@ Namespace Grabbing
 
                 If ActiveIndex = 0 Then
                     currentTime = Clock.Read(Clock.Source)
-                    elapsed = TimeMath.Difference(currentTime, StartTime, TimeMath.Source)
+                    elapsed = TimeMath.Compute(currentTime, StartTime, TimeMath.Source)
                     ' If stage 0 runs past Index2, the grab is abandoned and the anchor is
                     ' ragdolled through StepC. Stage 1 allows twice that limit.
                     If TimeSpanMath.Total(elapsed, TimeSpanMath.Source) > Index2 Then
@@ -178,7 +178,7 @@ Namespace Grabbing
 
                 ElseIf ActiveIndex = 1 Then
                     currentTime = Clock.Read(Clock.Source)
-                    elapsed = TimeMath.Difference(currentTime, StartTime, TimeMath.Source)
+                    elapsed = TimeMath.Compute(currentTime, StartTime, TimeMath.Source)
                     ' The limit is double stage 0's, measured from the StartTime that was reset on
                     ' entering stage 1.
                     If TimeSpanMath.Total(elapsed, TimeSpanMath.Source) > Index2 * 2 Then
@@ -267,9 +267,9 @@ Namespace Grabbing
 
                         IsAlerted = True
                         EntityLink.Apply(DirectCast(Target, GTA.Entity), DirectCast(Anchor, GTA.Entity), True, EntityLink.Op)
-                        ' Without CanAttack, a target that fails CheckB ends the grab here, before
+                        ' Without CanAttack, a target that fails DeadCheck ends the grab here, before
                         ' ActiveIndex becomes 4, so stage 4 is never reached.
-                        If Not PedQuery.Check(Target, PedQuery.CheckB) Then
+                        If Not PedQuery.Check(Target, PedQuery.DeadCheck) Then
                             If Not CanAttack Then
                                 ControllerSetup.Apply(Me, ControllerSetup.StepC)
                                 Return
@@ -296,13 +296,13 @@ Namespace Grabbing
                     End If
 
                     currentTime = Clock.Read(Clock.Source)
-                    elapsed = TimeMath.Difference(currentTime, LastHit, TimeMath.Source)
+                    elapsed = TimeMath.Compute(currentTime, LastHit, TimeMath.Source)
                     Dim recentlyHit As Boolean = TimeSpanMath.Total(elapsed, TimeSpanMath.Source) < 200.0
                     position = EntityPosition.Read(Anchor, EntityPosition.PositionB)
                     ' Suppressed also holds for any recent hit, with or without a weapon.
                     Suppressed = (VectorDistance2.Length(position, VectorDistance2.Op) > 4.0F AndAlso Not Armed AndAlso Not HasWeapon) OrElse recentlyHit
 
-                    If Not PedQuery.Check(Me, PedQuery.CheckC) Then
+                    If Not PedQuery.Check(Me, PedQuery.ActiveReaction) Then
                         If ScriptInvoker2.Invoke(Actor, True, ScriptInvoker2.Op) Then
                             ControllerSetup.Apply(Actor, ControllerSetup.StepH)
                         ElseIf Not PedQuery.Check(Handle, PedQuery.CheckD) Then
@@ -349,7 +349,7 @@ Namespace Grabbing
                             Dim idleName As String = HashLookup.GetString(48406, HashLookup.Table)
                             Dim idleFlags As Game.Animation.animFlags = CType(9, Game.Animation.animFlags)
                             currentTime = Clock.Read(Clock.Source)
-                            elapsed = TimeMath.Difference(currentTime, LastSeen, TimeMath.Source)
+                            elapsed = TimeMath.Compute(currentTime, LastSeen, TimeMath.Source)
                             ' blendSpeed is fixed at 0.05, so once the idle clip is playing the
                             ' ElseIf always runs. _wasDamaged makes the idle clip stop only once
                             ' after LastSeen goes stale.
@@ -384,17 +384,17 @@ Namespace Grabbing
                         End If
                     End If
 
-                    ' Three cases decide expiry. A target passing CheckB never expires. If Handle
+                    ' Three cases decide expiry. A target passing DeadCheck never expires. If Handle
                     ' fails CheckD, the grab expires at once. Otherwise it expires once more than
                     ' 1000 has passed since Handle's LastGrabTime.
                     Dim expired As Boolean
-                    If PedQuery.Check(Target, PedQuery.CheckB) Then
+                    If PedQuery.Check(Target, PedQuery.DeadCheck) Then
                         expired = False
                     ElseIf Not PedQuery.Check(Handle, PedQuery.CheckD) Then
                         expired = True
                     Else
                         currentTime = Clock.Read(Clock.Source)
-                        elapsed = TimeMath.Difference(currentTime, DirectCast(Handle, GrabController2).LastGrabTime, TimeMath.Source)
+                        elapsed = TimeMath.Compute(currentTime, DirectCast(Handle, GrabController2).LastGrabTime, TimeMath.Source)
                         expired = TimeSpanMath.Total(elapsed, TimeSpanMath.Source) > 1000.0
                     End If
 

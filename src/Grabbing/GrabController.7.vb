@@ -54,7 +54,7 @@ Partial Public Class GrabController
             If EntityChecks.Check(CType(Target, GTA.Entity), EntityChecks.StateCheck) Then
                 ' Passes when the grab is not Interrupted, when the action check fails, or when
                 ' the first query holds.
-                If Not Interrupted OrElse Not ActionCheck.Check(Target, ActionCheck.CheckHandler) OrElse PedQuery.Query(Me, PedQuery.FirstQuery) Then
+                If Not Interrupted OrElse Not ActionCheck.Check(Target, ActionCheck.CheckHandler) OrElse PedQuery.Query(Me, PedQuery.CooldownElapsed) Then
                     If EntityChecks.Check(CType(Target, GTA.Entity), EntityChecks.FlagCheck) Then
                         bone = CurrentBone
                         ' HitBone is used for one tick only. It is then reset to CurrentBone, so
@@ -66,7 +66,7 @@ Partial Public Class GrabController
                         PhysicsLinker.Attach(CType(Target, GTA.Entity), CType(_heldEntity, GTA.Entity), BoneLookup2.GetIndex(CType(Target, GTA.Ped), CInt(bone), BoneLookup2.GetIndexHandler), 0, VectorFactory.Create(VectorFactory.CreateHandler), VectorFactory.Create(VectorFactory.CreateHandler), VectorFactory.Create(VectorFactory.CreateHandler), IsFrozen, 0, False, False, False, 0, PhysicsLinker.AttachHandler)
                     Else
                         LastCheckTime = Clock.Now(Clock.NowHandler)
-                        If ActionCheck.Check(Target, ActionCheck.CheckHandler) AndAlso Not PedQuery.Query(Me, PedQuery.SecondQuery) Then
+                        If ActionCheck.Check(Target, ActionCheck.CheckHandler) AndAlso Not PedQuery.Query(Me, PedQuery.WithinHitWindow) Then
                             currentTime = Clock.Now(Clock.NowHandler)
                             elapsed = TimeMath.Subtract(currentTime, StartTime2, TimeMath.SubtractHandler)
                             ' Replays are limited to one per 500 of the value TimeSpanMath.Total
@@ -124,7 +124,7 @@ Partial Public Class GrabController
             If EntityChecks.Check(CType(Target, GTA.Entity), EntityChecks.StateCheck) Then
                 ' The target attaches directly to the Anchor bone with no carrier. Only BaseOffset
                 ' and the computed X shift set its position.
-                EntityLinker.Attach(CType(Target, GTA.Entity), CType(Anchor, GTA.Entity), 0, BoneLookup2.GetIndex(CType(Anchor, GTA.Ped), 24818, BoneLookup2.GetIndexHandler), VectorOps.Combine(New GTA.Math.Vector3(CSng(baseShift.Z * 0.5), 0, 0), BaseOffset, VectorOps.CombineHandler), New GTA.Math.Vector3(0, 90, 0), False, False, False, False, True, False, EntityLinker.AttachHandler)
+                EntityLinker.Attach(CType(Target, GTA.Entity), CType(Anchor, GTA.Entity), 0, BoneLookup2.GetIndex(CType(Anchor, GTA.Ped), 24818, BoneLookup2.GetIndexHandler), VectorOps.Combine(New GTA.Math.Vector3(CSng(baseShift.X * 0.5), 0, 0), BaseOffset, VectorOps.CombineHandler), New GTA.Math.Vector3(0, 90, 0), False, False, False, False, True, False, EntityLinker.AttachHandler)
             Else
                 EntityActions.Apply(Target, VectorFactory.Create(VectorFactory.CreateHandler), EntityActions.ApplyHandler)
                 heightDelta = 0
@@ -167,7 +167,7 @@ Partial Public Class GrabController
     End Function
 
 
-    Private Sub ApplyAnimation()
+    Friend Sub ApplyAnimation()
         ' The animation only starts when it is not already playing, so it is not restarted on
         ' every call.
         If Not EntityCheck.IsPlaying(CType(Anchor, GTA.Entity), DirectCast(AnimName3, String), DirectCast(AnimDictionary, String), 1, EntityCheck.IsPlayingHandler) Then
@@ -179,7 +179,7 @@ Partial Public Class GrabController
         End If
     End Sub
 
-    Private Sub PlayPedAnimation()
+    Friend Sub PlayPedAnimation()
         AnimationPlayer.Play(CType(Anchor, GTA.Ped), DirectCast(AnimName3, String), DirectCast(AnimDictionary, String), 1.5, AnimationPlayer.PlayHandler)
     End Sub
 

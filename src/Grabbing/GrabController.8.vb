@@ -5,7 +5,7 @@ Imports GTA.Native
 Namespace Grabbing
     Partial Class GrabController
 
-        Private Sub UpdatePedBehavior()
+        Friend Sub UpdatePedBehavior()
             Dim collided As Boolean
 
             If Not EntityChecks.Check(TargetProxy.GetTarget(Me, TargetProxy.GetTargetFn), EntityChecks.ExistsFn) Then
@@ -138,7 +138,7 @@ Namespace Grabbing
             If _isFlagged AndAlso CachedIndex > 0 AndAlso DensityScale > 0 Then
                 If Not collided Then
                     ' The ray runs one unit from the target along its direction of travel.
-                    Dim ray As RaycastResult = Raycaster.Cast(EntityPosition.Get(TargetProxy.GetTarget(Me, TargetProxy.GetTargetFn), EntityPosition.PositionFn), VectorOps.Add(EntityPosition.Get(TargetProxy.GetTarget(Me, TargetProxy.GetTargetFn), EntityPosition.PositionFn), VectorMath.Normalize(EntityPosition.Get(TargetProxy.GetTarget(Me, TargetProxy.GetTargetFn), EntityPosition.VelocityFn), VectorMath.NormalizeFn), VectorOps.AddFn), IntersectOptions.Everything, TargetProxy.GetTarget(Me, TargetProxy.GetTargetFn), Raycaster.CastFn)
+                    Dim ray As RaycastResult = Raycaster.Cast(EntityPosition.Get(TargetProxy.GetTarget(Me, TargetProxy.GetTargetFn), EntityPosition.PositionFn), VectorOps.Add(EntityPosition.Get(TargetProxy.GetTarget(Me, TargetProxy.GetTargetFn), EntityPosition.PositionFn), VectorMath.Normalize(EntityPosition.Get(TargetProxy.GetTarget(Me, TargetProxy.GetTargetFn), EntityPosition.VelocityFn), VectorMath.NormalizeFn), VectorOps.AddFn), IntersectOptions.Everything, TargetProxy.GetTarget(Me, TargetProxy.GetTargetFn), Raycaster.RaycastFn)
                     collided = HitUtil.Test(ray, HitUtil.HitAnythingFn)
 
                     If Not collided Then
@@ -183,7 +183,7 @@ Namespace Grabbing
             EventHub.Raise(Me, EventHub.RaiseFn)
         End Sub
 
-        Private Sub Reset()
+        Friend Sub Reset()
             _isFlagged = True
             DensityScale = 1
             HandledPeds.Clear()
@@ -225,7 +225,7 @@ Namespace Grabbing
             End Try
         End Sub
 
-        Private Sub RunStateMachine()
+        Friend Sub RunStateMachine()
             Dim currentTime As DateTime
             Dim elapsed As TimeSpan
 
@@ -233,7 +233,7 @@ Namespace Grabbing
                 If _currentState = 1 Then
                     ModelUnloader.Apply(_primaryModel, ModelUnloader.ApplyFn)
                     ' The prop is placed at a point from RandomPoint with bounds 15 and 15.
-                    _heldEntity = PropFactory.Create(_primaryModel, Geometry.RandomPoint(15.0, 15.0, True, Geometry.RandomPointFn), False, False, PropFactory.CreateFn)
+                    _heldEntity = PropFactory.Invoke(_primaryModel, Geometry.RandomPoint(15.0, 15.0, True, Geometry.RandomPointFn), False, False, PropFactory.CreateFn)
                     _currentState = 2
                     ' This marks the start of the 200 ms wait in state 2.
                     _nextCheckAt = Clock.Now(Clock.NowFn)

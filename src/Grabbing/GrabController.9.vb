@@ -71,7 +71,7 @@ Partial Public Class GrabController
     ''' Each call moves the anchor 10% of the remaining distance, times adj. Example: anchor
     ''' (0,0,0), goal (10,0,0), adj 1 gives (1,0,0), and adj 2 gives (2,0,0).
     ''' </summary>
-    Private Sub ApplyDirectionalForce(ByVal goal As Vector3, Optional ByVal flatten As Boolean = False, Optional ByVal adj As Double = 1.0)
+    Friend Sub ApplyDirectionalForce(ByVal goal As Vector3, Optional ByVal flatten As Boolean = False, Optional ByVal adj As Double = 1.0)
         Dim current As Vector3
 
         ' With flatten the goal height becomes 0, so the vertical part of the step pulls toward Z
@@ -106,11 +106,11 @@ Partial Public Class GrabController
             Return (_grabLevel > 0)
         End Function
 
-        Private Function GetGrabbedPed() As Ped
+        Friend Function GetGrabbedPed() As Ped
             Return CType(CType(_session, GrabController).Anchor, Ped)
         End Function
 
-        Private Function GetGrabbedEntity() As Entity
+        Friend Function GetGrabbedEntity() As Entity
             Return CType(CType(_session, GrabController).Target, Entity)
         End Function
 #End Region
@@ -350,7 +350,7 @@ Partial Public Class GrabController
 
 
 #Region "GetAnimNow"
-        Private Function ChooseGrabAnim() As TGrabAnim
+        Friend Function ChooseGrabAnim() As TGrabAnim
 
             Dim rightSide As Boolean
             ' The right-side choice is only possible once the grab has started. Cover or IsEnabled

@@ -34,7 +34,7 @@ Partial Public Class GrabController
     Public Weight As Double
     Public IsLocked As Boolean
     Public IsLocked2 As Boolean
-    Public ClipDict As Object 'String
+    Public AnimClipDict As Object 'String
     Public AnimClip As Object 'String
     Public Duration As Double
     Private BaseOffset As Vector3
@@ -175,7 +175,7 @@ Partial Public Class GrabController
         Catch ex As Exception
         End Try
         ' The release message only goes out while the held entity still exists in the world.
-        If EntityChecks.Check(DirectCast(Me._heldEntity, Entity), EntityChecks.Exists) Then
+        If EntityChecks.Check(DirectCast(Me._heldEntity, Entity), EntityChecks.ExistsCheck) Then
             MessageSender.Send(Me._heldEntity, MessageSender.Release)
         End If
     End Sub
@@ -187,7 +187,7 @@ Partial Public Class GrabController
         If Me._wasInterrupted Then
             ' The flag is cleared before playing, so the clip replays only once per interruption.
             Me._wasInterrupted = False
-            AnimationPlayer.sayFromPed(DirectCast(Me.Anchor, Ped), DirectCast(Me.ClipDict, String), DirectCast(Me.AnimClip, String), 1.5, AnimationPlayer.FromPed)
+            AnimationPlayer.sayFromPed(DirectCast(Me.Anchor, Ped), DirectCast(Me.AnimClipDict, String), DirectCast(Me.AnimClip, String), 1.5, AnimationPlayer.FromPed)
         End If
     End Sub
 
@@ -195,20 +195,20 @@ Partial Public Class GrabController
     ''' Returns True at once when IsReadyToCheck is set. Otherwise it is True only while the elapsed
     ''' Total since _lastCheck is under 200. For example, 150 gives True and 250 gives False.
     ''' </summary>
-    Private Function HasCooldownElapsed() As Boolean
+    Friend Function HasCooldownElapsed() As Boolean
         If Me.IsReadyToCheck Then
             Return True
         End If
         Dim current As DateTime = Clock.Read(Clock.CurrentTime)
         Dim elapsed As TimeSpan = TimeMath.Compute(current, Me._lastCheck, TimeMath.Difference)
-        Return TimeSpanMath.Compute(elapsed, TimeSpanMath.Total) < 200
+        Return TimeSpanMath.Compute(elapsed, TimeSpanMath.TotalMillisecondsSlot) < 200
     End Function
 
     Public Sub PlayScaledAnimation(Optional ByVal factor As Double = 1)
         ' Both clips share one rate of 1.5 times factor. The default factor of 1 gives 1.5, and a
         ' factor of 2 gives 3.0.
         AnimationPlayer.sayFromPed(DirectCast(Me.Anchor, Ped), DirectCast(Me.AnimDict, String), DirectCast(Me.AnimName, String), 1.5 * factor, AnimationPlayer.FromPed)
-        AnimationPlayer.sayFromPed(DirectCast(Me.Anchor, Ped), DirectCast(Me.ClipDict, String), DirectCast(Me.AnimClip, String), 1.5 * factor, AnimationPlayer.FromPed)
+        AnimationPlayer.sayFromPed(DirectCast(Me.Anchor, Ped), DirectCast(Me.AnimClipDict, String), DirectCast(Me.AnimClip, String), 1.5 * factor, AnimationPlayer.FromPed)
         FrameDelay.dragForceF(Me.Actor, factor, FrameDelay.dragFTypeAudio)
         JobRunner.Run(Me.Handle, JobRunner.ReleaseHandle)
     End Sub
@@ -220,10 +220,10 @@ Partial Public Class GrabController
             ' A carrier whose target has vanished is raised with False and forgotten. Otherwise
             ' its held entity is unfrozen if frozen.
             If Me.Carrier IsNot Nothing Then
-                If Not EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.Exists) Then
+                If Not EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.ExistsCheck) Then
                     AlertSystem.Raise(Me.Carrier, False, AlertSystem.Release)
                     Me.Carrier = Nothing
-                ElseIf EntityChecks.Check(DirectCast(DirectCast(Me.Carrier, Global.Game.Animation.EntityHolder).HeldEntity, Entity), EntityChecks.Exists) Then
+                ElseIf EntityChecks.Check(DirectCast(DirectCast(Me.Carrier, Global.Game.Animation.EntityHolder).HeldEntity, Entity), EntityChecks.ExistsCheck) Then
                     If ObjectChecks.Check(DirectCast(Me.Carrier, Global.Game.Animation.EntityHolder).HeldEntity, ObjectChecks.IsFrozen) Then
                         AnimationControl.SetFlag(DirectCast(Me.Carrier, Global.Game.Animation.EntityHolder).HeldEntity, False, AnimationControl.Frozen)
                     End If
@@ -234,8 +234,8 @@ Partial Public Class GrabController
             ' A missing target does not stop the update. The held entity is released and dropped,
             ' and the rest still runs. With a target present, a False from ScriptInvoker2 ends
             ' this update early.
-            If Not EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.Exists) Then
-                If EntityChecks.Check(DirectCast(Me._heldEntity, Entity), EntityChecks.Exists) Then
+            If Not EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.ExistsCheck) Then
+                If EntityChecks.Check(DirectCast(Me._heldEntity, Entity), EntityChecks.ExistsCheck) Then
                     MessageSender.Send(Me._heldEntity, MessageSender.Release)
                 End If
                 Me._heldEntity = Nothing
@@ -256,7 +256,7 @@ Partial Public Class GrabController
 
             If Me.IsSwitching Then
                 ' IsSwitching stays set only while the target exists and is dead.
-                If Not EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.Exists) OrElse Not EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.IsDead) Then
+                If Not EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.ExistsCheck) OrElse Not EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.IsDead) Then
                     Me.IsSwitching = False
                 End If
             End If
@@ -286,14 +286,14 @@ Partial Public Class GrabController
             ' The held entity is unfrozen and its binding cleared, while the target and the
             ' grabbed entity are frozen in place. Each freeze is applied only when that entity
             ' exists and is not already frozen.
-            If EntityChecks.Check(DirectCast(Me._heldEntity, Entity), EntityChecks.Exists) AndAlso ObjectChecks.Check(Me._heldEntity, ObjectChecks.IsFrozen) Then
+            If EntityChecks.Check(DirectCast(Me._heldEntity, Entity), EntityChecks.ExistsCheck) AndAlso ObjectChecks.Check(Me._heldEntity, ObjectChecks.IsFrozen) Then
                 AnimationControl.SetFlag(Me._heldEntity, False, AnimationControl.Frozen)
                 HotkeyBinder.Bind(Me._heldEntity, 0, HotkeyBinder.Clear)
             End If
-            If EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.Exists) AndAlso Not ObjectChecks.Check(Me.Target, ObjectChecks.IsFrozen) Then
+            If EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.ExistsCheck) AndAlso Not ObjectChecks.Check(Me.Target, ObjectChecks.IsFrozen) Then
                 AnimationControl.SetFlag(Me.Target, True, AnimationControl.Frozen)
             End If
-            If EntityChecks.Check(TargetLookup.Find(Me, TargetLookup.Grabbed), EntityChecks.Exists) AndAlso Not ObjectChecks.Check(TargetLookup.Find(Me, TargetLookup.Grabbed), ObjectChecks.IsFrozen) Then
+            If EntityChecks.Check(TargetLookup.Find(Me, TargetLookup.Grabbed), EntityChecks.ExistsCheck) AndAlso Not ObjectChecks.Check(TargetLookup.Find(Me, TargetLookup.Grabbed), ObjectChecks.IsFrozen) Then
                 AnimationControl.SetFlag(TargetLookup.Find(Me, TargetLookup.Grabbed), True, AnimationControl.Frozen)
             End If
         Catch ex As Exception
@@ -311,7 +311,7 @@ Partial Public Class GrabController
 
     Public Function IsIdle() As Boolean
         ' Returns True only when no target exists and State is 0. Any live target makes it False.
-        If Not EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.Exists) Then
+        If Not EntityChecks.Check(DirectCast(Me.Target, Entity), EntityChecks.ExistsCheck) Then
             Return Me.State = 0
         End If
         Return False

@@ -54,6 +54,20 @@ Namespace IniStorage
         End Sub
 
         ''' <summary>
+        ''' Writes a string, the form ReadString and ReadInt read back.
+        ''' </summary>
+        Public Sub WriteString(ByVal key As String, ByVal section As String, ByVal value As String)
+            WriteIniString(key, section, value)
+        End Sub
+
+        ''' <summary>
+        ''' Writes a bool as "True"/"False", the form ReadBool expects.
+        ''' </summary>
+        Public Sub WriteBool(ByVal key As String, ByVal section As String, ByVal value As Boolean)
+            WriteIniString(key, section, CStr(value))
+        End Sub
+
+        ''' <summary>
         ''' Opens the ini at the given path, or at the default location.
         ''' </summary>
         ''' <param name="path">The file to use</param>

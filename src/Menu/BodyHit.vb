@@ -25,6 +25,27 @@ Partial Public Class ScriptHost
                 Public AttachRotation As Vector3
 
                 ''' <summary>
+                ''' A head cut of the ped p: p keeps the head part (Anchor) and a copy of it made
+                ''' in its place is the body (Host). Nothing is attached to the head yet (Attachee,
+                ''' Target). The group's bone-draw call (TryStartReaction) is reached through
+                ''' _hostEntity.
+                ''' </summary>
+                Public Sub New(ByVal p As Ped, ByVal owner As PedEffects)
+                    Diagnostics2.iad(Diagnostics2.hzj)
+                    Diagnostics2.iad(Diagnostics2.hzk)
+                    _hostEntity = owner
+                    Anchor = p
+                    Attachee = Nothing
+                    Target = Nothing
+                    Dim body As Ped = World.CreatePed(p.Model, p.Position)
+                    If body IsNot Nothing AndAlso body.Exists() Then
+                        [Function].Call(Hash.CLONE_PED_TO_TARGET, p, body)
+                        body.Heading = p.Heading
+                    End If
+                    Host = body
+                End Sub
+
+                ''' <summary>
                 ''' This does nothing when Host no longer exists. Every step after this point casts
                 ''' Host without checking it again.
                 ''' </summary>

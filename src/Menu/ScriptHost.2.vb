@@ -68,7 +68,7 @@ Namespace Menu
         ''' Steps past items whose IsSelected is set, wrapping at either end. Stopping on return to
         ''' the start keeps a page where every item is flagged from looping forever.
         ''' </summary>
-        Private Sub UpdateSelection(forward As Boolean)
+        Friend Sub UpdateSelection(forward As Boolean)
             Dim start As Short = CShort(DirectCast(CurrentLine, MenuPage).SelectedIndex)
             ' An empty page makes the Items lookup throw. The exception is swallowed, so
             ' SelectedIndex stays where it was.

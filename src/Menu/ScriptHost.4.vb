@@ -8,24 +8,24 @@ Namespace Menu
 
         Public Sub DrawDescriptions()
             If Now.Subtract(_lastRefreshedAt).TotalMilliseconds < 500 Then
-                RefreshMenu()
+                DisableCellphoneControls()
             End If
             Try
                 If IsDirty AndAlso Now.Subtract(LastChangedAt).TotalMilliseconds > 200 Then
                     IsDirty = False
                     Try
-                        OpenSettings()
+                        EnsurePendingPair()
                         WriteIniValue(_pendingPair, "", "" & Source, CStr(Lines.IndexOf(_currentSection)))
-                        WriteIniValue(_pendingPair, "", "" & Source, CStr(_currentIndex))
+                        WriteIniValue(_pendingPair, "", "" & Source & CStr(Lines.IndexOf(_currentSection)), CStr(_currentIndex))
                     Catch
                     End Try
                 End If
 
                 If IsMultiSelect Then
                     IsExpanded = False
-                    UpdateLayout()
+                    UpdateSelection()
                     Dim headerOffset As Double = 0
-                    If FilterText <> "" AndAlso IsHeaderLoaded() Then
+                    If FilterText <> "" AndAlso MatchesFilter() Then
                         headerOffset = 0.038360000000000005
                     End If
 
@@ -33,13 +33,13 @@ Namespace Menu
                         _isCollapsed = False
                         If Lines.Count > 0 Then
                             For Each page As MenuPage In Lines
-                                If FindItem(page, "") Is Nothing Then
+                                If page.FindItemByName("") Is Nothing Then
                                     Dim firstItem As New MenuItem(Me, "", "", False)
                                     firstItem.BorderColor = AccentColor
                                     firstItem.IsChecked = True
                                     page.Items.Insert(0, firstItem)
                                 End If
-                                If FindItem(page, "") Is Nothing Then
+                                If page.FindItemByName("") Is Nothing Then
                                     Dim lastItem As New MenuItem(Me, "", "", False)
                                     lastItem.BorderColor = AccentColor
                                     lastItem.IsChecked = True
@@ -55,9 +55,9 @@ Namespace Menu
                         If _isDirtyCache Then
                             _isDirtyCache = False
                             Try
-                                OpenSettings()
+                                EnsurePendingPair()
                                 Dim savedPage As Integer = ReadIniValue(_pendingPair, "", "" & Source, 0, True)
-                                Dim savedItem As Integer = ReadIniValue(_pendingPair, "", "" & Source, 0, True)
+                                Dim savedItem As Integer = ReadIniValue(_pendingPair, "", "" & Source & CStr(savedPage), 0, True)
                                 CurrentLine = Lines(savedPage)
                                 _pendingCount = Math.Max(0, Math.Min(CurrentLine.Items.Count - 1, savedItem - 1))
                                 CurrentLine.SelectedIndex = Math.Max(0, Math.Min(CurrentLine.Items.Count - 1, savedItem))
@@ -69,7 +69,7 @@ Namespace Menu
                     If IsMenuActive() Then
                         ProcessInput()
                         _lastRefreshedAt = Now
-                        RefreshMenu()
+                        DisableCellphoneControls()
                         If IsControlJustPressed(Game.Animation.controls.INPUT_CELLPHONE_DOWN, False) Then
                             HandleKey(Keys.Down)
                         ElseIf IsControlJustPressed(Game.Animation.controls.INPUT_CELLPHONE_UP, False) Then
@@ -129,8 +129,8 @@ Namespace Menu
 
                     Dim maxTextLength As Integer = 0
                     For Each entry As MenuItem In CurrentLine.Items
-                        If Len(entry.GetText()) > maxTextLength Then
-                            maxTextLength = Len(entry.GetText())
+                        If Len(entry.GetValueText()) > maxTextLength Then
+                            maxTextLength = Len(entry.GetValueText())
                         End If
                     Next
 
@@ -164,11 +164,11 @@ Namespace Menu
                             If Not item.IsSelected Then
                                 item.Position.X = CSng(x + 0.0025)
                                 item.Position.Y = CSng(y + headerOffset)
-                                DrawText(item.ToString(), x + 0.0025, y + headerOffset, item.BorderColor, False, True, 0.3 * MinWidth, 0, True, 80)
+                                DrawWrappedText(item.ToString(), x + 0.0025, y + headerOffset, item.BorderColor, False, True, 0.3 * MinWidth, 0, True, 80)
                             Else
                                 item.Position.X = CSng(x + 0.0025)
                                 item.Position.Y = CSng(y + headerOffset)
-                                DrawText(item.ToString(), x - 0.0005, y + headerOffset, item.BorderColor, False, True, 0.25 * MinWidth, 0, True, 80)
+                                DrawWrappedText(item.ToString(), x - 0.0005, y + headerOffset, item.BorderColor, False, True, 0.25 * MinWidth, 0, True, 80)
                             End If
                         Else
                             selectedItem = item
@@ -182,7 +182,7 @@ Namespace Menu
                             Dim descriptionScale As Double = 0.21 * selectedItem.Scale
                             For Each line As String In selectedItem.DescriptionLines
                                 DrawRect(x + halfWidth, y + halfHeight + headerOffset, boxWidth, rowHeight * 0.7, Color.FromArgb(150, 0, 0, 0))
-                                DrawText(line, x, y + headerOffset, Color.White, False, True, descriptionScale, 0, True, 80)
+                                DrawWrappedText(line, x, y + headerOffset, Color.White, False, True, descriptionScale, 0, True, 80)
                                 y += lineHeight
                             Next
                         ElseIf selectedItem.DescriptionPosition = MenuItem.TDescriptionPosMode.side OrElse selectedItem.DescriptionPosition = MenuItem.TDescriptionPosMode.sideAutosize OrElse selectedItem.DescriptionPosition = MenuItem.TDescriptionPosMode.sideAutosizeYFix Then
@@ -202,7 +202,7 @@ Namespace Menu
                             Dim panelY As Double = descriptionY + lineHeight * 0.7 * selectedItem.Scale * selectedItem.DescriptionLines.Count * yFactor + selectedItem.ScrollOffset
                             DrawRect(x + halfWidth * 2 + sideOffset + panelWidth * 0.5, panelY, panelWidth, panelHeight, Color.FromArgb(150, 0, 0, 0))
                             For Each line As String In selectedItem.DescriptionLines
-                                DrawText(line, x + halfWidth * 2 + sideOffset, descriptionY + headerOffset, Color.White, False, True, descriptionScale, 0, True, 80)
+                                DrawWrappedText(line, x + halfWidth * 2 + sideOffset, descriptionY + headerOffset, Color.White, False, True, descriptionScale, 0, True, 80)
                                 descriptionY += lineHeight * 0.7 * selectedItem.Scale
                             Next
                         ElseIf selectedItem.DescriptionPosition = MenuItem.TDescriptionPosMode.custom Then
@@ -210,7 +210,7 @@ Namespace Menu
                             Dim descriptionScale As Double = 0.21 * selectedItem.Scale
                             For Each line As String In selectedItem.DescriptionLines
                                 DrawRect(selectedItem.Offset.X, descriptionY + halfHeight, boxWidth, rowHeight * 0.7 * selectedItem.Scale, Color.FromArgb(150, 0, 0, 0))
-                                DrawText(line, selectedItem.Offset.X, descriptionY, Color.White, False, True, descriptionScale, 0, True, 80)
+                                DrawWrappedText(line, selectedItem.Offset.X, descriptionY, Color.White, False, True, descriptionScale, 0, True, 80)
                                 descriptionY += lineHeight * 0.7 * selectedItem.Scale
                             Next
                         End If
@@ -219,7 +219,7 @@ Namespace Menu
                     If Labels2.Count > 0 Then
                         For Each label As String In Labels2
                             DrawRect(x + halfWidth, y + halfHeight + headerOffset, boxWidth, rowHeight * 0.7, Color.FromArgb(150, 0, 0, 0))
-                            DrawText(label, x, y + headerOffset, Color.White, False, True, 0.21, 0, True, 80)
+                            DrawWrappedText(label, x, y + headerOffset, Color.White, False, True, 0.21, 0, True, 80)
                             y += lineHeight
                         Next
                     End If
@@ -230,14 +230,14 @@ Namespace Menu
                         DrawRect(x + halfWidth, y + halfHeight + headerOffset, boxWidth + 0.005, rowHeight + 0.01, HighlightColor)
                         DrawRect(x + halfWidth, y + halfHeight + headerOffset, boxWidth + 0.0025, rowHeight + 0.005, DarkShadeColor)
                         DrawRect(x + halfWidth, y + halfHeight + headerOffset, boxWidth, rowHeight, Color.FromArgb(200, 255, 255, 255))
-                        DrawText(GetSelectedItem().ToString(), x, y + headerOffset, GetSelectedItem().TextColor, False, True, 0.3 * MinWidth, 0, True, 80)
-                        GetSelectedItem().Position.X = CSng(x)
-                        GetSelectedItem().Position.Y = CSng(y + headerOffset)
-                        GetSelectedItem().Padding.X = CSng(boxWidth)
-                        GetSelectedItem().Padding.Y = CSng(rowHeight)
+                        DrawWrappedText(GetSelectedOption().ToString(), x, y + headerOffset, GetSelectedOption().TextColor, False, True, 0.3 * MinWidth, 0, True, 80)
+                        GetSelectedOption().Position.X = CSng(x)
+                        GetSelectedOption().Position.Y = CSng(y + headerOffset)
+                        GetSelectedOption().Padding.X = CSng(boxWidth)
+                        GetSelectedOption().Padding.Y = CSng(rowHeight)
                     End If
 
-                    If FilterText <> "" AndAlso IsHeaderLoaded() Then
+                    If FilterText <> "" AndAlso MatchesFilter() Then
                         DrawSprite(FilterText, New Vector2(-0.004F, 0.0005F), New Vector2(0.303F, 0.137F), 0, Color.White, 100, 0, 0, 1, New Vector2())
                     End If
 
@@ -247,9 +247,9 @@ Namespace Menu
                         Dim innerOffset As Double = boxWidth * 1.015 * titleScale * 0.5 - 0.003
                         DrawRect(x + outerOffset, titleY + halfHeight + headerOffset, boxWidth * 1.045 * titleScale, rowHeight * 1.55, ErrorColor)
                         DrawRect(x + innerOffset, titleY + halfHeight + headerOffset, boxWidth * 1.015 * titleScale, rowHeight * 1.15, BackgroundColor)
-                        DrawText(CurrentLine.Title & _message, titleX - halfWidth * 0.02, titleY - halfHeight * 0.3 + headerOffset, ForeColor, False, True, 0.4 * MinWidth, 0, True, 80)
+                        DrawWrappedText(CurrentLine.Title & _message, titleX - halfWidth * 0.02, titleY - halfHeight * 0.3 + headerOffset, ForeColor, False, True, 0.4 * MinWidth, 0, True, 80)
                     End If
-                    FinishDrawing()
+                    AnimateFade()
                 Else
                     _fadeAmount = 1
                     If IsPinned Then

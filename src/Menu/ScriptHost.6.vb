@@ -6,7 +6,7 @@ Namespace Menu
             Private _hitCount As Integer
             Private _boneKey As Object
             Public IsDead As Boolean
-            Private _bleedRate As Short
+            Friend _bleedRate As Short
             Public CanBleed As Boolean
             Public IsGrounded As Boolean
             Private _rawValue As Object
@@ -17,8 +17,8 @@ Namespace Menu
             Private _frameIndex As Integer
             Private _jitterOffset As Short
             Private _hasFailed As Boolean
-            Private _logPath As Object
-            Private _effectName As Object
+            Friend _logPath As Object
+            Friend _effectName As Object
             Public IsReady As Boolean
             Private _hasElapsed As Boolean
             Private _pulseCount As Integer
@@ -185,7 +185,7 @@ Namespace Menu
             ''' Falls back to an empty string if the lookup throws, so callers never receive Nothing
             ''' from this method.
             ''' </summary>
-            Private Function ReadStatus() As Object
+            Friend Function ReadStatus() As Object
                 Dim result As Object
                 Try
                     result = HashLookup.Resolve(87748, HashLookup.StringTable)

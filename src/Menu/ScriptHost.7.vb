@@ -8,12 +8,114 @@ Partial Public Class ScriptHost
         Private Capacity As Integer
         Public Owner As Object
         Dim Level As Integer
+        ''' <summary>Set when the head countdown of the overlay runs out; the next due trigger takes it and does nothing.</summary>
+        Private gps As Boolean
+        ''' <summary>The pending reply of the last request (SendRequest); ReadReply takes it.</summary>
+        Private _reply As System.Threading.Tasks.Task(Of String)
+
+        ''' <summary>
+        ''' The overlay as a new mod session starts it (initial values as its twin, the former
+        ''' PedTracking LimbState, gives them): not registered yet (a fade start of -1 keeps the
+        ''' overlay on until a reply says otherwise), due to ask at its first check (IsDead), to show
+        ''' at its first tick (_isBleeding) and to send its notice once (_isClimbing, no random offset
+        ''' picked: -666); no name, key or reply yet, hot keys 1 to 5, and its counters read from its
+        ''' ini. The mod sets the title (_logPath), the product (_effectName) and the amount
+        ''' (_bleedRate) after creating it.
+        ''' </summary>
+        Public Sub New()
+            Diagnostics2.iad(Diagnostics2.hzj)
+            Diagnostics2.iad(Diagnostics2.hzk)
+            _boneName = ""
+            _boneKey = ""
+            _rawValue = ""
+            _logPath = ""
+            _effectName = ""
+            _cachedValue = ""
+            Target = ""
+            Owner = ""
+            IsDead = True
+            _fadeStart = -1.0R
+            _fadeTime = -1.0R
+            _boneCount = -1
+            _isBleeding = True
+            _isClimbing = True
+            _jitterOffset = -666
+            Level = 200
+            Offset = 10000
+            Capacity = 10000
+            CanBleed = False
+            IsGrounded = True
+            IsCritical = True
+            IsAlive = True
+            Menus = New List(Of ScriptHost)
+            _fireKey = System.Windows.Forms.Keys.D1
+            _aimKey = System.Windows.Forms.Keys.D2
+            _reloadKey = System.Windows.Forms.Keys.D3
+            _crouchKey = System.Windows.Forms.Keys.D4
+            _jumpKey = System.Windows.Forms.Keys.D5
+            InitCounters()
+        End Sub
+
+        ''' <summary>
+        ''' Sends a request of the registration exchange (address, optional text to post). The
+        ''' mod's requests go to loopback only, carrying the address as the path; nothing answers
+        ''' there, so the reply stays empty, which the callers take as a refusal. With wait set it
+        ''' waits for the answer (15 s at most).
+        ''' </summary>
+        Friend Sub SendRequest(address As String, data As Object, wait As Boolean)
+            Dim url As String = "http://127.0.0.1/" & Uri.EscapeDataString(If(address, ""))
+            Dim body As String = If(data Is Nothing, Nothing, CStr(data))
+            _reply = System.Threading.Tasks.Task.Run(Function() Fetch(url, body))
+            If wait Then
+                _reply.Wait(15000)
+            End If
+        End Sub
+
+        Private Shared Function Fetch(url As String, body As String) As String
+            Try
+                Using client As New System.Net.WebClient()
+                    If body Is Nothing Then
+                        Return client.DownloadString(url)
+                    End If
+                    Return client.UploadString(url, body)
+                End Using
+            Catch ex As Exception
+                Return ""
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Waits for the reply of the last request (15 s at most) and keeps it in _boneKey. A reply
+        ''' that never comes is the empty text.
+        ''' </summary>
+        Friend Function ReadReply() As Object
+            Dim text As String = ""
+            If _reply IsNot Nothing AndAlso _reply.Wait(15000) Then
+                text = _reply.Result
+            End If
+            _boneKey = text
+            Return _boneKey
+        End Function
+
+        ''' <summary>
+        ''' Splits a reply "first;second" at its first ';'. Without one, second is empty.
+        ''' </summary>
+        Friend Sub SplitReply(text As String, ByRef first As String, ByRef second As String)
+            Dim at As Integer = If(text, "").IndexOf(";"c)
+            If at < 0 Then
+                first = If(text, "")
+                second = ""
+            Else
+                first = text.Substring(0, at)
+                second = text.Substring(at + 1)
+            End If
+        End Sub
 
         ''' <summary>
         ''' Any exception yields an empty string rather than propagating; the other Load functions
         ''' follow the same rule.
         ''' </summary>
-        Private Function LoadText() As String
+        Friend Function LoadText() As String
             Dim result As String
             Try
                 result = HashLookup.iaj(91614, HashLookup.iag)
@@ -23,7 +125,7 @@ Partial Public Class ScriptHost
             Return result
         End Function
 
-        Private Function LoadName() As String
+        Friend Function LoadName() As String
             Dim result As String
             Try
                 result = HashLookup.iaj(91786, HashLookup.iag)
@@ -33,7 +135,7 @@ Partial Public Class ScriptHost
             Return result
         End Function
 
-        Private Function LoadDescription() As String
+        Friend Function LoadDescription() As String
             Dim result As String
             Try
                 result = BlipFactory.iei(ScriptResolver.kza(Me, ScriptResolver.kys), HashLookup.iaj(91886, HashLookup.iag), BlipFactory.ieh)
@@ -43,7 +145,7 @@ Partial Public Class ScriptHost
             Return result
         End Function
 
-        Private Function LoadSummary() As String
+        Friend Function LoadSummary() As String
             Dim result As String
             Try
                 result = HashLookup.iaj(91904, HashLookup.iag)
@@ -53,7 +155,7 @@ Partial Public Class ScriptHost
             Return result
         End Function
 
-        Private Function LoadPath() As String
+        Friend Function LoadPath() As String
             Dim result As String
             Try
                 ' The first message needs both CanBleed and IsGrounded; either flag alone gives
@@ -69,7 +171,7 @@ Partial Public Class ScriptHost
             Return result
         End Function
 
-        Private Function LoadHeader() As String
+        Friend Function LoadHeader() As String
             Dim result As String
             Try
                 result = HashLookup.iaj(91996, HashLookup.iag)
@@ -79,7 +181,7 @@ Partial Public Class ScriptHost
             Return result
         End Function
 
-        Private Function LoadFooter() As String
+        Friend Function LoadFooter() As String
             Dim result As String
             Try
                 result = HashLookup.iaj(92044, HashLookup.iag)
@@ -130,7 +232,7 @@ Partial Public Class ScriptHost
             Me.Owner = FileFilters.iqk(Me.Owner, HashLookup.iaj(92152, HashLookup.iag), BlipFactory.iei(HashLookup.iaj(92180, HashLookup.iag), DirectCast(Me.Target, String), BlipFactory.ieh), FileFilters.iqj)
         End Sub
 
-        Private Function LoadValue() As Object
+        Friend Function LoadValue() As Object
             Dim result As Object
             Try
                 result = HashLookup.iaj(92202, HashLookup.iag)
@@ -149,7 +251,7 @@ Partial Public Class ScriptHost
             Return True
         End Function
 
-        Private Function BuildKey(value As String) As String
+        Friend Function BuildKey(value As String) As String
             Dim result As String = ""
             ' One pass per count from EntityKeys.jcr; a count of zero skips the loop and returns
             ' an empty string. The count minus one is cast to Short, so counts above 32768 throw
@@ -160,7 +262,7 @@ Partial Public Class ScriptHost
             Return result
         End Function
 
-        Private Sub InitCounters()
+        Friend Sub InitCounters()
             Dim ini As New IniStorage.IniFile(Localizer.lhx(Me, Localizer.lhg), "")
             ' Each read is handed the field's current value, and all four use the same ini file
             ' and section.
@@ -172,14 +274,14 @@ Partial Public Class ScriptHost
             StatusFlags.lgy(Me, StatusFlags.lgp)
         End Sub
 
-        Private Sub InitFlags()
+        Friend Sub InitFlags()
             Dim ini As New IniStorage.IniFile(Localizer.lhx(Me, Localizer.lhg), "")
             ' The current CanBleed is handed in, from the same ini file and section as
             ' InitCounters.
             Me.CanBleed = IniValues.joc(ini, Localizer.lhx(Me, Localizer.lht), Localizer.lhx(Me, Localizer.lhh), Me.CanBleed, True, IniValues.job)
         End Sub
 
-        Private Function LoadCaption() As String
+        Friend Function LoadCaption() As String
             Dim result As String
             Try
                 result = HashLookup.iaj(92372, HashLookup.iag)
@@ -189,7 +291,7 @@ Partial Public Class ScriptHost
             Return result
         End Function
 
-        Private Function LoadNotes() As String
+        Friend Function LoadNotes() As String
             Dim result As String
             Try
                 result = HashLookup.iaj(92398, HashLookup.iag)

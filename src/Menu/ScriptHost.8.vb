@@ -128,7 +128,7 @@ Partial Public Class ScriptHost
             ''' The comparison is strict, so with the default limit a value of 150 already returns
             ''' False.
             ''' </summary>
-            Private Function IsWithinRange(x As Ped, Optional y As Integer = 150) As Boolean
+            Friend Function IsWithinRange(x As Ped, Optional y As Integer = 150) As Boolean
                 Dim result As Boolean
                 If EntityKeys.GetValue(x, EntityKeys.ValueGetter) < y Then
                     result = ObjectChecks.Check(x, ObjectChecks.CheckCall)

@@ -111,7 +111,7 @@ Namespace Menu
                 ''' Returns the first hit in list order whose Anchor or Host matches, so earlier
                 ''' hits win over later ones.
                 ''' </summary>
-                Private Function FindHit(ByVal target As Ped) As BodyHit
+                Friend Function FindHit(ByVal target As Ped) As BodyHit
                     For Each hit As BodyHit In Hits
                         If EntityComparer.imp(CType(hit.Anchor, Entity), target, EntityComparer.iml) OrElse EntityComparer.imp(CType(hit.Host, Entity), target, EntityComparer.iml) Then
                             Return hit
@@ -199,7 +199,7 @@ Namespace Menu
                         End Try
                     End Sub
 
-                    Private Function WriteRecord(ByVal entityHandle As Integer, ByVal param2 As Integer, ByVal param3 As Integer) As Boolean
+                    Friend Function WriteRecord(ByVal entityHandle As Integer, ByVal param2 As Integer, ByVal param3 As Integer) As Boolean
                         Dim result As Boolean
                         Try
                             ' Runs before the player check. If it throws, _alarmed is not set and

@@ -204,7 +204,7 @@ Namespace Menu
             ''' This depends on _activeBoneKey, which is set by TryDismember. Before that call, it
             ''' builds the key from an empty value.
             ''' </summary>
-            Private Function BuildBoneKey() As String
+            Friend Function BuildBoneKey() As String
                 Return CStr(PathHelper.Resolve(CStr(_activeBoneKey) & HashLookup.GetString(81420, HashLookup.Table), PathHelper.KeyTarget))
             End Function
 
@@ -245,7 +245,7 @@ Namespace Menu
             ''' 500, and the result is divided by 100: 150 gives "5", 350 gives "3.5". Zero or
             ''' negative in both gives "".
             ''' </summary>
-            Private Function GetBleedPercentText() As String
+            Friend Function GetBleedPercentText() As String
                 Dim amount As Integer = 0
                 If Level > 0 Then
                     amount = Level

@@ -77,7 +77,7 @@ Namespace Menu2
         ''' added only when folder does not already end with one. The path is appended to files,
         ''' which is passed by reference.
         ''' </summary>
-        Private Sub CreateDefaultFile(folder As String, pattern As String, ByRef files As List(Of String))
+        Friend Sub CreateDefaultFile(folder As String, pattern As String, ByRef files As List(Of String))
             Dim filePath As String = folder
             If Not OptionReader.irm(filePath, CharFormat.kbi(Path.DirectorySeparatorChar, CharFormat.kbh), OptionReader.irh) Then
                 filePath = BlipFactory.iei(filePath, CharFormat.kbi(Path.DirectorySeparatorChar, CharFormat.kbh), BlipFactory.ieh)
@@ -333,6 +333,24 @@ Namespace Menu2
             Public FilePath As Object
 
             ''' <summary>
+            ''' A preset with a title, a description and its 1-based position in the folder; its
+            ''' props and clothing lists start empty, and it is shown in the menu until its file
+            ''' says otherwise.
+            ''' </summary>
+            Public Sub New(title As String, description As String, index As Integer)
+                Diagnostics2.iad(Diagnostics2.hzj)
+                Diagnostics2.iad(Diagnostics2.hzk)
+                Me.Title = title
+                Me.Description = description
+                Me.Index = index
+                Colors = New List(Of Rgb)
+                Properties = New List(Of AttachedProp)
+                Command = ""
+                FilePath = ""
+                Visible = True
+            End Sub
+
+            ''' <summary>
             ''' Does nothing when Command is empty. Otherwise the message is shown and the zero
             ''' delay runs before the command is applied to ped.
             ''' </summary>
@@ -576,11 +594,11 @@ Namespace Menu2
                 End If
             End Sub
 
-            Private Function IsDefaultTitle() As Boolean
+            Friend Function IsDefaultTitle() As Boolean
                 Return NativeInput.ibh(DirectCast(Title, String), "", False, NativeInput.ibg) = 0 OrElse NativeInput.ibh(Converter.idx(Title, Converter.idd), HashLookup.iaj(49352, HashLookup.iag), False, NativeInput.ibg) = 0
             End Function
 
-            Private Function HasTitleFile() As Boolean
+            Friend Function HasTitleFile() As Boolean
                 Return Holder04.llq(Me, Holder04.Holder04Slot02) OrElse PathChecks.iqg(DirectCast(Title, String), PathChecks.iqf)
             End Function
 
@@ -609,7 +627,7 @@ Namespace Menu2
                 Return True
             End Function
 
-            Private Sub RefreshModel()
+            Friend Sub RefreshModel()
                 ' Runs only when the Holder04Slot02 check fails and PedModel still matches an
                 ' empty Model. If the Holder04Slot04 check passes, Title is parsed as a number and
                 ' used as the model. Otherwise a message is shown and the player's model is used.

@@ -8,7 +8,7 @@ Namespace PedTracking
                 ''' stops it; every other path returns True, whether or not Candidate changed.
                 ''' </summary>
                 <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
-                Private Function UpdatePeds() As Boolean
+                Friend Function UpdatePeds() As Boolean
                     Dim currentTime As DateTime
                     Dim elapsed As TimeSpan
                     Dim pedPosition As GTA.Math.Vector3
@@ -40,7 +40,7 @@ Namespace PedTracking
                         ' _hasRun stays set for 9 seconds after a candidate is remembered in
                         ' _lastTarget. After that the exclusion lapses and _lastTarget is dropped.
                         currentTime = Clock.Read(Clock.NowGetter)
-                        elapsed = TimeMath.Apply(currentTime, _spawnTime, TimeMath.Subtract)
+                        elapsed = TimeMath.Apply(currentTime, _spawnTime, TimeMath.SubtractCall)
                         releaseTarget = TimeSpanMath.Apply(elapsed, TimeSpanMath.TotalSeconds) > 9
                     Else
                         releaseTarget = False
@@ -53,10 +53,10 @@ Namespace PedTracking
 
                     ' Run at most once a second
                     currentTime = Clock.Read(Clock.NowGetter)
-                    elapsed = TimeMath.Apply(currentTime, _firstSeenTime, TimeMath.Subtract)
+                    elapsed = TimeMath.Apply(currentTime, _firstSeenTime, TimeMath.SubtractCall)
                     ' For example, a pass 800 ms after the previous one returns False and does
                     ' nothing else.
-                    If TimeSpanMath.Apply(elapsed, TimeSpanMath.TotalMilliseconds) < 1000 Then
+                    If TimeSpanMath.Apply(elapsed, TimeSpanMath.TotalMillisecondsSlot) < 1000 Then
                         Return False
                     End If
 
@@ -65,7 +65,7 @@ Namespace PedTracking
                     _firstSeenTime = Clock.Read(Clock.NowGetter)
 
                     ' Check the current candidate
-                    If EntityChecks.Check(Candidate, EntityChecks.Exists) Then
+                    If EntityChecks.Check(Candidate, EntityChecks.ExistsCheck) Then
 
                         isIdle = False
 
@@ -77,8 +77,8 @@ Namespace PedTracking
                             pedPosition = EntityPosition.Read(Subject, EntityPosition.Velocity)
                             If VectorDistance2.Apply(pedPosition, VectorDistance2.Length) < 3 Then
                                 currentTime = Clock.Read(Clock.NowGetter)
-                                elapsed = TimeMath.Apply(currentTime, _lastSeenTime, TimeMath.Subtract)
-                                If TimeSpanMath.Apply(elapsed, TimeSpanMath.TotalMilliseconds) > 10000 AndAlso Not _isActive Then
+                                elapsed = TimeMath.Apply(currentTime, _lastSeenTime, TimeMath.SubtractCall)
+                                If TimeSpanMath.Apply(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 10000 AndAlso Not _isActive Then
                                     isIdle = True
                                 End If
                             End If
@@ -90,8 +90,8 @@ Namespace PedTracking
                             ' Otherwise a candidate is given up once 30 seconds have passed since
                             ' _lastSeenTime, whatever Subject is doing.
                             currentTime = Clock.Read(Clock.NowGetter)
-                            elapsed = TimeMath.Apply(currentTime, _lastSeenTime, TimeMath.Subtract)
-                            lostCandidate = TimeSpanMath.Apply(elapsed, TimeSpanMath.TotalMilliseconds) > 30000
+                            elapsed = TimeMath.Apply(currentTime, _lastSeenTime, TimeMath.SubtractCall)
+                            lostCandidate = TimeSpanMath.Apply(elapsed, TimeSpanMath.TotalMillisecondsSlot) > 30000
                         End If
 
                         If lostCandidate Then
@@ -122,7 +122,7 @@ Namespace PedTracking
 
                         ' While _isActive holds and the candidate survived the checks above, the
                         ' rescan is skipped and the current candidate is kept.
-                        If _isActive AndAlso EntityChecks.Check(Candidate, EntityChecks.Exists) Then
+                        If _isActive AndAlso EntityChecks.Check(Candidate, EntityChecks.ExistsCheck) Then
                             Return True
                         End If
 
@@ -136,7 +136,7 @@ Namespace PedTracking
                     If IsActive Then
 
                         ' Peds around the anchor
-                        If EntityChecks.Check(Anchor, EntityChecks.Exists) AndAlso Not DirectCast(_owner, Crowds)._loadedIds.Contains(EntityKeys.Read(Anchor, EntityKeys.Handle)) Then
+                        If EntityChecks.Check(Anchor, EntityChecks.ExistsCheck) AndAlso Not DirectCast(_owner, Crowds)._loadedIds.Contains(EntityKeys.Read(Anchor, EntityKeys.Handle)) Then
                             DirectCast(_owner, Crowds)._loadedIds.Add(EntityKeys.Read(Anchor, EntityKeys.Handle))
                         End If
 
@@ -217,7 +217,7 @@ Namespace PedTracking
                             freshPeds.Clear()
 
                             For Each entity As GTA.Entity In Holder45.Read(Holder45.Holder45Slot01)
-                                If EntityChecks.Check(entity, EntityChecks.Exists) AndAlso EntityChecks.Check(entity, EntityChecks.IsAlive) AndAlso ActionCheck.Check(entity, ActionCheck.Allowed) AndAlso Not DirectCast(_owner, Crowds)._loadedIds.Contains(EntityKeys.Read(entity, EntityKeys.Handle)) Then
+                                If EntityChecks.Check(entity, EntityChecks.ExistsCheck) AndAlso EntityChecks.Check(entity, EntityChecks.IsAlive) AndAlso ActionCheck.Check(entity, ActionCheck.Allowed) AndAlso Not DirectCast(_owner, Crowds)._loadedIds.Contains(EntityKeys.Read(entity, EntityKeys.Handle)) Then
                                     freshPeds.Add(entity)
                                 End If
                             Next
@@ -271,7 +271,7 @@ Namespace PedTracking
 
                         ' While _hasRun is set, the remembered last target is removed, so the same
                         ' ped is not picked again within the 9-second window.
-                        If _hasRun AndAlso EntityChecks.Check(_lastTarget, EntityChecks.Exists) Then
+                        If _hasRun AndAlso EntityChecks.Check(_lastTarget, EntityChecks.ExistsCheck) Then
                             hasLastTarget = ListContainsWith.Check(Pedestrians, EntityKeys.Read(_lastTarget, EntityKeys.Handle), ListContainsWith.ByHandle)
                         Else
                             hasLastTarget = False
@@ -289,7 +289,7 @@ Namespace PedTracking
                         ' loop moves on to the next index.
                         For index = Pedestrians.Count - 1 To 0 Step -1
                             Try
-                                inTeam = EntityChecks.Check(Pedestrians(index), EntityChecks.Exists) AndAlso DirectCast(_owner, Crowds)._teamIds.Contains(EntityKeys.Read(Pedestrians(index), EntityKeys.Handle))
+                                inTeam = EntityChecks.Check(Pedestrians(index), EntityChecks.ExistsCheck) AndAlso DirectCast(_owner, Crowds)._teamIds.Contains(EntityKeys.Read(Pedestrians(index), EntityKeys.Handle))
                                 If inTeam Then
                                     Pedestrians.RemoveAt(index)
                                 End If
@@ -305,7 +305,7 @@ Namespace PedTracking
 
                             ' The force is applied only when the Holder49 style reads as true and
                             ' the candidate both exists and is alive.
-                            If BoolHelper.Convert(TextStyle.Read(Holder49.Read(Me, Holder49.Holder49Slot01), TextStyle.Style), BoolHelper.Converter) AndAlso EntityChecks.Check(Candidate, EntityChecks.Exists) Then
+                            If BoolHelper.Convert(TextStyle.Read(Holder49.Read(Me, Holder49.Holder49Slot01), TextStyle.Style), BoolHelper.Converter) AndAlso EntityChecks.Check(Candidate, EntityChecks.ExistsCheck) Then
                                 candidateReady = EntityChecks.Check(Candidate, EntityChecks.IsAlive)
                             Else
                                 candidateReady = False
@@ -339,7 +339,7 @@ Namespace PedTracking
                             distanceScale = TimeScale
                             radiusScale = SizeScale
 
-                            If EntityChecks.Check(Pedestrians(index), EntityChecks.Exists) Then
+                            If EntityChecks.Check(Pedestrians(index), EntityChecks.ExistsCheck) Then
                                 If EntityKeys.Read(Pedestrians(index), EntityKeys.Value) >= 300 Then
                                     isWeak = Not EntityChecks.Check(Pedestrians(index), EntityChecks.IsAlive)
                                 Else
@@ -388,7 +388,7 @@ Namespace PedTracking
                             For Each entity As GTA.Entity In Holder45.Read(Holder45.Holder45Slot01)
                                 ' Unlike the anchor branch, this refill skips handles in _knownIds
                                 ' rather than _loadedIds.
-                                If EntityChecks.Check(entity, EntityChecks.Exists) AndAlso EntityChecks.Check(entity, EntityChecks.IsAlive) AndAlso ActionCheck.Check(entity, ActionCheck.Allowed) AndAlso Not DirectCast(_owner, Crowds)._knownIds.Contains(EntityKeys.Read(entity, EntityKeys.Handle)) Then
+                                If EntityChecks.Check(entity, EntityChecks.ExistsCheck) AndAlso EntityChecks.Check(entity, EntityChecks.IsAlive) AndAlso ActionCheck.Check(entity, ActionCheck.Allowed) AndAlso Not DirectCast(_owner, Crowds)._knownIds.Contains(EntityKeys.Read(entity, EntityKeys.Handle)) Then
                                     freshPeds.Add(entity)
                                 End If
                             Next
@@ -451,7 +451,7 @@ Namespace PedTracking
                             End If
                         End If
 
-                        If _hasRun AndAlso EntityChecks.Check(_lastTarget, EntityChecks.Exists) Then
+                        If _hasRun AndAlso EntityChecks.Check(_lastTarget, EntityChecks.ExistsCheck) Then
                             hasLastTarget = ListContainsWith.Check(Pedestrians, EntityKeys.Read(_lastTarget, EntityKeys.Handle), ListContainsWith.ByHandle)
                         Else
                             hasLastTarget = False
@@ -467,7 +467,7 @@ Namespace PedTracking
 
                         For index = CountPeds(Pedestrians) - 1 To 0 Step -1
                             Try
-                                inTeam = EntityChecks.Check(Pedestrians(index), EntityChecks.Exists) AndAlso DirectCast(_owner, Crowds)._teamIds.Contains(EntityKeys.Read(Pedestrians(index), EntityKeys.Handle))
+                                inTeam = EntityChecks.Check(Pedestrians(index), EntityChecks.ExistsCheck) AndAlso DirectCast(_owner, Crowds)._teamIds.Contains(EntityKeys.Read(Pedestrians(index), EntityKeys.Handle))
                                 If inTeam Then
                                     RemovePedAt(Pedestrians, index)
                                 End If
@@ -484,7 +484,7 @@ Namespace PedTracking
                         Holder48.Apply(Pedestrians, EntityPosition.Read(Subject, EntityPosition.Position), True, Holder48.Holder48Slot01)
                         Candidate = Pedestrians(0)
 
-                        If BoolHelper.Convert(TextStyle.Read(Holder49.Read(Me, Holder49.Holder49Slot01), TextStyle.Style), BoolHelper.Converter) AndAlso EntityChecks.Check(Candidate, EntityChecks.Exists) Then
+                        If BoolHelper.Convert(TextStyle.Read(Holder49.Read(Me, Holder49.Holder49Slot01), TextStyle.Style), BoolHelper.Converter) AndAlso EntityChecks.Check(Candidate, EntityChecks.ExistsCheck) Then
                             candidateReady = EntityChecks.Check(Candidate, EntityChecks.IsAlive)
                         Else
                             candidateReady = False

@@ -185,18 +185,18 @@ Namespace PedTracking
 
                 ''' <summary>
                 ''' Returns a boxed Boolean. It is True when less than 1000 ms (as TimeSpanMath
-                ''' reports the elapsed time) have passed since _lastHit. For example, a hit at
+                ''' reports the elapsed time) have passed since _lastCheckedTime. For example, a hit at
                 ''' 12.300 s and a read at 13.100 s gives 800 ms, so True; a read at 13.400 s gives
                 ''' 1100 ms, so False.
                 ''' </summary>
-                Private Function IsRecentHit() As Object
+                Friend Function IsRecentHit() As Object
                     Dim result As Object = Nothing
                     Dim elapsed As TimeSpan
                     Dim now As DateTime
                     ' The clock is read once, so the comparison uses a single consistent moment.
                     now = Clock.Read(Clock.Source)
-                    elapsed = TimeMath.Subtract(now, _lastHit, TimeMath.SubtractSlot)
-                    result = TimeSpanMath.Milliseconds(elapsed, TimeSpanMath.MillisecondsSlot) < 1000.0R
+                    elapsed = TimeMath.Subtract(now, _lastCheckedTime, TimeMath.SubtractSlot)
+                    result = TimeSpanMath.GetTotal(elapsed, TimeSpanMath.MillisecondsSlot) < 1000.0R
                     Return result
                 End Function
             End Class

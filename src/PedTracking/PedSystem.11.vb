@@ -51,7 +51,7 @@ Partial Public Class PedSystem
             Public Function SelectTarget(preferCandidate As Boolean) As Object
                 ' Current only wins when preferCandidate is False and it still exists. Otherwise
                 ' the result is Candidate, which may be Nothing.
-                If Not preferCandidate AndAlso EntityChecks.Test(CType(Current, Entity), EntityChecks.Exists) Then
+                If Not preferCandidate AndAlso EntityChecks.Test(CType(Current, Entity), EntityChecks.ExistsCheck) Then
                     Return Current
                 End If
                 Return Candidate
@@ -72,7 +72,7 @@ Partial Public Class PedSystem
 
                     ' A vehicle is rejected if any occupant matches the anchor, is in Entities, or
                     ' is in the owner's id set for the active mode.
-                    If EntityChecks.Test(target, EntityChecks.IsVehicle) Then
+                    If EntityChecks.Test(target, EntityChecks.IsVehicleOp) Then
                         For Each occupant As Ped In VehicleOccupants.Get(CType(target, Vehicle), VehicleOccupants.Default)
                             Dim isKnown As Boolean = EntityComparer.AreEqual(occupant, CType(Anchor, Entity), EntityComparer.Default) OrElse
                                 EntityListHelper.ContainsHandle(Entities, EntityKeys.Read(occupant, EntityKeys.Handle), EntityListHelper.Default) OrElse
@@ -117,7 +117,7 @@ Partial Public Class PedSystem
                     Return
                 End If
 
-                If EntityChecks.Test(CType(Candidate, Entity), EntityChecks.InVehicle) AndAlso EntityChecks.Test(EntityLookup.Get(CType(Candidate, Ped), EntityLookup.Vehicle), EntityChecks.Exists) Then
+                If EntityChecks.Test(CType(Candidate, Entity), EntityChecks.InVehicle) AndAlso EntityChecks.Test(EntityLookup.Get(CType(Candidate, Ped), EntityLookup.Vehicle), EntityChecks.ExistsCheck) Then
                     Current = Candidate
                     Candidate = EntityLookup.Get(CType(Candidate, Ped), EntityLookup.Vehicle)
                 End If
@@ -127,7 +127,7 @@ Partial Public Class PedSystem
                 ' The scales only widen the limit for a candidate that is in a vehicle and has
                 ' health of 300 or more. For example, with ReachScale 2.0 the limit is 400.0, but
                 ' at health 250 it stays at 200.0.
-                If EntityChecks.Test(CType(Candidate, Entity), EntityChecks.Exists) AndAlso (EntityKeys.Read(Candidate, EntityKeys.Health) < 300 OrElse Not EntityChecks.Test(CType(Candidate, Entity), EntityChecks.InVehicle)) Then
+                If EntityChecks.Test(CType(Candidate, Entity), EntityChecks.ExistsCheck) AndAlso (EntityKeys.Read(Candidate, EntityKeys.Health) < 300 OrElse Not EntityChecks.Test(CType(Candidate, Entity), EntityChecks.InVehicle)) Then
                     candidateScale = 1.0
                     subjectScale = 1.0
                 End If
@@ -136,7 +136,7 @@ Partial Public Class PedSystem
                 ' The range check is skipped while _isActive is set. The candidate's distance is
                 ' tested first; the subject's distance is tested only if the candidate is within
                 ' range.
-                If Not _isActive AndAlso EntityChecks.Test(CType(Candidate, Entity), EntityChecks.Exists) Then
+                If Not _isActive AndAlso EntityChecks.Test(CType(Candidate, Entity), EntityChecks.ExistsCheck) Then
                     position = EntityPosition.Get(Candidate, EntityPosition.Position)
                     If VectorDistance.Measure(position, VectorFactory.Get(VectorFactory.Origin), VectorDistance.Default) > 200.0 * candidateScale Then
                         isOutOfRange = True
@@ -156,14 +156,14 @@ Partial Public Class PedSystem
                 End If
 
                 ' Falls back to the anchor, which may itself be Nothing.
-                If Not EntityChecks.Test(CType(Candidate, Entity), EntityChecks.Exists) Then
+                If Not EntityChecks.Test(CType(Candidate, Entity), EntityChecks.ExistsCheck) Then
                     Candidate = Anchor
                     Current = Nothing
                 End If
 
                 ' A candidate failing ActionCheck is dropped and _firstSeenTime restarts, but only
                 ' when not _isActive.
-                If EntityChecks.Test(CType(Candidate, Entity), EntityChecks.Exists) AndAlso Not ActionCheck.Test(Candidate, ActionCheck.Default) AndAlso Not _isActive Then
+                If EntityChecks.Test(CType(Candidate, Entity), EntityChecks.ExistsCheck) AndAlso Not ActionCheck.Test(Candidate, ActionCheck.Default) AndAlso Not _isActive Then
                     Candidate = Nothing
                     Current = Nothing
                     _firstSeenTime = Clock.Read(Clock.Source)
@@ -172,19 +172,19 @@ Partial Public Class PedSystem
                 ' This repeats the vehicle swap because the candidate may have been replaced by
                 ' the anchor since the first swap. The ped goes to Current and its vehicle becomes
                 ' Candidate.
-                If EntityChecks.Test(CType(Candidate, Entity), EntityChecks.InVehicle) AndAlso EntityChecks.Test(EntityLookup.Get(CType(Candidate, Ped), EntityLookup.Vehicle), EntityChecks.Exists) Then
+                If EntityChecks.Test(CType(Candidate, Entity), EntityChecks.InVehicle) AndAlso EntityChecks.Test(EntityLookup.Get(CType(Candidate, Ped), EntityLookup.Vehicle), EntityChecks.ExistsCheck) Then
                     Current = Candidate
                     Candidate = EntityLookup.Get(CType(Candidate, Ped), EntityLookup.Vehicle)
                 End If
 
                 If Not IsActive AndAlso Not IsActive2 Then
-                    If Not EntityChecks.Test(CType(Candidate, Entity), EntityChecks.Exists) Then
+                    If Not EntityChecks.Test(CType(Candidate, Entity), EntityChecks.ExistsCheck) Then
                         Current = Nothing
                         ' The second search swaps the two flags, so it only runs when the first
                         ' search finds nothing. Its radius of 200.0 matches the unscaled range
                         ' limit.
                         Candidate = Holder44.Find(Me, VectorFactory.Get(VectorFactory.Origin), 200.0, True, False, Holder44.Holder44Slot01)
-                        If Not EntityChecks.Test(CType(Candidate, Entity), EntityChecks.Exists) Then
+                        If Not EntityChecks.Test(CType(Candidate, Entity), EntityChecks.ExistsCheck) Then
                             Candidate = Holder44.Find(Me, VectorFactory.Get(VectorFactory.Origin), 200.0, False, True, Holder44.Holder44Slot01)
                         End If
                     End If
@@ -202,7 +202,7 @@ Partial Public Class PedSystem
 
                 ' If Current is no longer inside the candidate vehicle, the pair is undone and the
                 ' ped becomes the candidate again.
-                If EntityChecks.Test(CType(Candidate, Entity), EntityChecks.Exists) AndAlso EntityChecks.Test(CType(Current, Entity), EntityChecks.Exists) Then
+                If EntityChecks.Test(CType(Candidate, Entity), EntityChecks.ExistsCheck) AndAlso EntityChecks.Test(CType(Current, Entity), EntityChecks.ExistsCheck) Then
                     If Not EntityComparer.AreEqual(EntityLookup.Get(CType(Current, Ped), EntityLookup.Vehicle), CType(Candidate, Entity), EntityComparer.Default) Then
                         Candidate = Current
                         Current = Nothing

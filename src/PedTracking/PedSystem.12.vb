@@ -26,7 +26,7 @@ Partial Public Class PedSystem
                 Return peds
             End Function
 
-            Private Function GatherPedsRanked() As List(Of Ped)
+            Friend Function GatherPedsRanked() As List(Of Ped)
                 Dim peds As New List(Of Ped)
                 For Each entity As Entity In Holder45.GetEntities(Holder45.Holder45Slot01)
                     Try

@@ -113,7 +113,7 @@ Namespace PedTracking
                 End Function
 
                 <MethodImpl(MethodImplOptions.NoInlining)>
-                Private Function IsWithinRange(ByVal o As Entity) As Boolean
+                Friend Function IsWithinRange(ByVal o As Entity) As Boolean
                     Dim s As Boolean
                     Dim controllers As List(Of CrowdController)
 
@@ -143,7 +143,7 @@ Namespace PedTracking
                             If different Then
                                 ' The range value is read from o, not from the other controller's
                                 ' candidate.
-                                Dim near As Boolean = EntityComparer.Matches(CType(other.Candidate, Entity), o, EntityComparer.DefaultKey) AndAlso EntityKeys.GetValue(o, EntityKeys.RangeKey) < 500
+                                Dim near As Boolean = EntityComparer.Compare(CType(other.Candidate, Entity), o, EntityComparer.DefaultKey) AndAlso EntityKeys.GetValue(o, EntityKeys.RangeKey) < 500
                                 If near Then
                                     s = True
                                     Return s

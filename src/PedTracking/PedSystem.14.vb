@@ -18,7 +18,7 @@ Partial Public Class PedSystem
         Running
         Init
     End Enum
-    Private Delegate Sub PlaybackCommand()
+    Public Delegate Sub PlaybackCommand()
     Partial Public Class Crowds
 
         Enum TTeamType
@@ -28,7 +28,7 @@ Partial Public Class PedSystem
         End Enum
 
         Partial Public Class CrowdController
-            Private Function CollectNearbyEntities(center As Vector3, radius As Double, useSecondCheck As Boolean, useThirdCheck As Boolean) As Entity
+            Friend Function CollectNearbyEntities(center As Vector3, radius As Double, useSecondCheck As Boolean, useThirdCheck As Boolean) As Entity
                 ' The list is rebuilt and re-sorted only after more than 1000 has elapsed since
                 ' the last rebuild. Other calls scan the list kept from the last refresh.
                 If TimeSpanMath.Invoke(TimeMath.Invoke(Clock.Invoke(Clock.Slot), _lastUpdate, TimeMath.Slot), TimeSpanMath.Slot) > 1000 Then
@@ -120,6 +120,32 @@ Partial Public Class PedSystem
             Private _lastUpdate As Date
 
             Friend Shared Current2 As Object
+
+            ''' <summary>The entities the last ScanEntities found, nearest first (Holder45 reads them).</summary>
+            Friend Shared ScannedEntities As New List(Of Entity)
+
+            ''' <summary>
+            ''' Rebuilds ScannedEntities (PedScan): the peds (withPeds) and vehicles (withVehicles)
+            ''' within radius of center, nearest first, at most maxCount of them when maxCount is
+            ''' positive. A modelHash other than -1 keeps that model only; skipCenter leaves center out.
+            ''' </summary>
+            Friend Shared Sub ScanEntities(center As Ped, radius As Integer, withPeds As Boolean, withVehicles As Boolean, maxCount As Integer, modelHash As Integer, skipCenter As Boolean)
+                Dim found As New List(Of Entity)
+                If center IsNot Nothing AndAlso center.Exists() Then
+                    If withPeds Then found.AddRange(World.GetNearbyPeds(center.Position, CSng(radius)))
+                    If withVehicles Then found.AddRange(World.GetNearbyVehicles(center.Position, CSng(radius)))
+                    found.RemoveAll(Function(e) e Is Nothing OrElse (skipCenter AndAlso e.Handle = center.Handle) OrElse (modelHash <> -1 AndAlso e.Model.Hash <> modelHash))
+                    SortByDistance(found, center.Position, True)
+                    If maxCount > 0 AndAlso found.Count > maxCount Then found.RemoveRange(maxCount, found.Count - maxCount)
+                End If
+                ScannedEntities = found
+            End Sub
+
+            ''' <summary>Sorts list by distance to point (Holder46, Holder48): nearest first, or farthest first.</summary>
+            Friend Shared Sub SortByDistance(Of T As Entity)(list As List(Of T), point As Vector3, nearestFirst As Boolean)
+                Dim sign As Integer = If(nearestFirst, 1, -1)
+                list.Sort(Function(a, b) sign * a.Position.DistanceToSquared(point).CompareTo(b.Position.DistanceToSquared(point)))
+            End Sub
         End Class
 
     End Class

@@ -44,6 +44,8 @@ Partial Public Class PedSystem
 
     End Sub
 
+    ' Twin of Menu.ScriptHost.Incidents (one copy is built, the Menu one): left out of the build.
+#If LIMBSTATE_TWIN Then
     Partial Public Class LimbState
         Private _lastUpdate As DateTime
         Private _severTime As DateTime
@@ -154,6 +156,7 @@ Partial Public Class PedSystem
         End Function
 
     End Class
+#End If
 
 End Class
 End Namespace

@@ -1357,7 +1357,7 @@ State58:
                                 ' This is the clock seconds less _frameCount, for example 95 - 40
                                 ' = 55 before Calculate. CInt then converts the result, rounding a
                                 ' value ending in .5 to the nearest even integer.
-                                elapsedSeconds = CInt(MathUtil2.Calculate(TimeSpanMath.Seconds(clockTime, TimeSpanMath.SecondsHandler) - _frameCount, MathUtil2.CalculateHandler))
+                                elapsedSeconds = CInt(MathUtil2.Calculate(TimeSpanMath.GetTotal(clockTime, TimeSpanMath.SecondsHandler) - _frameCount, MathUtil2.CalculateHandler))
                                 state = 41
                                 If Not HasNoInstance() Then
                                     Continue Do

@@ -181,7 +181,7 @@ Restart:
                                 ' Shows 50 - secondsLeft. secondsLeft starts at 0 on every call,
                                 ' so if neither 169 nor 177 has run before this draw, the prompt
                                 ' shows 50.
-                                ScreenText.Draw(BlipFactory.Concat(HashLookup.GetString(81998, HashLookup.Decoder), HashLookup.GetString(50 - secondsLeft, HashLookup.Formatter), BlipFactory.Handler), 0.5, 0.5, ColorFactory.GetColor(ColorFactory.Handler), True, True, 0.3, 0, True, 80, ScreenText.Handler)
+                                ScreenText.Draw(BlipFactory.Combine(HashLookup.GetString(81998, HashLookup.Decoder), HashLookup.GetString(50 - secondsLeft, HashLookup.Formatter), BlipFactory.Handler), 0.5, 0.5, ColorFactory.GetColor(ColorFactory.Handler), True, True, 0.3, 0, True, 80, ScreenText.Handler)
                                 current = 30
                                 Continue Do
                             Case 45
@@ -664,7 +664,7 @@ Restart:
                                 current = 83
                                 Continue Do
                             Case 274
-                                ScreenText.Draw(BlipFactory.Concat(HashLookup.GetString(83020, HashLookup.Decoder), DirectCast(Message, String), BlipFactory.Handler), 0.5, 0.625, ColorFactory.GetColor(ColorFactory.Handler), True, True, 0.3, 0, True, 80, ScreenText.Handler)
+                                ScreenText.Draw(BlipFactory.Combine(HashLookup.GetString(83020, HashLookup.Decoder), DirectCast(Message, String), BlipFactory.Handler), 0.5, 0.625, ColorFactory.GetColor(ColorFactory.Handler), True, True, 0.3, 0, True, 80, ScreenText.Handler)
                                 current = 238
                                 Continue Do
                             Case 286
@@ -1456,7 +1456,7 @@ Restart:
                                 ' The base is 0.6 rather than 0.55, so this row sits 0.005 lower
                                 ' than a stacked row at the same index. For example, lineIndex 3
                                 ' gives 0.735.
-                                ScreenText.Draw(BlipFactory.Concat(HashLookup.GetString(83020, HashLookup.Decoder), DirectCast(Message, String), BlipFactory.Handler), 0.5, 0.6 + lineIndex * 0.045, ColorFactory.GetColor(ColorFactory.Handler), True, True, 0.3, 0, True, 80, ScreenText.Handler)
+                                ScreenText.Draw(BlipFactory.Combine(HashLookup.GetString(83020, HashLookup.Decoder), DirectCast(Message, String), BlipFactory.Handler), 0.5, 0.6 + lineIndex * 0.045, ColorFactory.GetColor(ColorFactory.Handler), True, True, 0.3, 0, True, 80, ScreenText.Handler)
                                 current = 217
                                 If GetInstance() Is Nothing Then Continue Do
                                 GoTo Restart

@@ -3,6 +3,8 @@ Namespace PedTracking
         Partial Public Class LimbState
             Partial Public Class PedBodyParts
 
+                ' Twin of Menu.ScriptHost.Incidents.PedEffects.BodyHit (one copy is built, the Menu one): left out of the build.
+#If LIMBSTATE_TWIN Then
                 Partial Public Class BoneAttachment
 
                     Public Sub RunTasks()
@@ -171,6 +173,7 @@ Namespace PedTracking
                     End Sub
 
                 End Class
+#End If
 
                 ''' <summary>
                 ''' fullBody is 0, so an unset TBodyPart field reads as fullBody.
@@ -260,7 +263,7 @@ Namespace PedTracking
                 ' Vector types are kept in _position and all others in _value; the write-back
                 ' below reads the same field.
                 If newVariable._type = TVarType.vector3Var OrElse newVariable._type = TVarType.vector2Var Then
-                    newVariable._position = CType(value, GTA.Math.Vector3)
+                    newVariable.Value = value
                 Else
                     newVariable._value = value
                 End If
@@ -280,7 +283,7 @@ Namespace PedTracking
                 ' The caller's value is overwritten with what the element holds after the call
                 ' above, not the value that was passed in.
                 If newVariable._type = TVarType.vector3Var OrElse newVariable._type = TVarType.vector2Var Then
-                    value = newVariable._position
+                    value = newVariable.Value
                 Else
                     value = newVariable._value
                 End If

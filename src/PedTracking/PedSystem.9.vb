@@ -19,7 +19,7 @@ Namespace PedTracking
                         If (matchNameOnly) Then
                             stringOK = True
                         Else
-                            stringOK = (HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).SelectedElement Is n)
+                            stringOK = (HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).Payload Is n)
                         End If
                     Else
                         stringOK = False
@@ -39,7 +39,7 @@ Namespace PedTracking
                         If (matchNameOnly) Then
                             stringOK = True
                         Else
-                            stringOK = (HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).SelectedElement Is n)
+                            stringOK = (HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).Payload Is n)
                         End If
                     Else
                         stringOK = False
@@ -60,21 +60,21 @@ Namespace PedTracking
                     Return False
                 End If
 
-                Dim isAddItem As Boolean = (NativeInput.Compare(DirectCast(HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).SelectedName, String), HashLookup.Lookup(48662, HashLookup.LookupSlot), False, NativeInput.CompareSlot) = 0)
+                Dim isAddItem As Boolean = (NativeInput.Compare(DirectCast(HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).Caption, String), HashLookup.Lookup(48662, HashLookup.LookupSlot), False, NativeInput.CompareSlot) = 0)
                 If (isAddItem) Then
                     ' Adding an item first writes the entered text out, then refreshes the row
                     ' text, then calls the host update, in that order.
-                    FileWriterHelper.Write(_host, TextInput.Edit(_host, "", HashLookup.Lookup(48556, HashLookup.LookupSlot), DirectCast(HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).ValueText, String), 100, TextInput.EditSlot), FileWriterHelper.WriteSlot)
-                    HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).ValueText = Holder11.Invoke(_host, Holder11.Holder11Slot09)
+                    FileWriterHelper.Write(_host, TextInput.Edit(_host, "", HashLookup.Lookup(48556, HashLookup.LookupSlot), DirectCast(HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).Value, String), 100, TextInput.EditSlot), FileWriterHelper.WriteSlot)
+                    HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).Value = Holder11.Invoke(_host, Holder11.Holder11Slot09)
                     Holder06.Invoke(_host, Holder06.Holder06Slot18)
                     Return True
                 End If
 
                 ' The test is "<> 0": every selected name except the one lookup entry counts as an
                 ' element row. That entry falls through and the method still returns True.
-                Dim isElementItem As Boolean = (NativeInput.Compare(DirectCast(HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).SelectedName, String), HashLookup.Lookup(1670, HashLookup.LookupSlot), False, NativeInput.CompareSlot) <> 0)
+                Dim isElementItem As Boolean = (NativeInput.Compare(DirectCast(HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).Caption, String), HashLookup.Lookup(1670, HashLookup.LookupSlot), False, NativeInput.CompareSlot) <> 0)
                 If (isElementItem) Then
-                    Dim element As Element = DirectCast(HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).SelectedElement, Element)
+                    Dim element As Element = DirectCast(HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).Payload, Element)
                     Dim hasElement As Boolean = element IsNot Nothing
                     If (hasElement) Then
                         Dim isEditable As Boolean = Not element._isReadOnly
@@ -117,11 +117,11 @@ Namespace PedTracking
                             ' The shown text must be rebuilt from _position for vectors and from
                             ' _value otherwise, because vectors never store into _value.
                             If element._type = PedSystem.Entity2.TVarType.vector2Var Then
-                                HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).ValueText = New Vector2(element._position.X, element._position.Y).ToString()
+                                HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).Value = New Vector2(element._position.X, element._position.Y).ToString()
                             ElseIf element._type = PedSystem.Entity2.TVarType.vector3Var Then
-                                HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).ValueText = element._position.ToString()
+                                HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).Value = element._position.ToString()
                             Else
-                                HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).ValueText = Converter.Convert(element._value, Converter.ConvertSlot)
+                                HostAccess.GetVariables(_host, HostAccess.GetVariablesSlot).Value = Converter.Convert(element._value, Converter.ConvertSlot)
                             End If
                             MessageSender.Send(element, MessageSender.SendSlot)
                         End If
@@ -134,6 +134,51 @@ Namespace PedTracking
                 ' DirectCast throws InvalidCastException if _host is not a Menu.ScriptHost.
                 Dim host As Menu.ScriptHost = DirectCast(_host, Menu.ScriptHost)
                 Return host
+            End Function
+
+            ''' <summary>
+            ''' The first variable named name (EntityNatives). An empty category or display name
+            ''' matches any; Nothing when none matches.
+            ''' </summary>
+            Public Function FindVariable(name As String, category As String, displayName As String) As Element
+                For Each n In Variables
+                    If CStr(n._name) = name AndAlso (String.IsNullOrEmpty(category) OrElse CStr(n._section) = category) AndAlso (String.IsNullOrEmpty(displayName) OrElse CStr(n._lookupName) = displayName) Then
+                        Return n
+                    End If
+                Next
+                Return Nothing
+            End Function
+
+            ''' <summary>
+            ''' Waits for the next key pressed (KeyPicker): shows title and text as help and returns
+            ''' that key; Escape keeps current and Delete clears it (Keys.None). It gives up after
+            ''' timeoutMs (10 s when not given), keeping current. Keys held when it starts are
+            ''' waited out first.
+            ''' </summary>
+            Public Shared Function PickKey(current As Keys, title As String, text As String, keepHelp As Boolean, timeoutMs As Object) As Keys
+                Dim limit As Integer = If(timeoutMs Is Nothing OrElse CInt(timeoutMs) <= 0, 10000, CInt(timeoutMs))
+                Dim started As DateTime = DateTime.Now
+                Dim allKeys As Keys() = DirectCast([Enum].GetValues(GetType(Keys)), Keys())
+                Dim held As New List(Of Keys)
+                For Each k As Keys In allKeys
+                    If k <> Keys.None AndAlso (k And Keys.Modifiers) = 0 AndAlso GTA.Game.IsKeyPressed(k) Then held.Add(k)
+                Next
+                Do While DateTime.Now.Subtract(started).TotalMilliseconds < limit
+                    GTA.UI.ShowHelpMessage(title & text, 1, keepHelp)
+                    GTA.Script.Wait(0)
+                    For Each k As Keys In allKeys
+                        If k = Keys.None OrElse (k And Keys.Modifiers) <> 0 Then Continue For
+                        Dim down As Boolean = GTA.Game.IsKeyPressed(k)
+                        If held.Contains(k) Then
+                            If Not down Then held.Remove(k)
+                        ElseIf down Then
+                            If k = Keys.Escape Then Return current
+                            If k = Keys.Delete Then Return Keys.None
+                            Return k
+                        End If
+                    Next
+                Loop
+                Return current
             End Function
 
             ''' <summary>
@@ -164,7 +209,37 @@ Namespace PedTracking
                 Public _lookupName As Object
                 Private _handle As Object
 
-                Private Function ResolveHandle() As IniStorage.IniFile
+                Public Sub New(parent As Entity2)
+                    _parentStore = parent
+                End Sub
+
+                ''' <summary>The value as the table holds it: _position for vectors (X and Y for a vector2Var), _value otherwise.</summary>
+                Public Property Value As Object
+                    Get
+                        If _type = PedSystem.Entity2.TVarType.vector2Var Then Return New Vector2(_position.X, _position.Y)
+                        If _type = PedSystem.Entity2.TVarType.vector3Var Then Return _position
+                        Return _value
+                    End Get
+                    Set(v As Object)
+                        If _type = PedSystem.Entity2.TVarType.vector3Var OrElse _type = PedSystem.Entity2.TVarType.vector2Var Then
+                            _position = If(TypeOf v Is Vector2, New Vector3(DirectCast(v, Vector2).X, DirectCast(v, Vector2).Y, 0.0F), CType(v, Vector3))
+                        Else
+                            _value = v
+                        End If
+                    End Set
+                End Property
+
+                ''' <summary>The same value under the name the App's files use.</summary>
+                Public Property hpg As Object
+                    Get
+                        Return Value
+                    End Get
+                    Set(v As Object)
+                        Value = v
+                    End Set
+                End Property
+
+                Friend Function ResolveHandle() As IniStorage.IniFile
                     ' The file is opened once, only when a lookup name is set, and then cached in
                     ' _handle. Without one, the parent store's Context is used, so that parent
                     ' must be an Entity2 whose Context is an IniFile.
@@ -274,6 +349,85 @@ Namespace PedTracking
             Private _isDirty As Boolean
             Private _context As Object
             Public _sequence As Long
+
+            ''' <summary>
+            ''' Creates the crowd with empty member and id lists, then adds the ids found in the id
+            ''' files of rootFolder (LoadIdLists).
+            ''' </summary>
+            Public Sub New(Optional rootFolder As String = "")
+                _teamIds = New List(Of Integer)
+                _members = New List(Of CrowdController)
+                _loadedIds = New List(Of Integer)
+                _knownIds = New List(Of Integer)
+                _drawIds = New List(Of Integer)
+                _rootFolder = rootFolder
+                LoadIdLists()
+            End Sub
+
+            ''' <summary>The member controller whose Subject is ped, or Nothing (CrowdLookup).</summary>
+            Public Function FindController(ped As GTA.Ped) As CrowdController
+                If ped Is Nothing Then Return Nothing
+                For Each member As CrowdController In _members
+                    If TypeOf member.Subject Is GTA.Entity AndAlso DirectCast(member.Subject, GTA.Entity).Handle = ped.Handle Then
+                        Return member
+                    End If
+                Next
+                Return Nothing
+            End Function
+
+            ''' <summary>
+            ''' Registers the player's character (CrowdRegistry): its controller picks targets around
+            ''' the player (IsActive), never the player's own side.
+            ''' </summary>
+            Public Function Register(ped As GTA.Ped) As CrowdController
+                Return Join(ped, TTeamType.ally)
+            End Function
+
+            ''' <summary>
+            ''' Adds ped to the crowd on the given side and returns its controller (GroupAssigner). An
+            ''' ally (IsActive) fights the peds of the enemy and killer lists around the player; an
+            ''' enemy (IsActive2) fights the allies and, last, the player; a killer takes any ped near
+            ''' it. The ped's id joins its side's list (allies, enemies, killers), so the others know
+            ''' it; a ped already in the crowd keeps its controller.
+            ''' </summary>
+            Public Function Join(ped As GTA.Ped, team As TTeamType) As CrowdController
+                Dim member As CrowdController = FindController(ped)
+                If member Is Nothing Then
+                    member = New CrowdController(Me, ped)
+                    _members.Add(member)
+                End If
+                member.IsActive = (team = TTeamType.ally)
+                member.IsActive2 = (team = TTeamType.enemy)
+                Dim id As Integer = EntityKeys.Read(ped, EntityKeys.Handle)
+                Dim ids As List(Of Integer) = If(team = TTeamType.ally, _loadedIds, If(team = TTeamType.enemy, _knownIds, _drawIds))
+                If Not ids.Contains(id) Then
+                    ids.Add(id)
+                End If
+                Return member
+            End Function
+
+            ''' <summary>
+            ''' Per-tick upkeep (the script's tick): drops the controllers whose ped no longer exists
+            ''' or has died.
+            ''' </summary>
+            Public Sub UpdateMembers()
+                For index As Integer = _members.Count - 1 To 0 Step -1
+                    Dim subject As GTA.Ped = TryCast(_members(index).Subject, GTA.Ped)
+                    If subject Is Nothing OrElse Not subject.Exists() OrElse subject.IsDead Then
+                        _members.RemoveAt(index)
+                    End If
+                Next
+            End Sub
+
+            ''' <summary>True leaves the player out of the enemies' (IsActive2) picks (Holder10 slot 19).</summary>
+            Public Function SparesPlayerFromEnemies() As Boolean
+                Return _isSpectating
+            End Function
+
+            ''' <summary>True leaves the player out of the killers' picks, members in neither mode (Holder10 slot 20).</summary>
+            Public Function SparesPlayerFromKillers() As Boolean
+                Return _isPaused
+            End Function
         End Class
 #End Region
     End Class

@@ -187,5 +187,21 @@ Partial Public Class PedSystem
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Builds the playback graph for _filePath and takes its control, audio, seeking and position
+    ''' interfaces; volumes are scaled by _resolution (10000, DirectShow's -10000..0 range). Reached
+    ''' through ExecuteDeferred, which turns a failure (no such file) into CommandHead.
+    ''' </summary>
+    Friend Sub BuildGraph()
+        Dim graph As New FilterGraph()
+        DsError.ThrowExceptionForHR(CType(graph, IGraphBuilder).RenderFile(_filePath, Nothing))
+        _pendingOwner = graph
+        ActiveTarget = CType(graph, IMediaControl)
+        LastTarget = CType(graph, IBasicAudio)
+        _cachedTarget = CType(graph, IMediaSeeking)
+        CurrentTarget = CType(graph, IMediaPosition)
+        _resolution = 10000
+    End Sub
+
 End Class
 End Namespace

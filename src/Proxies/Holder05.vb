@@ -1,8 +1,13 @@
-''' <summary>Calls of the form (FieldInfo) As Integer.</summary>
+''' <summary>Calls of the form (Object) As Integer.</summary>
 Friend NotInheritable Class Holder05
-    Friend Shared Holder05Slot02 As Func(Of Reflection.FieldInfo, Integer) = Function(f) f.MetadataToken
+    Friend Shared Holder05Slot02 As Func(Of Object, Integer) = Function(f) CType(f, Reflection.FieldInfo).MetadataToken
+    Friend Shared Holder05Slot01 As Func(Of Object, Integer) = Function(a) DirectCast(a, Global.Menu2.ModManager.ModEntry).GetModelHash()
 
-    Friend Shared Function Invoke(f As Reflection.FieldInfo, slot As Func(Of Reflection.FieldInfo, Integer)) As Integer
-        Return slot(f)
+    Friend Shared Function Invoke(a As Object, slot As Func(Of Object, Integer)) As Integer
+        Return slot(a)
+    End Function
+
+    Friend Shared Function llt(a As Object, slot As Func(Of Object, Integer)) As Integer
+        Return slot(a)
     End Function
 End Class

@@ -1,0 +1,105 @@
+Imports System.IO
+
+Namespace App
+    Partial Public Class PedBehaviorScript
+        Inherits GTA.Script
+
+        ''' <summary>
+        ''' The start: the mod's ini in the game's folder, the presets found there (the pattern and
+        ''' folder that ScanFolderFiles and SyncFolder search), the menus and settings tables that
+        ''' the tick draws and the keys drive, the registration overlay, the hot keys and the
+        ''' lists the ticks walk; then the tick and the key handler are wired.
+        ''' </summary>
+        Public Sub New()
+            Dim folder As String = HashBuilder.Build(HashBuilder.SourceB)
+            ChannelHandle = New Random()
+            SharedBuffer = New Game.Animation.dv()
+            RootKey = New IniStorage.IniFile("", HashBuilder.Build(HashBuilder.SourceA) & Path.DirectorySeparatorChar)
+            ConfigStore = New Menu2.ModManager()
+            DirectCast(ConfigStore, Menu2.ModManager).ScanDirectory(folder, TextTable.Lookup(45410, TextTable.Table), "", True, SearchOption.AllDirectories)
+            ActiveModelHandle = New PedTracking.PedSystem.Crowds(folder)
+            DefaultProfile = New Game.Animation.AttackProfile("")
+            CachedModelRef = New Menu.ScriptHost.Incidents.PedEffects(DirectCast(RootKey, IniStorage.IniFile))
+            SpawnHandle = New InteractionModes()
+
+            ' The registration overlays get the title, product and amount as PedContext gives its own.
+            OverlayHandleA = NewOverlay()
+            OverlayHandleB = NewOverlay()
+
+            ' The main menu lists the presets; the grab-style and carry-mode selectors hold the
+            ' captions that ApplyGrabAnimation and ApplyCarryMode compare, in the order that
+            ' TryGrabEntity's selector indices follow; MenuHandle2 holds the flight states the tick
+            ' compares.
+            MenuHandle = NewMenu()
+            For Each entry As Menu2.ModManager.ModEntry In DirectCast(ConfigStore, Menu2.ModManager).Entries
+                Dim item As Menu.ScriptHost.MenuItem = DirectCast(MenuHandle, Menu.ScriptHost).AddItem(CStr(entry.Title), CStr(entry.Description), "", -1, False, entry)
+                DirectCast(ConfigStore, Menu2.ModManager).Populate(entry, item)
+            Next
+            SaveHandle = NewMenu(1726, 1784, 1838)
+            LoadHandle = NewMenu(1960, 2040, 2002, 2082, 2144, 2208)
+            MenuHandle2 = NewMenu(18834, 18484, 18228, 17916)
+            DefaultEvent = NewMenu()
+            InputHandle = NewMenu()
+            OverlayHandle = NewMenu()
+            SessionHandle = New PedTracking.PedSystem.Entity2(CStr(LookupHashOne), DirectCast(MenuHandle, Menu.ScriptHost), DirectCast(RootKey, IniStorage.IniFile))
+            OverlayHandle2 = New PedTracking.PedSystem.Entity2(CStr(LookupHashOne), DirectCast(MenuHandle, Menu.ScriptHost), DirectCast(RootKey, IniStorage.IniFile))
+
+            StateHandle02 = New HotKey()
+            StateHandle03 = New HotKey()
+            StateHandle04 = New HotKey()
+            StateHandle05 = New HotKey()
+            StateHandle06 = New HotKey()
+
+            TransformHistory = New Generic.List(Of TTransformationType)
+            TrackedBones = New Generic.List(Of GTA.Bone)
+            NearbyPeds = New Generic.List(Of GTA.Ped)
+            ScanResults = New Generic.List(Of PedRecord)
+            DamagedIds = New Generic.List(Of Integer)
+            ZoneMarkers = New Generic.List(Of Bootstrap)
+            IsAwaitingConfirm = True
+            IsSlowMotion = True
+            IsOverlayVisible = True
+
+            Interval = 10
+            AddHandler Tick, AddressOf OnTick
+            AddHandler KeyDown, AddressOf OnKeyDown
+        End Sub
+
+        Private Shared Function NewOverlay() As Menu.ScriptHost.Incidents
+            Dim overlay As New Menu.ScriptHost.Incidents()
+            overlay._logPath = LookupHashOne
+            overlay._effectName = LookupHashFour
+            overlay._bleedRate = 200
+            Return overlay
+        End Function
+
+        Private Shared Function NewMenu(ParamArray captions As Integer()) As Menu.ScriptHost
+            Dim host As New Menu.ScriptHost(CStr(LookupHashOne), False, False, True)
+            For Each caption As Integer In captions
+                host.AddItem(TextTable.GetText(caption, TextTable.Table), TextTable.GetText(caption, TextTable.Table))
+            Next
+            Return host
+        End Function
+
+        ''' <summary>
+        ''' A hot key: a game control for the keyboard and one for the pad (None: unbound), tested
+        ''' on the input the player last used.
+        ''' </summary>
+        Friend Class HotKey
+            Public KeyboardControl As Game.Animation.controls = Game.Animation.controls.None
+            Public ControllerControl As Game.Animation.controllerControls = Game.Animation.controllerControls.None
+
+            Private Function Control() As Integer
+                Return If(Game.Animation.IsUsingGamepad(), CInt(ControllerControl), CInt(KeyboardControl))
+            End Function
+
+            Public Function IsJustPressed() As Boolean
+                Return Control() >= 0 AndAlso GTA.Game.IsDisabledControlJustPressed(2, CType(Control(), GTA.Control))
+            End Function
+
+            Public Function IsPressed() As Boolean
+                Return Control() >= 0 AndAlso GTA.Game.IsDisabledControlPressed(2, CType(Control(), GTA.Control))
+            End Function
+        End Class
+    End Class
+End Namespace

@@ -1,0 +1,9 @@
+''' <summary>Calls of the form (Object, GTA.Ped, Double).</summary>
+Friend NotInheritable Class AnimControl
+    Friend Shared Primary As Action(Of Object, GTA.Ped, Double) = Sub(h, p, v) DirectCast(h, Global.Game.Animation.RagdollData).Stop(p, v)
+    Friend Shared Secondary As Action(Of Object, GTA.Ped, Double) = Sub(h, p, v) DirectCast(h, Global.Game.Animation.RagdollData).Advance(p, v)
+
+    Friend Shared Sub Apply(handle As Object, ped As GTA.Ped, value As Double, slot As Action(Of Object, GTA.Ped, Double))
+        slot(handle, ped, value)
+    End Sub
+End Class

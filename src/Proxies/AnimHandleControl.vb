@@ -1,0 +1,8 @@
+''' <summary>Calls of the form (Object, GTA.Ped, Double).</summary>
+Friend NotInheritable Class AnimHandleControl
+    Friend Shared StopCall As Action(Of Object, GTA.Ped, Double) = Sub(h, p, v) DirectCast(h, Global.Game.Animation.RagdollData).Stop(p, v)
+
+    Friend Shared Sub [Stop](handle As Object, ped As GTA.Ped, value As Double, slot As Action(Of Object, GTA.Ped, Double))
+        slot(handle, ped, value)
+    End Sub
+End Class
