@@ -27,7 +27,7 @@ Namespace App
         ''' Releases only entries whose IsArmed2 is False; armed entries stay tracked. The force
         ''' argument does not affect the result.
         ''' </summary>
-        Private Sub ReleaseAllGrabbed(ByVal force As Boolean)
+        Friend Sub ReleaseAllGrabbed(ByVal force As Boolean)
             Try
                 Dim lastIndex As Integer = PropTrackers.Count - 1
                 ' Walks backwards so removing an entry does not shift the indexes still to be
@@ -57,7 +57,7 @@ Namespace App
         ''' The counterpart of ReleaseAllGrabbed: releases only the IsArmed2 entries and leaves the
         ''' rest tracked.
         ''' </summary>
-        Private Sub PruneGrabbedEntries(ByVal force As Boolean)
+        Friend Sub PruneGrabbedEntries(ByVal force As Boolean)
             Try
                 Dim lastIndex As Integer = CountTrackers(PropTrackers) - 1
                 For index As Integer = lastIndex To 0 Step -1

@@ -72,7 +72,7 @@ Partial Public Class PedBehaviorScript
         End If
     End Sub
 
-    Private Sub DrawMarkers()
+    Friend Sub DrawMarkers()
         If ArchiveHandle Is Nothing Then Return
         If Not ActionCheck.Test(ModelLookup.Get(GameWorld.Get(GameWorld.Player), ModelLookup.Character), ActionCheck.IsVisible) Then Return
         If IsPedLocked Then Return
@@ -123,7 +123,7 @@ Partial Public Class PedBehaviorScript
         TextureDrawer.Draw(BlipFactory.Join(HashBuilder.Get(HashBuilder.BaseDirectory), TextTable.GetString(22496, TextTable.Reader), BlipFactory.Concat), ScreenOffset.Apply(New Vector2(0.2372F, 0.9237F), ScreenPosition, ScreenOffset.Offset), New Vector2(CSng(0.1431 * CType(ArchiveHandle, PedContext).Distance3), 0.008999F), 0.0, tint, 100S, 1S, 1S, 1.0, New Vector2(), TextureDrawer.DrawSprite)
     End Sub
 
-    Private Sub UpdateState()
+    Friend Sub UpdateState()
         If ActionCheck.Test(ArchiveHandle, ActionCheck.IsDisabled) OrElse ActionCheck.Test(ArchiveHandle, ActionCheck.IsHandled) OrElse CType(ArchiveHandle, PedContext).IsEnabled Then Return
         EntityCleanup.Run(CType(ArchiveHandle, PedContext).Handle, EntityCleanup.ReleaseTarget)
         Dim pending As Boolean = CType(CType(ArchiveHandle, PedContext).Handle, Game.Animation.AttackProfile).IsDirty

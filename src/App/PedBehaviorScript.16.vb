@@ -6,7 +6,7 @@ Namespace App
     Partial Public Class PedBehaviorScript
         Inherits Script
 
-        Private Function HasArchiveHandle() As Boolean
+        Friend Function HasArchiveHandle() As Boolean
             Return ArchiveHandle IsNot Nothing
         End Function
 

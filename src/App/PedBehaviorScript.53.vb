@@ -197,7 +197,7 @@ Namespace App
                     End If
                 ElseIf EntityKeys.ReadInt(Target, EntityKeys.StateKey) < 0 Then
                     If _damage > 500 Then
-                        HotkeyBinder.Bind(Target, CInt(MathUtil2.Round(_damage, MathUtil2.RoundCall)), HotkeyBinder.BindCall)
+                        HotkeyBinder.Bind(Target, CInt(MathUtil2.Round(_damage, MathUtil2.RoundCall)), HotkeyBinder.HealthOp)
                         PedRagdoll.Start(CType(Target, GTA.Ped), 1000, 1000, Game.Animation.TRagdollType.Auto, True, True, False, PedRagdoll.StartCall)
                         _phase = 1
                         _startTime3 = Clock.GetNow(Clock.GetNowCall)
@@ -212,7 +212,7 @@ Namespace App
             Friend Function TryRagdoll() As Boolean
                 If Not ActionCheck.Check(Target, ActionCheck.CheckCall) Then
                     If _damage > 500 Then
-                        HotkeyBinder.Bind(Target, CInt(MathUtil2.Round(_damage, MathUtil2.RoundCall)), HotkeyBinder.BindCall)
+                        HotkeyBinder.Bind(Target, CInt(MathUtil2.Round(_damage, MathUtil2.RoundCall)), HotkeyBinder.HealthOp)
                         Return False
                     End If
 

@@ -202,7 +202,7 @@ Namespace App
             End If
         End Sub
 
-        Private Sub AttachTarget(ByVal entry As ModManager.ModEntry)
+        Friend Sub AttachTarget(ByVal entry As ModManager.ModEntry)
             ' No entry, or the same object as LogWriter, only switches mode according to
             ' CurrentMode and starts nothing.
             If entry Is Nothing OrElse LogWriter Is entry Then

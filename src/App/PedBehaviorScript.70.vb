@@ -491,7 +491,7 @@ Namespace App
                 ''' effects are attached to the ped; otherwise they and three decals are placed at a
                 ''' point near the right hand.
                 ''' </summary>
-                Private Sub SpawnBloodSplatter()
+                Friend Sub SpawnBloodSplatter()
                     Dim bleeding As Boolean
                     Dim effectsLoaded As Boolean
                     Dim splatPosition As Vector3

@@ -39,7 +39,7 @@ Namespace App
                 ''' The five animations are issued in this fixed order, each with 1.5. _ownerPed
                 ''' must hold a Ped, or CType throws InvalidCastException.
                 ''' </summary>
-                Private Sub ShowEmote()
+                Friend Sub ShowEmote()
                     AnimationPlayer.Play(CType(_ownerPed, Ped), HashLookup.GetText(14876, HashLookup.TextTable), HashLookup.GetText(96638, HashLookup.TextTable), 1.5, AnimationPlayer.PlayCall)
                     AnimationPlayer.Play(CType(_ownerPed, Ped), HashLookup.GetText(13334, HashLookup.TextTable), HashLookup.GetText(97244, HashLookup.TextTable), 1.5, AnimationPlayer.PlayCall)
                     AnimationPlayer.Play(CType(_ownerPed, Ped), HashLookup.GetText(14464, HashLookup.TextTable), HashLookup.GetText(52344, HashLookup.TextTable), 1.5, AnimationPlayer.PlayCall)

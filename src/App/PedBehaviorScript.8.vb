@@ -4,7 +4,7 @@ Namespace App
 Partial Public Class PedBehaviorScript
     Inherits Script
 
-    Private Sub UpdateSelection()
+    Friend Sub UpdateSelection()
         ' Filled only while empty, so the bone list is built once and reused on later ticks.
         If TrackedBones.Count = 0 Then
             For Each bone As Bone In Game.Animation.drs(Of Bone)()
@@ -51,7 +51,7 @@ Partial Public Class PedBehaviorScript
         UI.ShowHelpMessage(Game.Animation.drt(Of Bone)(TrackedBones(BoneIndex), False) & TextTable.iaj(20766, TextTable.iag) & Game.Animation.drt(Of Bone)(TrackedBones(BoneCount), False), 3000, False)
     End Sub
 
-    Private Sub CleanupEntity()
+    Friend Sub CleanupEntity()
         ' Existence is checked first so a handle whose entity is gone is not acted on.
         Dim exists = Entity.Exists(CType(GroupHandle, Entity))
         If Not exists Then

@@ -10,7 +10,7 @@ Partial Public Class PedBehaviorScript
         Partial Friend Class ActiveState
             Inherits StateBase
 
-            Private Sub RunFleeSequence()
+            Friend Sub RunFleeSequence()
                 SpeechHelper.izt(DirectCast(_ped, Ped), TextTable.iaj(14876, TextTable.iag), TextTable.iaj(96638, TextTable.iag), 1.5, SpeechHelper.izs)
                 SpeechHelper.izt(DirectCast(_ped, Ped), TextTable.iaj(13334, TextTable.iag), TextTable.iaj(97244, TextTable.iag), 1.5, SpeechHelper.izs)
                 SpeechHelper.izt(DirectCast(_ped, Ped), TextTable.iaj(13334, TextTable.iag), TextTable.iaj(97310, TextTable.iag), 1.5, SpeechHelper.izs)

@@ -7,13 +7,13 @@ Namespace App
 
         Partial Friend Class AttackState
 
-            Private Function IsWithinCooldown() As Boolean
+            Friend Function IsWithinCooldown() As Boolean
                 Dim current As DateTime = DateTime.Now
                 Dim elapsed As TimeSpan = current.Subtract(_lastHitTime)
                 Return elapsed.TotalMilliseconds < 5000.0
             End Function
 
-            Private Function IsTargetVisible(ByVal target As Entity) As Boolean
+            Friend Function IsTargetVisible(ByVal target As Entity) As Boolean
                 Dim missing As Boolean = Not Entity.Exists(target)
                 If missing Then Return False
 

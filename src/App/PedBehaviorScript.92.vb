@@ -173,8 +173,8 @@ Partial Public Class PedBehaviorScript
         ''' <summary>
         ''' True only for the melee and throw-victim special attacks.
         ''' </summary>
-        Private Function CanAttack() As Boolean
-            If Context.cho = TSpecialAttack.ai_melee OrElse Context.cho = TSpecialAttack.ai_throwVictim Then
+        Friend Function CanAttack() As Boolean
+            If Context.SpecialAttack = TSpecialAttack.ai_melee OrElse Context.SpecialAttack = TSpecialAttack.ai_throwVictim Then
                 Return True
             End If
             Return False

@@ -234,7 +234,7 @@ Namespace App
                 If AttackFlags.HasFlag(CType(Context, PedContext).Handle, CInt(attack), AttackFlags.ProfileHandler) AndAlso AttackFlags.HasFlag(Context, CInt(attack), AttackFlags.ContextHandler) Then list.Add(attack)
             End Sub
 
-            Private Function IsPedInNearbyVehicle(ByVal entity As Entity) As Boolean
+            Friend Function IsPedInNearbyVehicle(ByVal entity As Entity) As Boolean
                 If EntityChecks.Check(entity, EntityChecks.VehicleHandler) Then
                     Dim vehicle As Vehicle = CType(entity, Vehicle)
                     Dim occupant As Ped = Nothing

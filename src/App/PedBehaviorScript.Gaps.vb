@@ -207,6 +207,13 @@ Namespace App
             End Class
             ' --- end app0 (PedContext)
 
+            ' --- coordinator: the base UpdateTarget that each override calls first (Holder12Slot18).
+            Partial Public Class StateBase
+                Friend Sub BaseUpdateTarget()
+                    MyClass.UpdateTarget()
+                End Sub
+            End Class
+
         End Class
 
         ' --- app0: the constructor PedContext.New calls (PBS.25:323, Config = New PedSettings(Me)).

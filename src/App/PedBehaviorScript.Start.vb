@@ -5,21 +5,24 @@ Namespace App
         Inherits GTA.Script
 
         ''' <summary>
-        ''' The start: the mod's ini in the game's folder, the presets found there (the pattern and
-        ''' folder that ScanFolderFiles and SyncFolder search), the menus and settings tables that
-        ''' the tick draws and the keys drive, the registration overlay, the hot keys and the
-        ''' lists the ticks walk; then the tick and the key handler are wired.
+        ''' The start: the opening sequence (RunSequence2), the mod's ini in the game's folder, the
+        ''' presets below that folder (ModManager's own pattern), the menus and settings tables that
+        ''' the tick draws and the keys drive, the registration overlays, the hot keys and the lists
+        ''' the ticks walk; then the poll interval, the tick and the key handler.
         ''' </summary>
         Public Sub New()
+            RunSequence2()
             Dim folder As String = HashBuilder.Build(HashBuilder.SourceB)
+            Dim ini As New IniStorage.IniFile("", HashBuilder.Build(HashBuilder.SourceA) & Path.DirectorySeparatorChar)
+            Dim presets As New Menu2.ModManager()
+            presets.ScanDirectory(folder, TextTable.Lookup(45410, TextTable.Table), "", True, SearchOption.AllDirectories)
+            RootKey = ini
+            ConfigStore = presets
             ChannelHandle = New Random()
             SharedBuffer = New Game.Animation.dv()
-            RootKey = New IniStorage.IniFile("", HashBuilder.Build(HashBuilder.SourceA) & Path.DirectorySeparatorChar)
-            ConfigStore = New Menu2.ModManager()
-            DirectCast(ConfigStore, Menu2.ModManager).ScanDirectory(folder, TextTable.Lookup(45410, TextTable.Table), "", True, SearchOption.AllDirectories)
             ActiveModelHandle = New PedTracking.PedSystem.Crowds(folder)
             DefaultProfile = New Game.Animation.AttackProfile("")
-            CachedModelRef = New Menu.ScriptHost.Incidents.PedEffects(DirectCast(RootKey, IniStorage.IniFile))
+            CachedModelRef = New Menu.ScriptHost.Incidents.PedEffects(ini)
             SpawnHandle = New InteractionModes()
 
             ' The registration overlays get the title, product and amount as PedContext gives its own.
@@ -27,22 +30,25 @@ Namespace App
             OverlayHandleB = NewOverlay()
 
             ' The main menu lists the presets; the grab-style and carry-mode selectors hold the
-            ' captions that ApplyGrabAnimation and ApplyCarryMode compare, in the order that
-            ' TryGrabEntity's selector indices follow; MenuHandle2 holds the flight states the tick
-            ' compares.
-            MenuHandle = NewMenu()
-            For Each entry As Menu2.ModManager.ModEntry In DirectCast(ConfigStore, Menu2.ModManager).Entries
-                Dim item As Menu.ScriptHost.MenuItem = DirectCast(MenuHandle, Menu.ScriptHost).AddItem(CStr(entry.Title), CStr(entry.Description), "", -1, False, entry)
-                DirectCast(ConfigStore, Menu2.ModManager).Populate(entry, item)
+            ' captions that ApplyGrabAnimation and ApplyCarryMode compare, in the order of
+            ' TryGrabEntity's selector indices; MenuHandle2 holds the flight states the tick compares.
+            Dim main As Menu.ScriptHost = NewMenu()
+            For Each entry As Menu2.ModManager.ModEntry In presets.Entries
+                presets.Populate(entry, main.AddItem(CStr(entry.Title), CStr(entry.Description), "", -1, False, entry))
             Next
+            MenuHandle = main
             SaveHandle = NewMenu(1726, 1784, 1838)
             LoadHandle = NewMenu(1960, 2040, 2002, 2082, 2144, 2208)
             MenuHandle2 = NewMenu(18834, 18484, 18228, 17916)
             DefaultEvent = NewMenu()
             InputHandle = NewMenu()
             OverlayHandle = NewMenu()
-            SessionHandle = New PedTracking.PedSystem.Entity2(CStr(LookupHashOne), DirectCast(MenuHandle, Menu.ScriptHost), DirectCast(RootKey, IniStorage.IniFile))
-            OverlayHandle2 = New PedTracking.PedSystem.Entity2(CStr(LookupHashOne), DirectCast(MenuHandle, Menu.ScriptHost), DirectCast(RootKey, IniStorage.IniFile))
+            SessionHandle = New PedTracking.PedSystem.Entity2(CStr(LookupHashOne), main, ini)
+            OverlayHandle2 = New PedTracking.PedSystem.Entity2(CStr(LookupHashOne), main, ini)
+            ' BuildEntry stamps these after the overlay's prompts, so the closing key does not act on them.
+            For Each host As Object In {main, SaveHandle, LoadHandle, MenuHandle2, DefaultEvent, InputHandle, OverlayHandle}
+                OverlayHandleA.Menus.Add(DirectCast(host, Menu.ScriptHost))
+            Next
 
             StateHandle02 = New HotKey()
             StateHandle03 = New HotKey()
@@ -94,11 +100,11 @@ Namespace App
             End Function
 
             Public Function IsJustPressed() As Boolean
-                Return Control() >= 0 AndAlso GTA.Game.IsDisabledControlJustPressed(2, CType(Control(), GTA.Control))
+                Return Control() >= 0 AndAlso GTA.Game.IsDisabledControlJustPressed(0, CType(Control(), GTA.Control))
             End Function
 
             Public Function IsPressed() As Boolean
-                Return Control() >= 0 AndAlso GTA.Game.IsDisabledControlPressed(2, CType(Control(), GTA.Control))
+                Return Control() >= 0 AndAlso GTA.Game.IsDisabledControlPressed(0, CType(Control(), GTA.Control))
             End Function
         End Class
     End Class

@@ -339,7 +339,7 @@ Partial Public Class PedBehaviorScript
     ''' Matches every file found under the resource folder against two stored names. Each name found
     ''' is cleared and notified.
     ''' </summary>
-    Private Sub ScanFolderFiles()
+    Friend Sub ScanFolderFiles()
         Dim primaryName As String
         Dim secondaryName As String
         Dim folder As DirectoryInfo

@@ -1,7 +1,7 @@
 Namespace Menu
     Partial Public Class ScriptHost
         Partial Public Class Incidents
-            Private _boneName As Object
+            Friend _boneName As Object
             Private _fadeStart As Double
             Private _hitCount As Integer
             Private _boneKey As Object

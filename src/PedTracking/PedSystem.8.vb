@@ -1,10 +1,10 @@
 Namespace PedTracking
     Partial Public Class PedSystem
+        ' Twin of Menu.ScriptHost.Incidents (one copy is built, the Menu one): left out of the build.
+#If LIMBSTATE_TWIN Then
         Partial Public Class LimbState
             Partial Public Class PedBodyParts
 
-                ' Twin of Menu.ScriptHost.Incidents.PedEffects.BodyHit (one copy is built, the Menu one): left out of the build.
-#If LIMBSTATE_TWIN Then
                 Partial Public Class BoneAttachment
 
                     Public Sub RunTasks()
@@ -173,7 +173,6 @@ Namespace PedTracking
                     End Sub
 
                 End Class
-#End If
 
                 ''' <summary>
                 ''' fullBody is 0, so an unset TBodyPart field reads as fullBody.
@@ -191,6 +190,7 @@ Namespace PedTracking
 
             End Class
         End Class
+#End If
 
         Partial Public Class Entity2
             Private _host As Object = Nothing
@@ -291,7 +291,7 @@ Namespace PedTracking
                 ' A menu item is created only when pageShortcodeincl is True; otherwise the
                 ' element exists without a _tag.
                 If newVariable._isEnabled Then
-                    newVariable._tag = MenuFactory.Create(_host, MessageFormatter.Format(variableName, HashLookup.GetText(16578, HashLookup.GetTextTarget), category, MessageFormatter.FormatTarget), PathHelper.Resolve(parentTBLName, PathHelper.ResolveTarget), CStr(value), -1, True, Nothing, False, MenuFactory.CreateTarget)
+                    newVariable._tag = MenuFactory.Create(_host, MessageFormatter.Format(variableName, HashLookup.GetText(16578, HashLookup.GetTextTarget), category, MessageFormatter.FormatTarget), PathHelper.Resolve(parentTBLName, PathHelper.ResolveTarget), If(newVariable._type = TVarType.vector3Var OrElse newVariable._type = TVarType.vector2Var, value.ToString(), CStr(value)), -1, True, Nothing, False, MenuFactory.CreateTarget)
                     DirectCast(newVariable._tag, Menu.ScriptHost.MenuItem).IsEnabled = True
                     ' The Payload points back to the element, so the menu entry can reach its
                     ' variable.

@@ -398,6 +398,8 @@ Namespace PedTracking
                 End If
                 member.IsActive = (team = TTeamType.ally)
                 member.IsActive2 = (team = TTeamType.enemy)
+                ' The idle and 30-second limits of the target pick count from here.
+                member.Update()
                 Dim id As Integer = EntityKeys.Read(ped, EntityKeys.Handle)
                 Dim ids As List(Of Integer) = If(team = TTeamType.ally, _loadedIds, If(team = TTeamType.enemy, _knownIds, _drawIds))
                 If Not ids.Contains(id) Then

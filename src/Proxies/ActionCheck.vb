@@ -9,15 +9,12 @@ Friend NotInheritable Class ActionCheck
     Friend Shared CheckProxy As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Grabbing.GrabController).IsIdle()
     Friend Shared CheckOp As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Grabbing.GrabController).IsIdle()
     Friend Shared jeg As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Ped).IsPlayer
-    ' Target not worked out yet: l own: Function() As Boolean on the object
-    Friend Shared Target01 As Func(Of Object, Boolean)
-    ' Target not worked out yet: l own: Function() As Boolean on the object
-    Friend Shared Target02 As Func(Of Object, Boolean)
+    Friend Shared Target01 As Func(Of Object, Boolean) = jeb
+    Friend Shared Target02 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript).HasArchiveHandle()
     Friend Shared MapCheck As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext.AimTask).IsTimerActive()
     Friend Shared DataCheck As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Grabbing.GrabController).IsIdle()
     Friend Shared ExistsOp As Func(Of Object, Boolean) = Function(a) GTA.Entity.Exists(CType(a, GTA.Entity))
-    ' Target not worked out yet: l own: PedContext Function() As Boolean (called on Context)
-    Friend Shared ActiveOp As Func(Of Object, Boolean)
+    Friend Shared ActiveOp As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext).HasActiveEntry()
     Friend Shared CheckSlot2 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Grabbing.GrabController).IsIdle()
     Friend Shared IsDisabled As Func(Of Object, Boolean) = Function(a) Microsoft.VisualBasic.Information.IsNothing(a)
     Friend Shared IsHandled As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext).HasBlockingFlag()
@@ -28,8 +25,7 @@ Friend NotInheritable Class ActionCheck
     Friend Shared MapTest As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext.AimTask).CanSeeTarget()
     Friend Shared DataTest As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Grabbing.GrabController).IsIdle()
     Friend Shared HeldCheck As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Grabbing.GrabController).IsIdle()
-    ' Target not worked out yet: l own: PedContext Function() As Boolean (called on Context)
-    Friend Shared Handler As Func(Of Object, Boolean)
+    Friend Shared Handler As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext).HasHitTarget()
     Friend Shared Mode1 As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Ped).IsHuman
     Friend Shared PedCheck As Func(Of Object, Boolean) = PlayerCheck
     Friend Shared Target As Func(Of Object, Boolean) = CheckCall

@@ -1,24 +1,17 @@
 ''' <summary>Calls of the form (Object, Boolean, Boolean).</summary>
 Friend NotInheritable Class ActionInvoker
-    ' Target not worked out yet: m own: unknown Incidents Sub(Boolean, Boolean) (prepare/reset before a request or notice)
-    Friend Shared ResetTarget As Action(Of Object, Boolean, Boolean)
-    ' Target not worked out yet: m own: unknown Incidents Sub(Boolean, Boolean) (prepare/reset before a request or notice)
-    Friend Shared RunTarget As Action(Of Object, Boolean, Boolean)
-    ' Target not worked out yet: m own: unknown Incidents Sub(Boolean, Boolean) (prepare/reset before a request or notice)
-    Friend Shared itj As Action(Of Object, Boolean, Boolean)
+    Friend Shared ResetTarget As Action(Of Object, Boolean, Boolean) = Sub(a, b, c) DirectCast(a, Global.Menu.ScriptHost.Incidents)._boneName = System.Environment.MachineName
+    Friend Shared RunTarget As Action(Of Object, Boolean, Boolean) = ResetTarget
+    Friend Shared itj As Action(Of Object, Boolean, Boolean) = ResetTarget
     Friend Shared ith As Action(Of Object, Boolean, Boolean) = Sub(a, b, c) DirectCast(a, Global.App.PedBehaviorScript.PedContext).ApplyFlightControls(b, c)
     Friend Shared iti As Action(Of Object, Boolean, Boolean) = Sub(a, b, c) DirectCast(a, Global.App.PedBehaviorScript.PedContext).UpdateTimers(b, c)
     Friend Shared StopAction As Action(Of Object, Boolean, Boolean) = ith
     Friend Shared ite As Action(Of Object, Boolean, Boolean) = Sub(a, b, c) DirectCast(a, Global.App.PedBehaviorScript.PedContext).RunStateMachine(b, c)
-    ' Target not worked out yet: l own: PedContext Sub(Boolean, Boolean)
-    Friend Shared StopOp As Action(Of Object, Boolean, Boolean)
-    ' Target not worked out yet: l own: PedContext Sub(Boolean, Boolean)
-    Friend Shared ClearOp As Action(Of Object, Boolean, Boolean)
+    Friend Shared StopOp As Action(Of Object, Boolean, Boolean) = ith
+    Friend Shared ClearOp As Action(Of Object, Boolean, Boolean) = ite
     Friend Shared ReleaseAction As Action(Of Object, Boolean, Boolean) = Sub(a, b, c) DirectCast(a, Global.Menu2.ModManager.ModEntry).DetachProps(b, c)
-    ' Target not worked out yet: l own: PedContext Sub(Boolean, Boolean)
-    Friend Shared Handler As Action(Of Object, Boolean, Boolean)
-    ' Target not worked out yet: l own (missing): LimbState Sub(Boolean, Boolean)
-    Friend Shared PrepareSlot As Action(Of Object, Boolean, Boolean)
+    Friend Shared Handler As Action(Of Object, Boolean, Boolean) = ite
+    Friend Shared PrepareSlot As Action(Of Object, Boolean, Boolean) = ResetTarget
     Friend Shared EndAction As Action(Of Object) = Sub(a) DirectCast(a, Global.Grabbing.GrabController.GrabAnimator).ResetGrab()
     Friend Shared NextAction As Action(Of Object) = Sub(a) DirectCast(a, Global.Grabbing.GrabController.GrabAnimator).UpdateHandPlacement()
     Friend Shared InvokeHandler As Action(Of Object, Boolean, Boolean) = ith

@@ -1,20 +1,14 @@
 ''' <summary>Calls of the form (Object, Boolean).</summary>
 Friend NotInheritable Class AnimationControl
-    ' Target not worked out yet: l own: PedContext release Sub(Boolean) (cf. AnimationControl.Release in 89)
-    Friend Shared Target03 As Action(Of Object, Boolean)
+    Friend Shared Target03 As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript.PedContext).remove(b)
     ' Target not worked out yet: l own: overlay Sub(Boolean) (guess: Visible set)
     Friend Shared Target05 As Action(Of Object, Boolean)
-    ' Target not worked out yet: l own: PedBehaviorScript Sub(Boolean) (when IsReloading)
-    Friend Shared Target01 As Action(Of Object, Boolean)
-    ' Target not worked out yet: l own: PedBehaviorScript Sub(Boolean) (when IsAiming)
-    Friend Shared Target02 As Action(Of Object, Boolean)
-    ' Target not worked out yet: l own: PedContext Sub(Boolean) (called on Context)
-    Friend Shared FreezeOp As Action(Of Object, Boolean)
+    Friend Shared Target01 As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript).ReleaseAllGrabbed(b)
+    Friend Shared Target02 As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript).PruneGrabbedEntries(b)
+    Friend Shared FreezeOp As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript.PedContext).Release(b)
     Friend Shared TargetAction As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript.PedContext).remove(b)
-    ' Target not worked out yet: 
-    Friend Shared ToggleTarget As Action(Of Object, Boolean)
-    ' Target not worked out yet: l unknown Boolean setter on the player (IsPositionFrozen/IsVisible?)
-    Friend Shared Handler As Action(Of Object, Boolean)
+    Friend Shared ToggleTarget As Action(Of Object, Boolean) = Sub(a, b) CType(a, GTA.Ped).BlockPermanentEvents = b
+    Friend Shared Handler As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript.PedContext).RunStateMachine(b)
     Friend Shared ScriptHandler As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript).ResetCarry(b)
     Friend Shared OverlayHandler As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.Game.Animation.OverlayLayout).Draw(b)
     Friend Shared iqo As Action(Of Object, Boolean) = Sub(a, b) CType(a, GTA.Entity).FreezePosition = b
@@ -55,8 +49,9 @@ Friend NotInheritable Class AnimationControl
     Friend Shared SetStateHandler As Action(Of Object, Boolean) = SetEnabledSlot
     Friend Shared RagdollFlagFn As Action(Of Object, Boolean) = SetEnabledSlot
     Friend Shared FreezeFlagFn As Action(Of Object, Boolean) = iqo
-    Friend Shared Frozen As Action(Of Object, Boolean) = iqo
-    Friend Shared SetTarget As Action(Of Object, Boolean) = iqo
+    ' GrabController.vb/.3.vb: the held and thrown entity is kept (made persistent), not frozen: a frozen one takes no throw.
+    Friend Shared Frozen As Action(Of Object, Boolean) = Sub(a, b) CType(a, GTA.Entity).IsPersistent = b
+    Friend Shared SetTarget As Action(Of Object, Boolean) = Frozen
     Friend Shared HeldState As Action(Of Object, Boolean) = iqo
     Friend Shared ReleaseState As Action(Of Object, Boolean) = iqo
     Friend Shared FrozenState As Action(Of Object, Boolean) = iqo

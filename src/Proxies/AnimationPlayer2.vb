@@ -5,24 +5,18 @@ Friend NotInheritable Class AnimationPlayer2
     Friend Shared jdg As Action(Of Object) = Sub(a) DirectCast(a, Global.Menu.ScriptHost).DrawDescriptions()
     Friend Shared DefaultAnimation As Action(Of Object) = Sub(a) DirectCast(a, Global.App.PedBehaviorScript).RunSequence()
     Friend Shared Target01 As Action(Of Object) = Sub(a) DirectCast(a, Global.Menu.ScriptHost).DrawDescriptions()
-    ' Target not worked out yet: l own: overlay per-tick draw
-    Friend Shared Target02 As Action(Of Object)
-    ' Target not worked out yet: l own: PedBehaviorScript Sub() every 100-count while IsTargetLocked
-    Friend Shared Target04 As Action(Of Object)
-    ' Target not worked out yet: l own: PedBehaviorScript Sub() (errors -> help text 20774)
-    Friend Shared Target05 As Action(Of Object)
-    ' Target not worked out yet: l own: PedBehaviorScript Sub() (errors -> help text 20840)
-    Friend Shared Target06 As Action(Of Object)
-    ' Target not worked out yet: l own: AttackState per-tick Sub()
-    Friend Shared Target07 As Action(Of Object)
-    Friend Shared Target08 As Action(Of Object) = Sub(a) Global.Game.Animation.Update()
+    Friend Shared Target02 As Action(Of Object) = Target01
+    Friend Shared Target04 As Action(Of Object) = Sub(a) DirectCast(a, Global.App.PedBehaviorScript).UpdateSelection()
+    Friend Shared Target05 As Action(Of Object) = Sub(a) DirectCast(a, Global.App.PedBehaviorScript).DrawMarkers()
+    Friend Shared Target06 As Action(Of Object) = Sub(a) DirectCast(a, Global.App.PedBehaviorScript).UpdateState()
+    Friend Shared Target07 As Action(Of Object) = Sub(a) DirectCast(a, Global.App.PedBehaviorScript.AttackState).RunBehaviorTick()
+    Friend Shared Target08 As Action(Of Object) = Sub(a) DirectCast(a, Global.App.PedBehaviorScript).CleanupEntity()
     Friend Shared Target09 As Action(Of Object) = Sub(a) DirectCast(a, Global.Game.Animation.dv).Update()
     Friend Shared EntryTarget As Action(Of Object) = Sub(a) DirectCast(a, Global.App.PedBehaviorScript.AttackState).remove()
     Friend Shared PedTarget As Action(Of Object) = Sub(a) CType(a, GTA.Entity).MarkAsNoLongerNeeded()
     Friend Shared jdt As Action(Of Object) = Sub(a) CType(a, GTA.Ped).Kill()
     Friend Shared PlayHandle As Action(Of Object) = Sub(a) CType(a, GTA.Ped).Kill()
-    ' Target not worked out yet: l unknown Sub on entity (sibling copy names it Release)
-    Friend Shared StopAllToken As Action(Of Object)
+    Friend Shared StopAllToken As Action(Of Object) = ReleaseHandler
     Friend Shared PlayFirst As Action(Of Object) = ReleaseHandler
     Friend Shared PlaySecond As Action(Of Object) = jdu
     Friend Shared ApplyCall As Action(Of Object) = ReleaseHandler

@@ -8,7 +8,7 @@ Friend NotInheritable Class Delays
     Friend Shared ReleaseHandle As Action(Of Integer) = Sub(a) GTA.Native.Function.Call(GTA.Native.Hash.STOP_SOUND, a)
     Friend Shared WaitHandler As Action(Of Integer) = PauseTarget
     Friend Shared ihd As Action(Of Integer) = PauseTarget
-    Friend Shared ihj As Action(Of Integer) = Target
+    Friend Shared ihj As Action(Of Integer) = ReleaseHandle
     Friend Shared Waiter As Action(Of Integer) = PauseTarget
     Friend Shared PauseHandler As Action(Of Integer) = PauseTarget
     Friend Shared PauseAction As Action(Of Integer) = PauseTarget

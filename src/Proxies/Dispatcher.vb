@@ -5,10 +5,8 @@ Friend NotInheritable Class Dispatcher
     Friend Shared OwnerFlag As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript.PedContext.BlipTarget).ReleaseCarry(b)
     Friend Shared ldi As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.Game.Animation.RagdollData).Release(b)
     Friend Shared ReleaseCall As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Grabbing.GrabController.GrabController2).ReleaseWithRagdoll(b)
-    ' Target not worked out yet: l own (missing): same LimbState Sub(Boolean)
-    Friend Shared Handler As Action(Of Object, Boolean)
-    ' Target not worked out yet: l own (missing): LimbState Sub(Boolean) run before _lastTime is read
-    Friend Shared DispatchHandler As Action(Of Object, Boolean)
+    Friend Shared Handler As Action(Of Object, Boolean) = lcw
+    Friend Shared DispatchHandler As Action(Of Object, Boolean) = lcw
     Friend Shared Secondary As Action(Of Object, Boolean) = Primary
     Friend Shared EndSlot As Action(Of Object, Boolean) = Primary
     Friend Shared KeyOp As Action(Of Object, Boolean) = Primary

@@ -9,7 +9,7 @@ Friend NotInheritable Class EntityChecks
     Friend Shared iin As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Ped).IsPlayer
     Friend Shared iii As Func(Of Object, Boolean) = Function(a) TypeOf a Is GTA.Prop
     Friend Shared iil As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Entity).IsAttached()
-    Friend Shared InVehicle As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Ped).IsInVehicle()
+    Friend Shared InVehicle As Func(Of Object, Boolean) = Function(a) TypeOf a Is GTA.Ped AndAlso CType(a, GTA.Ped).IsInVehicle()
     Friend Shared ExistsCall As Func(Of Object, Boolean) = ExistsHandler
     Friend Shared iie As Func(Of Object, Boolean) = ExistsHandler
     Friend Shared ExistsCheck As Func(Of Object, Boolean) = ExistsHandler

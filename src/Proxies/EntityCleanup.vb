@@ -2,8 +2,7 @@
 Friend NotInheritable Class EntityCleanup
     Friend Shared RegisterHandler As Action(Of Object) = Sub(a) CType(a, GTA.Entity).MarkAsNoLongerNeeded()
     Friend Shared jjc As Action(Of Object) = Sub(a) CType(a, GTA.Entity).Detach()
-    ' Target not worked out yet: l own/unknown Sub(Object) on PedContext.ban
-    Friend Shared jip As Action(Of Object)
+    Friend Shared jip As Action(Of Object) = Sub(a) DirectCast(a, Global.PedTracking.PedSystem.Entity2).save()
     Friend Shared jiu As Action(Of Object) = Sub(a) CType(a, GTA.Tasks).ClearAll()
     Friend Shared ClearRef As Action(Of Object) = Sub(a) CType(a, GTA.Tasks).ClearAllImmediately()
     Friend Shared DefaultTarget As Action(Of Object) = Sub(a) DirectCast(a, Global.PedTracking.PedSystem.Entity2).save()

@@ -9,13 +9,10 @@ Friend NotInheritable Class EntityFilter
     Friend Shared IsTrackedCall As Func(Of Object, Object, Boolean) = jmo
     Friend Shared SameCheck As Func(Of Object, Object, Boolean) = Function(a, b) DirectCast(a, Global.Menu.ScriptHost.Incidents.PedEffects).MatchesAnyHit(CType(b, GTA.Entity))
     Friend Shared TargetCheck As Func(Of Object, Object, Boolean) = Function(a, b) TypeOf b Is GTA.Ped AndAlso DirectCast(a, Global.Menu.ScriptHost.Incidents.PedEffects).IsTracked(DirectCast(b, GTA.Ped))
-    ' Target not worked out yet: l own: AttackState Function(Entity) As Boolean (guess IsPedInNearbyVehicle)
-    Friend Shared PrimaryOp As Func(Of Object, Object, Boolean)
-    ' Target not worked out yet: l own: AttackState Function(Entity) As Boolean (guess IsTargetVisible)
-    Friend Shared SecondaryOp As Func(Of Object, Object, Boolean)
+    Friend Shared PrimaryOp As Func(Of Object, Object, Boolean) = Function(a, b) DirectCast(a, Global.App.PedBehaviorScript.AttackState).IsPedInNearbyVehicle(CType(b, GTA.Entity))
+    Friend Shared SecondaryOp As Func(Of Object, Object, Boolean) = Function(a, b) DirectCast(a, Global.App.PedBehaviorScript.AttackState).IsTargetVisible(CType(b, GTA.Entity))
     Friend Shared FlagB As Func(Of Object, Object, Boolean) = Function(a, b) DirectCast(a, Global.Menu.ScriptHost.Incidents.PedEffects).HasHit(CType(b, GTA.Entity))
-    ' Target not worked out yet: l own: PedBodyParts.HasRecordFor or IsTrackedEntity (6:159/164)
-    Friend Shared TrackedSlot As Func(Of Object, Object, Boolean)
+    Friend Shared TrackedSlot As Func(Of Object, Object, Boolean) = FilterCall
     Friend Shared Preferred As Func(Of Object, Object, Boolean) = Function(a, b) DirectCast(a, Global.PedTracking.PedSystem.Crowds.CrowdController).IsWithinRange(CType(b, GTA.Entity))
     Friend Shared Slot As Func(Of Object, Object, Boolean) = Function(a, b) CType(a, GTA.Entity).IsTouching(CType(b, GTA.Entity))
     Friend Shared IsAttachedToOp As Func(Of Object, Object, Boolean) = Key

@@ -11,16 +11,11 @@ Friend NotInheritable Class Holder04
     Friend Shared Holder04Slot15 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext.AimTask).CanSeeTarget()
     Friend Shared Holder04Slot11 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext).HasValidEntities()
     Friend Shared Holder04Slot16 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext.BehaviorTimer).HasPhase()
-    ' Target not worked out yet: m own: PedBodyParts.CheckReady (6:28)
-    Friend Shared Holder04Slot20 As Func(Of Object, Boolean)
-    ' Target not worked out yet: l own (missing): LimbState Function() As Boolean run by key D3 (_detachKey)
-    Friend Shared Holder04Slot08 As Func(Of Object, Boolean)
-    ' Target not worked out yet: l own (missing): LimbState Function() As Boolean run by key D4 (_resetKey)
-    Friend Shared Holder04Slot09 As Func(Of Object, Boolean)
-    ' Target not worked out yet: l own (missing): LimbState Function() As Boolean run by key D1 (_severKey)
-    Friend Shared Holder04Slot06 As Func(Of Object, Boolean)
-    ' Target not worked out yet: l own (missing): LimbState Function() As Boolean run by key D5 (_debugKey)
-    Friend Shared Holder04Slot07 As Func(Of Object, Boolean)
+    Friend Shared Holder04Slot20 As Func(Of Object, Boolean) = Holder04Slot19
+    Friend Shared Holder04Slot08 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu.ScriptHost.Incidents).Connect()
+    Friend Shared Holder04Slot09 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu.ScriptHost.Incidents).Initialize()
+    Friend Shared Holder04Slot06 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu.ScriptHost.Incidents).Connect()
+    Friend Shared Holder04Slot07 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu.ScriptHost.Incidents).Initialize()
 
     Friend Shared Function CallSlot(a As Object, slot As Func(Of Object, Boolean)) As Boolean
         Return slot(a)

@@ -16,7 +16,7 @@ Friend NotInheritable Class Holder12
     Friend Shared Holder12Slot15 As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext.DecalEffect).StopEffects()
     Friend Shared Holder12Slot16 As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext.BlipTarget).UpdateHandPosition()
     Friend Shared Holder12Slot17 As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext.BlipTarget).RunCarryLoop()
-    Friend Shared Holder12Slot18 As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext.StateBase).UpdateTarget()
+    Friend Shared Holder12Slot18 As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext.StateBase).BaseUpdateTarget()
     Friend Shared Holder12Slot19 As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext.ChaseBehavior).ApplyReactions()
     Friend Shared Holder12Slot20 As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext.ChaseBehavior).ProcessRagdollRecovery()
 

@@ -1,8 +1,7 @@
 ''' <summary>Calls of the form (Object, Boolean) As Object.</summary>
 Friend NotInheritable Class Holder38
     Friend Shared Holder38Slot01 As Func(Of Object, Boolean, Object) = Function(a, b) DirectCast(a, Global.Menu.ScriptHost.Incidents.PedEffects.PedEntry).ApplyRagdollEffects(b)
-    ' Target not worked out yet: h own: PedState.ConfigureRagdoll (7:46)
-    Friend Shared Holder38Slot02 As Func(Of Object, Boolean, Object)
+    Friend Shared Holder38Slot02 As Func(Of Object, Boolean, Object) = Holder38Slot01
 
     Friend Shared Function Invoke(a As Object, b As Boolean, slot As Func(Of Object, Boolean, Object)) As Object
         Return slot(a, b)

@@ -2,8 +2,7 @@
 Friend NotInheritable Class HotkeyBinder
     Friend Shared BindCall As Action(Of Object, Integer) = Sub(a, b) DirectCast(a, Global.Menu.ScriptHost.Incidents.PedEffects).SetPedFlag(b)
     Friend Shared iff As Action(Of Object, Integer) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript.PedContext.StateBase).TransferTo(b)
-    ' Target not worked out yet: m own: PedBodyParts.RefreshHandle(Integer) (sibling: SetPedFlag)
-    Friend Shared ifh As Action(Of Object, Integer)
+    Friend Shared ifh As Action(Of Object, Integer) = BindCall
     Friend Shared BindHandler As Action(Of Object, Integer) = Sub(a, b) CType(a, GTA.Entity).Health = b
     Friend Shared ApplySecond As Action(Of Object, Integer) = Sub(a, b) CType(a, GTA.Entity).Alpha = b
     Friend Shared ApplyFirst As Action(Of Object, Integer) = BindHandler

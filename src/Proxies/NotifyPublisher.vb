@@ -1,6 +1,6 @@
 ''' <summary>Calls of the form (PedBehaviorScript, ModEntry): a preset is taken, spawned, stopped or cancelled.</summary>
 Friend NotInheritable Class NotifyPublisher
-    Friend Shared Handler1 As Action(Of Object, Menu2.ModManager.ModEntry) = Sub(s, e) DirectCast(s, App.PedBehaviorScript).TryGrabEntity(e)
+    Friend Shared Handler1 As Action(Of Object, Menu2.ModManager.ModEntry) = Sub(s, e) DirectCast(s, App.PedBehaviorScript).AttachTarget(e)
     Friend Shared PublishRoute As Action(Of Object, Menu2.ModManager.ModEntry) = Handler1
     Friend Shared Target01 As Action(Of Object, Menu2.ModManager.ModEntry) = Handler1
     Friend Shared Handler2 As Action(Of Object, Menu2.ModManager.ModEntry) = Sub(s, e) DirectCast(s, App.PedBehaviorScript).StopGrabbing(e)

@@ -7,27 +7,21 @@ Friend NotInheritable Class ObjectChecks
     Friend Shared IsVisible As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Entity).IsVisible
     Friend Shared ion As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Camera).IsShaking
     Friend Shared CheckHandler As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Ped).CanRagdoll
-    ' Target not worked out yet: l own: PedTracking.PedSystem.LimbState Boolean member
-    Friend Shared HasState As Func(Of Object, Boolean)
-    ' Target not worked out yet: l own: unknown Boolean member of menu/overlay object
-    Friend Shared IsOpen As Func(Of Object, Boolean)
-    ' Target not worked out yet: l own: unknown Boolean member of menu/overlay object
-    Friend Shared IsHidden As Func(Of Object, Boolean)
+    Friend Shared HasState As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu.ScriptHost.Incidents).CanDismember()
+    Friend Shared IsOpen As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu.ScriptHost).IsMultiSelect
+    Friend Shared IsHidden As Func(Of Object, Boolean) = IsOpen
     ' Target not worked out yet: l own: PedBehaviorScript gate Function (tick ends when False; meaning unknown)
     Friend Shared Target01 As Func(Of Object, Boolean)
     Friend Shared Target02 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.HotKey).IsJustPressed()
     Friend Shared Target03 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.HotKey).IsPressed()
-    ' Target not worked out yet: l own: menu test (guess: menu visible)
-    Friend Shared Target04 As Func(Of Object, Boolean)
+    Friend Shared Target04 As Func(Of Object, Boolean) = IsOpen
     ' Target not worked out yet: l own: PedBehaviorScript Function As Boolean (flag for OverlayHandle2)
     Friend Shared Target05 As Func(Of Object, Boolean)
-    ' Target not worked out yet: l own: overlay/menu test (guess: visible)
-    Friend Shared Target06 As Func(Of Object, Boolean)
+    Friend Shared Target06 As Func(Of Object, Boolean) = IsOpen
     Friend Shared ValidOp As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Entity).IsInvincible
     Friend Shared IsHumanCheck As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Ped).IsHuman
     Friend Shared IsValidCheck As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Game.Animation.ObjectHandle).IsValid()
-    ' Target not worked out yet: l own: LimbState Boolean member
-    Friend Shared StateAccessor As Func(Of Object, Boolean)
+    Friend Shared StateAccessor As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu.ScriptHost.Incidents).IsLimbAttached()
     Friend Shared ModelCheck As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu.ScriptHost.Incidents.PedEffects).CheckPedState()
     Friend Shared CheckSlot As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Entity).IsOnScreen
     Friend Shared Target As Func(Of Object, Boolean) = Key
@@ -39,8 +33,8 @@ Friend NotInheritable Class ObjectChecks
     Friend Shared EntryCheck As Func(Of Object, Boolean) = iof
     Friend Shared Op As Func(Of Object, Boolean) = CheckHandler
     Friend Shared CheckFn As Func(Of Object, Boolean) = Key
-    Friend Shared IsFrozen As Func(Of Object, Boolean) = GetStateCall
-    Friend Shared ExistsTarget As Func(Of Object, Boolean) = GetStateCall
+    Friend Shared IsFrozen As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Entity).IsPersistent
+    Friend Shared ExistsTarget As Func(Of Object, Boolean) = IsFrozen
     Friend Shared DefaultKey As Func(Of Object, Boolean) = IsHumanCheck
     Friend Shared CheckTarget As Func(Of Object, Boolean) = IsVisible
 

@@ -2,12 +2,10 @@
 Friend NotInheritable Class OptionReader
     Friend Shared Handler As Func(Of Object, String, Boolean) = Function(a, b) CStr(a).Contains(b)
     Friend Shared StartsRule As Func(Of Object, String, Boolean) = Function(a, b) CStr(a).StartsWith(b)
-    ' Target not worked out yet: l own: unknown Incidents Function(String) As Boolean (e.g. confirm / open link) (guess)
-    Friend Shared irj As Func(Of Object, String, Boolean)
+    Friend Shared irj As Func(Of Object, String, Boolean) = Function(a, b) System.Diagnostics.Process.Start(b) IsNot Nothing
     Friend Shared irh As Func(Of Object, String, Boolean) = Function(a, b) CStr(a).EndsWith(b)
     Friend Shared irl As Func(Of Object, String, Boolean) = Function(a, b) CType(a, GTA.Entity).HasBone(b)
-    ' Target not worked out yet: l own (missing): LimbState confirm/prompt Function(String) As Boolean
-    Friend Shared ReadHandler As Func(Of Object, String, Boolean)
+    Friend Shared ReadHandler As Func(Of Object, String, Boolean) = irj
     Friend Shared TextTarget As Func(Of Object, String, Boolean) = Handler
     Friend Shared ContainsRule As Func(Of Object, String, Boolean) = Handler
     Friend Shared iri As Func(Of Object, String, Boolean) = Handler

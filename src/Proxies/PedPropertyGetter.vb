@@ -2,8 +2,7 @@
 Friend NotInheritable Class PedPropertyGetter
     Friend Shared OwnerTarget As Func(Of Object, Object) = Function(a) a.GetType().GetMethod("MemberwiseClone", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(a, Nothing)
     Friend Shared GetAttackCall As Func(Of Object, Object) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext).ActiveSpecialAttack()
-    ' Target not worked out yet: l own: PedContext getter of current special attack
-    Friend Shared Handler As Func(Of Object, Object)
+    Friend Shared Handler As Func(Of Object, Object) = GetAttackCall
 
     Friend Shared Function GetAttack(a As Object, slot As Func(Of Object, Object)) As Object
         Return slot(a)

@@ -49,7 +49,8 @@ Friend NotInheritable Class PedQuery
     Friend Shared IsBusy As Func(Of Object, Boolean) = Function(o) DirectCast(o, Grabbing.GrabController).HasActiveReaction()
     Friend Shared ActiveReaction As Func(Of Object, Boolean) = IsBusy
     Friend Shared Reset As Func(Of Object, Boolean) = Function(o) DirectCast(o, Grabbing.GrabController).IsReady()
-    Friend Shared jpj As Func(Of Object, Boolean) = Function(o) DirectCast(o, Grabbing.GrabController).TryResolveTarget()
+    ' GrabController.2.vb: a new target is taken only by an idle controller (56.vb's pickup empties it first).
+    Friend Shared jpj As Func(Of Object, Boolean) = Function(o) DirectCast(o, Grabbing.GrabController).IsIdle()
     Friend Shared jpm As Func(Of Object, Boolean) = Function(o) DirectCast(o, Grabbing.GrabController).IsWithinHitWindow()
     Friend Shared WithinHitWindow As Func(Of Object, Boolean) = jpm
     Friend Shared CooldownElapsed As Func(Of Object, Boolean) = Function(o) DirectCast(o, Grabbing.GrabController).HasCooldownElapsed()

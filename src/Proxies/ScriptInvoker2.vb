@@ -6,7 +6,7 @@ Friend NotInheritable Class ScriptInvoker2
     Friend Shared Op As Func(Of Object, Boolean, Boolean) = Function(o As Object, v As Boolean) DirectCast(o, Grabbing.GrabController.GrabAnimator).CanStartGrab(v)
     Friend Shared BusyCall As Func(Of Object, Boolean, Boolean) = Function(o As Object, v As Boolean) DirectCast(o, App.PedBehaviorScript.PedContext).ApplyFlag(v)
     Friend Shared jjn As Func(Of Object, Boolean, Boolean) = BusyCall
-    Friend Shared Handler As Func(Of Object, Boolean, Boolean) = BusyCall
+    Friend Shared Handler As Func(Of Object, Boolean, Boolean) = Function(o As Object, v As Boolean) DirectCast(o, App.PedBehaviorScript.PedContext).PlayAttackAnimation(v)
 
     Friend Shared Function Invoke(o As Object, value As Boolean, slot As Func(Of Object, Boolean, Boolean)) As Boolean
         Return slot(o, value)

@@ -2,12 +2,9 @@
 Friend NotInheritable Class SettingFormatter
     Friend Shared TextTarget As Func(Of Object, String, String) = Function(a, b) Global.Game.Animation.Translate(CType(a, Global.Game.Animation.LanguageTable), b)
     Friend Shared BoneTarget As Func(Of Object, String, String) = Function(a, b) DirectCast(a, Global.Menu.ScriptHost.Incidents).BuildKey(b)
-    ' Target not worked out yet: l own (missing): same as above
-    Friend Shared Handler As Func(Of Object, String, String)
-    ' Target not worked out yet: l own (missing): same as above
-    Friend Shared FormatSlot As Func(Of Object, String, String)
-    ' Target not worked out yet: l own (missing): LimbState Function(String) As String formatting _boneName
-    Friend Shared FormatHandler As Func(Of Object, String, String)
+    Friend Shared Handler As Func(Of Object, String, String) = BoneTarget
+    Friend Shared FormatSlot As Func(Of Object, String, String) = BoneTarget
+    Friend Shared FormatHandler As Func(Of Object, String, String) = BoneTarget
     Friend Shared FormatTarget As Func(Of Object, String, String) = BoneTarget
     Friend Shared kfc As Func(Of Object, String, String) = BoneTarget
 

@@ -1,6 +1,6 @@
-''' <summary>Calls of the form (Object) As Object: RuntimeHelpers.GetObjectValue (the copy VB makes of a boxed value), here of a prompt's boxed answer.</summary>
+''' <summary>Calls of the form (Object) As Object: the runtime's Not of an Object operand (a boxed prompt answer or flag).</summary>
 Friend NotInheritable Class TextStyle
-    Friend Shared iuf As Func(Of Object, Object) = Function(o As Object) System.Runtime.CompilerServices.RuntimeHelpers.GetObjectValue(o)
+    Friend Shared iuf As Func(Of Object, Object) = AddressOf CompilerServices.Operators.NotObject
     Friend Shared ApplyAction As Func(Of Object, Object) = iuf
     Friend Shared ConfirmAccessor As Func(Of Object, Object) = iuf
     Friend Shared Normalize As Func(Of Object, Object) = iuf

@@ -74,15 +74,6 @@ Namespace GTA
             End Set
         End Property
 
-        Public Property PositionNoOffset As Vector3
-            Get
-                Return Position
-            End Get
-            Set(value As Vector3)
-                Position = value
-            End Set
-        End Property
-
         Public Property Rotation As Vector3
             Get
                 Return StandIn.WorldRotation(S())
@@ -116,12 +107,6 @@ Namespace GTA
         Public ReadOnly Property ForwardVector As Vector3
             Get
                 Return StandIn.OffsetToWorld(S(), Vector3.RelativeFront) - Position
-            End Get
-        End Property
-
-        Public ReadOnly Property RightVector As Vector3
-            Get
-                Return StandIn.OffsetToWorld(S(), Vector3.RelativeRight) - Position
             End Get
         End Property
 
@@ -338,14 +323,6 @@ Namespace GTA
             st.Velocity = st.Velocity + direction
         End Sub
 
-        Public Sub ApplyForceRelative(direction As Vector3)
-            ApplyForceRelative(direction, Vector3.Zero)
-        End Sub
-
-        Public Sub ApplyForceRelative(direction As Vector3, rotation As Vector3)
-            ApplyForce(GetOffsetInWorldCoords(direction) - Position, rotation)
-        End Sub
-
         ''' <summary>True when the two entities' boxes overlap (both with collision).</summary>
         Public Function IsTouching(entity As Entity) As Boolean
             If Not Exists(entity) OrElse Not Exists() Then Return False
@@ -356,16 +333,6 @@ Namespace GTA
             StandIn.Note("SET_ENTITY_NO_COLLISION_ENTITY " & _handle & " " & If(entity Is Nothing, 0, entity.Handle) & " " & toggle)
         End Sub
 
-        Public Function IsInRangeOf(position As Vector3, range As Single) As Boolean
-            Return Me.Position.DistanceTo(position) < range
-        End Function
-
-        Public Function IsNearEntity(entity As Entity, distance As Vector3) As Boolean
-            If Not Exists(entity) Then Return False
-            Dim d = entity.Position - Position
-            Return System.Math.Abs(d.X) <= distance.X AndAlso System.Math.Abs(d.Y) <= distance.Y AndAlso System.Math.Abs(d.Z) <= distance.Z
-        End Function
-
         Public Sub ClearLastWeaponDamage()
             StandIn.Note("CLEAR_ENTITY_LAST_WEAPON_DAMAGE #" & _handle)
         End Sub
@@ -373,12 +340,6 @@ Namespace GTA
         Public Function AddBlip() As Blip
             Return Blip.Create(Position, _handle)
         End Function
-
-        Public ReadOnly Property CurrentBlip As Blip
-            Get
-                Return Blip.OfEntity(_handle)
-            End Get
-        End Property
 
         Public Shared Operator =(left As Entity, right As Entity) As Boolean
             If left Is Nothing Then Return right Is Nothing

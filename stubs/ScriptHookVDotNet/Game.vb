@@ -11,6 +11,12 @@ Namespace GTA
 
         Private Shared _fadedOut As Boolean
 
+        Friend Shared Sub Clear()
+            _fadedOut = False
+            IsPaused = False
+            Player.ClearWanted()
+        End Sub
+
         Public Shared ReadOnly Property Player As Player
             Get
                 Return New Player()
@@ -35,12 +41,6 @@ Namespace GTA
             End Get
         End Property
 
-        Public Shared ReadOnly Property FPS As Single
-            Get
-                Return 1.0F / StandIn.FrameSeconds
-            End Get
-        End Property
-
         Public Shared Property TimeScale As Single
             Get
                 Return StandIn.TimeScale
@@ -49,12 +49,6 @@ Namespace GTA
                 If StandIn.TimeScale <> value Then StandIn.Log("timescale", value.ToString(System.Globalization.CultureInfo.InvariantCulture))
                 StandIn.TimeScale = value
             End Set
-        End Property
-
-        Public Shared ReadOnly Property IsLoading As Boolean
-            Get
-                Return False
-            End Get
         End Property
 
         Public Shared Property IsPaused As Boolean
@@ -93,33 +87,12 @@ Namespace GTA
             Return StandIn.ControlJustPressed(CInt(control))
         End Function
 
-        Public Shared Function IsControlJustReleased(index As Integer, control As Control) As Boolean
-            Return StandIn.ControlJustReleased(CInt(control))
-        End Function
-
         Public Shared Function IsDisabledControlPressed(index As Integer, control As Control) As Boolean
             Return IsControlPressed(index, control)
         End Function
 
         Public Shared Function IsDisabledControlJustPressed(index As Integer, control As Control) As Boolean
             Return IsControlJustPressed(index, control)
-        End Function
-
-        Public Shared Function IsEnabledControlPressed(index As Integer, control As Control) As Boolean
-            Return IsControlPressed(index, control)
-        End Function
-
-        Public Shared Sub DisableControlThisFrame(index As Integer, control As Control)
-        End Sub
-
-        Public Shared Sub EnableControlThisFrame(index As Integer, control As Control)
-        End Sub
-
-        Public Shared Sub DisableAllControlsThisFrame(index As Integer)
-        End Sub
-
-        Public Shared Function GetControlNormal(index As Integer, control As Control) As Single
-            Return If(IsControlPressed(index, control), 1.0F, 0.0F)
         End Function
 
         ''' <summary>The on-screen keyboard: answered from StandIn.KeyboardAnswers (none queued: cancelled, Nothing).</summary>
@@ -143,21 +116,6 @@ Namespace GTA
             StandIn.Log("sound", soundFile & " " & soundSet)
         End Sub
 
-        Public Shared Function GenerateHash(input As String) As Integer
-            Return Model.HashOf(input)
-        End Function
-
-        Public Shared WriteOnly Property Nightvision As Boolean
-            Set(value As Boolean)
-                StandIn.Log("screen", "nightvision " & value.ToString().ToLowerInvariant())
-            End Set
-        End Property
-
-        Public Shared WriteOnly Property ThermalVision As Boolean
-            Set(value As Boolean)
-                StandIn.Log("screen", "thermal " & value.ToString().ToLowerInvariant())
-            End Set
-        End Property
     End Class
 
     Public NotInheritable Class Player
@@ -174,7 +132,10 @@ Namespace GTA
         End Property
 
         Private Shared _wanted As Integer
-        Private Shared _money As Integer
+
+        Friend Shared Sub ClearWanted()
+            _wanted = 0
+        End Sub
 
         Public Property WantedLevel As Integer
             Get
@@ -183,15 +144,6 @@ Namespace GTA
             Set(value As Integer)
                 If _wanted <> value Then StandIn.Log("wanted", value.ToString())
                 _wanted = value
-            End Set
-        End Property
-
-        Public Property Money As Integer
-            Get
-                Return _money
-            End Get
-            Set(value As Integer)
-                _money = value
             End Set
         End Property
 
@@ -217,13 +169,6 @@ Namespace GTA
                 Character.IsInvincible = value
             End Set
         End Property
-
-        ''' <summary>Gives the player a new ped of the model, where the old one stood (as SET_PLAYER_MODEL does).</summary>
-        Public Function ChangeModel(model As Model) As Boolean
-            If Not model.IsValid Then Return False
-            StandIn.ChangePlayerModel(model.Hash)
-            Return True
-        End Function
 
         Public Shared Operator =(a As Player, b As Player) As Boolean
             Return (a Is Nothing) = (b Is Nothing)
@@ -368,13 +313,6 @@ Namespace GTA
             End Get
         End Property
 
-        Public ReadOnly Property IsProp As Boolean
-            Get
-                Dim k = Kind()
-                Return k.HasValue AndAlso k.Value = EntityKind.Prop
-            End Get
-        End Property
-
         Private Function IsClass(c As String) As Boolean
             Return IsVehicle AndAlso VClass() = c
         End Function
@@ -406,18 +344,6 @@ Namespace GTA
         Public ReadOnly Property IsHelicopter As Boolean
             Get
                 Return IsClass("heli")
-            End Get
-        End Property
-
-        Public ReadOnly Property IsPlane As Boolean
-            Get
-                Return IsClass("plane")
-            End Get
-        End Property
-
-        Public ReadOnly Property IsBoat As Boolean
-            Get
-                Return IsClass("boat")
             End Get
         End Property
 

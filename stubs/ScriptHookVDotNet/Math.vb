@@ -28,26 +28,6 @@ Namespace GTA.Math
                 Return New Vector3(0, 0, -1)
             End Get
         End Property
-        Public Shared ReadOnly Property WorldNorth As Vector3
-            Get
-                Return New Vector3(0, 1, 0)
-            End Get
-        End Property
-        Public Shared ReadOnly Property WorldSouth As Vector3
-            Get
-                Return New Vector3(0, -1, 0)
-            End Get
-        End Property
-        Public Shared ReadOnly Property WorldEast As Vector3
-            Get
-                Return New Vector3(1, 0, 0)
-            End Get
-        End Property
-        Public Shared ReadOnly Property WorldWest As Vector3
-            Get
-                Return New Vector3(-1, 0, 0)
-            End Get
-        End Property
         Public Shared ReadOnly Property RelativeRight As Vector3
             Get
                 Return New Vector3(1, 0, 0)
@@ -111,9 +91,6 @@ Namespace GTA.Math
         Public Shared Function Distance(a As Vector3, b As Vector3) As Single
             Return (a - b).Length()
         End Function
-        Public Shared Function DistanceSquared(a As Vector3, b As Vector3) As Single
-            Return (a - b).LengthSquared()
-        End Function
         Public Shared Function Distance2D(a As Vector3, b As Vector3) As Single
             Return a.DistanceTo2D(b)
         End Function
@@ -153,23 +130,6 @@ Namespace GTA.Math
         Public Shared Function Angle(a As Vector3, b As Vector3) As Single
             Dim d As Double = Dot(Normalize(a), Normalize(b))
             Return CSng(System.Math.Acos(System.Math.Max(-1.0, System.Math.Min(1.0, d))) * 180.0 / System.Math.PI)
-        End Function
-        Public Shared Function SignedAngle(a As Vector3, b As Vector3, normal As Vector3) As Single
-            Dim ang As Single = Angle(a, b)
-            If Dot(Cross(a, b), normal) < 0 Then ang = -ang
-            Return ang
-        End Function
-        Public Shared Function Clamp(v As Vector3, min As Vector3, max As Vector3) As Vector3
-            Return New Vector3(System.Math.Max(min.X, System.Math.Min(max.X, v.X)), System.Math.Max(min.Y, System.Math.Min(max.Y, v.Y)), System.Math.Max(min.Z, System.Math.Min(max.Z, v.Z)))
-        End Function
-        Public Shared Function Minimize(a As Vector3, b As Vector3) As Vector3
-            Return New Vector3(System.Math.Min(a.X, b.X), System.Math.Min(a.Y, b.Y), System.Math.Min(a.Z, b.Z))
-        End Function
-        Public Shared Function Maximize(a As Vector3, b As Vector3) As Vector3
-            Return New Vector3(System.Math.Max(a.X, b.X), System.Math.Max(a.Y, b.Y), System.Math.Max(a.Z, b.Z))
-        End Function
-        Public Shared Function Reflect(v As Vector3, normal As Vector3) As Vector3
-            Return v - normal * (2 * Dot(v, normal))
         End Function
         Public Shared Function Project(v As Vector3, onto As Vector3) As Vector3
             Dim l As Single = onto.LengthSquared()

@@ -87,7 +87,6 @@ Namespace GTA.Native
         SET_PED_LOD_MULTIPLIER = &HDC2C5C242AAC342BUL
         RESURRECT_PED = &H71BC8E838B9C6035UL
         REVIVE_INJURED_PED = &H8D8ACD8388CD99CEUL
-        CLONE_PED = &HEF29A16337FACADBUL
         CLONE_PED_TO_TARGET = &HE952D6431689AD9AUL
         DISABLE_PED_PAIN_AUDIO = &HA9A41C1E940FB0E8UL
         STOP_PED_SPEAKING = &H9D64D7405520E3D3UL
@@ -321,6 +320,17 @@ Namespace GTA.Native
         Private Shared ReadOnly _loaded As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Private Shared ReadOnly _loopedFx As New HashSet(Of Integer)
         Private Shared ReadOnly _stats As New Dictionary(Of Integer, Integer)
+
+        Friend Shared Sub Clear()
+            _ptfxAsset = ""
+            _textParts.Clear()
+            _textStyle = ""
+            _kbState = 3
+            _kbAnswer = Nothing
+            _loaded.Clear()
+            _loopedFx.Clear()
+            _stats.Clear()
+        End Sub
 
         Public Shared Sub [Call](hash As Hash, ParamArray arguments As InputArgument())
             Invoke(hash, arguments)
@@ -652,9 +662,6 @@ Namespace GTA.Native
                 Case Hash.RESURRECT_PED, Hash.REVIVE_INJURED_PED
                     StandIn.Revive(e)
                     Return Nothing
-                Case Hash.CLONE_PED
-                    If e Is Nothing Then Return 0
-                    Return PedOf(e).Clone(a.F(1)).Handle
                 Case Hash.CLONE_PED_TO_TARGET
                     StandIn.Log("clothes", Label(a.I(1)) & " dressed as " & Label(a.I(0)))
                     Return Nothing

@@ -54,12 +54,6 @@ Namespace GTA
             End Get
         End Property
 
-        Public ReadOnly Property Gender As Gender
-            Get
-                Return If(S().IsMale, Gender.Male, Gender.Female)
-            End Get
-        End Property
-
         Public ReadOnly Property IsRagdoll As Boolean
             Get
                 Return S().IsRagdoll
@@ -82,22 +76,12 @@ Namespace GTA
             End Get
         End Property
 
-        Public ReadOnly Property IsInjured As Boolean
-            Get
-                Return S().Health < 100 OrElse IsDead
-            End Get
-        End Property
-
         Public Function IsInVehicle() As Boolean
             Return Exists(CurrentVehicle)
         End Function
 
         Public Function IsInVehicle(vehicle As Vehicle) As Boolean
             Return vehicle IsNot Nothing AndAlso S().VehicleHandle = vehicle.Handle AndAlso vehicle.Exists()
-        End Function
-
-        Public Function IsSittingInVehicle() As Boolean
-            Return IsInVehicle()
         End Function
 
         Public ReadOnly Property CurrentVehicle As Vehicle
@@ -136,12 +120,6 @@ Namespace GTA
             Return target IsNot Nothing AndAlso S().Task = "FightAgainst #" & target.Handle
         End Function
 
-        Public ReadOnly Property IsWalking As Boolean
-            Get
-                Return S().Task.StartsWith("GoTo") OrElse S().Task.StartsWith("WanderAround")
-            End Get
-        End Property
-
         Public ReadOnly Property IsRunning As Boolean
             Get
                 Return S().Task.StartsWith("RunTo") OrElse IsFleeing
@@ -154,12 +132,6 @@ Namespace GTA
             End Get
         End Property
 
-        Public ReadOnly Property IsGettingIntoAVehicle As Boolean
-            Get
-                Return S().Task.StartsWith("EnterVehicle")
-            End Get
-        End Property
-
         Public Property BlockPermanentEvents As Boolean
             Get
                 Return S().BlockPermanentEvents
@@ -168,8 +140,6 @@ Namespace GTA
                 S().BlockPermanentEvents = value
             End Set
         End Property
-
-        Public Property AlwaysKeepTask As Boolean
 
         Public Overloads Function GetBoneIndex(boneId As Bone) As Integer
             If Not Exists() Then Return -1
@@ -187,10 +157,6 @@ Namespace GTA
 
         Public Sub Kill()
             MyBase.Health = 0
-        End Sub
-
-        Public Sub Resurrect()
-            StandIn.Revive(S())
         End Sub
 
         Public Sub ClearBloodDamage()
@@ -212,12 +178,6 @@ Namespace GTA
             End Get
         End Property
 
-        Public Function Clone(Optional heading As Single = 0) As Ped
-            Dim st = S()
-            Dim c = StandIn.NewEntity(EntityKind.Ped, st.ModelHash, Position)
-            c.Rotation = New Vector3(0, 0, heading)
-            Return New Ped(c.Handle)
-        End Function
     End Class
 
     ''' <summary>Ped.Style: the ped's clothes.</summary>
@@ -232,15 +192,7 @@ Namespace GTA
             _ped.SetDefaultClothes()
         End Sub
 
-        Public Sub RandomizeOutfit()
-            StandIn.Log("clothes", StandIn.EntityLabel(_ped.Handle) & " random")
-        End Sub
     End Class
-
-    Public Enum Gender
-        Male
-        Female
-    End Enum
 
     ''' <summary>Ped.Task (v2's Tasks; TaskInvoker is the name the mod's proxies cast to).</summary>
     Public NotInheritable Class Tasks
@@ -379,10 +331,6 @@ Namespace GTA
             SetTask("StandStill")
         End Sub
 
-        Public Sub HandsUp(duration As Integer)
-            SetTask("HandsUp")
-        End Sub
-
         Public Sub AimAt(target As Entity, duration As Integer)
             SetTask("AimAt " & Label(target))
         End Sub
@@ -403,10 +351,6 @@ Namespace GTA
             st.Velocity = Vector3.Zero
             SetTask("")
             StandIn.Log("enter", StandIn.EntityLabel(_ped.Handle) & " into " & StandIn.EntityLabel(vehicle.Handle) & " seat " & seat.ToString())
-        End Sub
-
-        Public Sub EnterVehicle(vehicle As Vehicle, seat As VehicleSeat, Optional timeout As Integer = -1)
-            WarpIntoVehicle(vehicle, seat)
         End Sub
 
         Public Sub LeaveVehicle()
@@ -507,12 +451,6 @@ Namespace GTA
             End Get
         End Property
 
-        Public ReadOnly Property IsPresent As Boolean
-            Get
-                Return _owner.Weapons.HasWeapon(_hash)
-            End Get
-        End Property
-
         Public Property Ammo As Integer
             Get
                 Dim a As Integer = 0
@@ -533,10 +471,5 @@ Namespace GTA
             End Set
         End Property
 
-        Public ReadOnly Property MaxAmmo As Integer
-            Get
-                Return 9999
-            End Get
-        End Property
     End Class
 End Namespace

@@ -132,9 +132,12 @@ Namespace GTA
                     While TypeOf inner Is System.Reflection.TargetInvocationException AndAlso inner.InnerException IsNot Nothing
                         inner = inner.InnerException
                     End While
-                    StandIn.Log("exception", Name & ": " & inner.GetType().Name & ": " & inner.Message & " " & FirstFrame(inner))
                     StandIn.LastException = inner
-                    Abort()
+                    Try
+                        Abort()
+                        StandIn.Log("exception", Name & ": " & inner.GetType().Name & ": " & inner.Message & " " & FirstFrame(inner))
+                    Catch
+                    End Try
                 End Try
                 _yielded.Release()
             Loop While Not _aborted

@@ -117,6 +117,7 @@ Namespace GTA
                 Scripts.Clear()
                 Entities.Clear()
                 HeldKeys.Clear()
+                _releaseAfterFrame.Clear()
                 HeldControls.Clear()
                 _lastControls.Clear()
                 KeyboardAnswers.Clear()
@@ -125,7 +126,9 @@ Namespace GTA
                 Frame = 0
                 _time = 10000
                 TimeScale = 1
-                World.RenderingCamera = Nothing
+                World.Clear()
+                Game.Clear()
+                Native.Function.Clear()
                 Dim p = NewEntity(EntityKind.Ped, Model.HashOf("player_zero"), New Vector3(0, 0, 1), False)
                 p.IsPlayer = True
                 PlayerPedHandle = p.Handle
@@ -143,6 +146,7 @@ Namespace GTA
 
         Friend Shared Sub Note(text As String)
             SyncLock Natives
+                If Natives.Count >= 20000 Then Natives.RemoveRange(0, 10000)
                 Natives.Add(text)
             End SyncLock
         End Sub
@@ -162,6 +166,14 @@ Namespace GTA
             Next
             _lastControls.Clear()
             _lastControls.UnionWith(HeldControls)
+            Dim ups As Keys()
+            SyncLock _releaseAfterFrame
+                ups = _releaseAfterFrame.ToArray()
+                _releaseAfterFrame.Clear()
+            End SyncLock
+            For Each k In ups
+                KeyUp(k)
+            Next
         End Sub
 
         Public Shared Sub RunFrames(count As Integer)
@@ -170,25 +182,43 @@ Namespace GTA
             Next
         End Sub
 
-        ''' <summary>Presses and releases a key: KeyDown and KeyUp reach every script on the next frame.</summary>
+        ''' <summary>Presses a key (with its Ctrl/Shift/Alt flags): KeyDown reaches every script on the next frame,
+        ''' the key is held during that frame and released (KeyUp) after it.</summary>
         Public Shared Sub PressKey(key As Keys)
             KeyDown(key)
-            KeyUp(key)
+            SyncLock _releaseAfterFrame
+                _releaseAfterFrame.Add(key)
+            End SyncLock
         End Sub
 
         Public Shared Sub KeyDown(key As Keys)
-            HeldKeys.Add(key And Keys.KeyCode)
+            For Each k In KeysOf(key)
+                HeldKeys.Add(k)
+            Next
             For Each s In Scripts.ToArray()
                 s.QueueKey(True, New KeyEventArgs(key Or Modifiers()))
             Next
         End Sub
 
         Public Shared Sub KeyUp(key As Keys)
-            HeldKeys.Remove(key And Keys.KeyCode)
+            For Each k In KeysOf(key)
+                HeldKeys.Remove(k)
+            Next
             For Each s In Scripts.ToArray()
                 s.QueueKey(False, New KeyEventArgs(key Or Modifiers()))
             Next
         End Sub
+
+        Private Shared ReadOnly _releaseAfterFrame As New List(Of Keys)
+
+        Private Shared Function KeysOf(key As Keys) As List(Of Keys)
+            Dim list As New List(Of Keys)
+            If (key And Keys.KeyCode) <> Keys.None Then list.Add(key And Keys.KeyCode)
+            If (key And Keys.Control) <> 0 Then list.Add(Keys.ControlKey)
+            If (key And Keys.Shift) <> 0 Then list.Add(Keys.ShiftKey)
+            If (key And Keys.Alt) <> 0 Then list.Add(Keys.Menu)
+            Return list
+        End Function
 
         Private Shared Function Modifiers() As Keys
             Dim m As Keys = Keys.None

@@ -71,8 +71,6 @@ Namespace GTA
         Friend Sub New()
         End Sub
 
-        Public Sub Hide()
-        End Sub
     End Class
 
     Public Enum Font

@@ -37,10 +37,6 @@ Namespace GTA
             End Get
         End Property
 
-        Public Function IsSeatFree(seat As VehicleSeat) As Boolean
-            Return GetPedOnSeat(seat) Is Nothing
-        End Function
-
         Public ReadOnly Property Driver As Ped
             Get
                 Return GetPedOnSeat(VehicleSeat.Driver)
@@ -111,12 +107,5 @@ Namespace GTA
             StandIn.NewEntity(EntityKind.Prop, Model.HashOf("prop_car_door_01"), GetOffsetInWorldCoords(New Vector3(side, 0.5F, 0)))
         End Sub
 
-        Public Sub OpenDoor(door As VehicleDoor, loose As Boolean, instantly As Boolean)
-            StandIn.Log("vehicle", StandIn.EntityLabel(Handle) & " door open " & door.ToString())
-        End Sub
-
-        Public Sub CloseDoor(door As VehicleDoor, instantly As Boolean)
-            StandIn.Log("vehicle", StandIn.EntityLabel(Handle) & " door closed " & door.ToString())
-        End Sub
     End Class
 End Namespace

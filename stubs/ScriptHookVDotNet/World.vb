@@ -10,6 +10,15 @@ Namespace GTA
 
         Private Shared _renderingCamera As Camera
 
+        Friend Shared Sub Clear()
+            _renderingCamera = Nothing
+            Camera.Clear()
+            Blip.Clear()
+            GameplayCamera.RelativeHeading = 0
+            GameplayCamera.RelativePitch = 0
+            GameplayCamera.StopShaking()
+        End Sub
+
         Private Shared Function Nearby(kind As EntityKind?, position As Vector3, radius As Single, models As Model(), Optional except As Integer = 0) As List(Of EntityState)
             Dim result As New List(Of EntityState)
             For Each st In StandIn.AllStates()
@@ -47,40 +56,8 @@ Namespace GTA
             Return Nearby(Nothing, position, radius, Nothing).ConvertAll(Function(s) Entity.FromHandle(s.Handle)).ToArray()
         End Function
 
-        Public Shared Function GetAllPeds(ParamArray models As Model()) As Ped()
-            Return Nearby(EntityKind.Ped, Vector3.Zero, -1, models).ConvertAll(Function(s) New Ped(s.Handle)).ToArray()
-        End Function
-
-        Public Shared Function GetAllVehicles(ParamArray models As Model()) As Vehicle()
-            Return Nearby(EntityKind.Vehicle, Vector3.Zero, -1, models).ConvertAll(Function(s) New Vehicle(s.Handle)).ToArray()
-        End Function
-
-        Public Shared Function GetAllProps(ParamArray models As Model()) As Prop()
-            Return Nearby(EntityKind.Prop, Vector3.Zero, -1, models).ConvertAll(Function(s) New Prop(s.Handle)).ToArray()
-        End Function
-
-        Public Shared Function GetAllEntities() As Entity()
-            Return Nearby(Nothing, Vector3.Zero, -1, Nothing).ConvertAll(Function(s) Entity.FromHandle(s.Handle)).ToArray()
-        End Function
-
-        Public Shared Function GetClosestPed(position As Vector3, radius As Single) As Ped
-            Dim best As Ped = Nothing
-            For Each p In GetNearbyPeds(position, radius)
-                If best Is Nothing OrElse p.Position.DistanceTo(position) < best.Position.DistanceTo(position) Then best = p
-            Next
-            Return best
-        End Function
-
         Public Shared Function GetDistance(origin As Vector3, destination As Vector3) As Single
             Return origin.DistanceTo(destination)
-        End Function
-
-        Public Shared Function GetGroundHeight(position As Vector3) As Single
-            Return StandIn.GroundZ
-        End Function
-
-        Public Shared Function GetGroundHeight(position As Vector2) As Single
-            Return StandIn.GroundZ
         End Function
 
         Public Shared Function CreatePed(model As Model, position As Vector3) As Ped
@@ -117,14 +94,6 @@ Namespace GTA
             Return New Prop(st.Handle)
         End Function
 
-        Public Shared Function CreateBlip(position As Vector3) As Blip
-            Return Blip.Create(position, 0)
-        End Function
-
-        Public Shared Function CreateBlip(position As Vector3, radius As Single) As Blip
-            Return Blip.Create(position, 0)
-        End Function
-
         Public Shared Function CreateCamera(position As Vector3, rotation As Vector3, fov As Single) As Camera
             Return Camera.Create(position, rotation, fov)
         End Function
@@ -139,11 +108,6 @@ Namespace GTA
                 StandIn.Log("camera", If(value Is Nothing, "gameplay", "render #" & value.Handle))
             End Set
         End Property
-
-        Public Shared Sub DestroyAllCameras()
-            Camera.DestroyAll()
-            _renderingCamera = Nothing
-        End Sub
 
         Public Shared Property CurrentDayTime As TimeSpan
             Get
@@ -286,6 +250,10 @@ Namespace GTA
     Public NotInheritable Class Camera
         Private Shared ReadOnly _cameras As New Dictionary(Of Integer, Camera)
         Private Shared _next As Integer = 100
+
+        Friend Shared Sub Clear()
+            _cameras.Clear()
+        End Sub
         Private ReadOnly _handle As Integer
         Private _shaking As Boolean
 
@@ -304,12 +272,6 @@ Namespace GTA
             StandIn.Log("camera", "create #" & c.Handle & " at " & StandIn.Format(position))
             Return c
         End Function
-
-        Friend Shared Sub DestroyAll()
-            For Each c In New List(Of Camera)(_cameras.Values)
-                c.Destroy()
-            Next
-        End Sub
 
         Public ReadOnly Property Handle As Integer
             Get
@@ -394,7 +356,6 @@ Namespace GTA
         Private Shared _shaking As Boolean
         Public Shared Property RelativeHeading As Single
         Public Shared Property RelativePitch As Single
-        Public Shared Property ShakeAmplitude As Single
 
         Public Shared ReadOnly Property Rotation As Vector3
             Get
@@ -427,15 +388,8 @@ Namespace GTA
             End Get
         End Property
 
-        Public Shared ReadOnly Property IsRendering As Boolean
-            Get
-                Return World.RenderingCamera Is Nothing
-            End Get
-        End Property
-
         Public Shared Sub Shake(type As CameraShake, amplitude As Single)
             _shaking = True
-            ShakeAmplitude = amplitude
             StandIn.Log("shake", "gameplay " & type.ToString() & " " & amplitude)
         End Sub
 
@@ -462,6 +416,10 @@ Namespace GTA
 
         Private Shared ReadOnly _blips As New Dictionary(Of Integer, BlipData)
         Private Shared _next As Integer = 5000
+
+        Friend Shared Sub Clear()
+            _blips.Clear()
+        End Sub
         Private ReadOnly _handle As Integer
 
         Public Sub New(handle As Integer)
@@ -473,13 +431,6 @@ Namespace GTA
             _blips(_next) = New BlipData With {.Position = position, .Entity = entity}
             StandIn.Log("blip", "create #" & _next & If(entity <> 0, " on " & StandIn.EntityLabel(entity), " at " & StandIn.Format(position)))
             Return New Blip(_next)
-        End Function
-
-        Friend Shared Function OfEntity(entity As Integer) As Blip
-            For Each kv In _blips
-                If kv.Value.Entity = entity Then Return New Blip(kv.Key)
-            Next
-            Return Nothing
         End Function
 
         Private Function D() As BlipData
@@ -552,7 +503,6 @@ Namespace GTA
             End Set
         End Property
 
-        Public Property IsShortRange As Boolean
         Public Property ShowRoute As Boolean
     End Class
 End Namespace
