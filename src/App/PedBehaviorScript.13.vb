@@ -83,7 +83,7 @@ Namespace App
         ''' gives True, and LoadTime 5 ago gives False. Outside a finished or failed load with no
         ''' snapshots and retry enabled, it is always False.
         ''' </summary>
-        Private Function IsCooldownElapsed() As Boolean
+        Friend Function IsCooldownElapsed() As Boolean
             Dim now As DateTime
             Dim span As TimeSpan
             ' ArchiveHandle is dereferenced only after the load flags pass, so it must be set once

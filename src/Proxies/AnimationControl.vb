@@ -1,8 +1,7 @@
 ''' <summary>Calls of the form (Object, Boolean).</summary>
 Friend NotInheritable Class AnimationControl
     Friend Shared Target03 As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript.PedContext).remove(b)
-    ' Target not worked out yet: l own: overlay Sub(Boolean) (guess: Visible set)
-    Friend Shared Target05 As Action(Of Object, Boolean)
+    Friend Shared Target05 As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.PedTracking.PedSystem.Entity2).GetHost().DrawDescriptions()
     Friend Shared Target01 As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript).ReleaseAllGrabbed(b)
     Friend Shared Target02 As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript).PruneGrabbedEntries(b)
     Friend Shared FreezeOp As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript.PedContext).Release(b)

@@ -8,8 +8,13 @@ Friend NotInheritable Class MessageSender
     Friend Shared Notify As Action(Of Object) = Sub(a) DirectCast(a, Global.App.PedBehaviorScript).RefreshHandles()
     Friend Shared Show As Action(Of Object) = Sub(a) DirectCast(a, Global.Menu.ScriptHost).RestoreSelection()
     Friend Shared Target04 As Action(Of Object) = Sub(a) DirectCast(a, Global.App.PedBehaviorScript.InteractionModes).toggle()
-    ' Target not worked out yet: l own: PedBehaviorScript Sub() (gamepad combo action)
-    Friend Shared Target03 As Action(Of Object)
+    Friend Shared Target03 As Action(Of Object) = Sub(a)
+                                                         If DirectCast(Global.App.PedBehaviorScript.MenuHandle, Global.Menu.ScriptHost).IsMultiSelect Then
+                                                             DirectCast(a, Global.App.PedBehaviorScript).RefreshHandles()
+                                                         Else
+                                                             DirectCast(Global.App.PedBehaviorScript.MenuHandle, Global.Menu.ScriptHost).RestoreSelection()
+                                                         End If
+                                                     End Sub
     Friend Shared ActionA As Action(Of Object) = Sub(a) DirectCast(a, Global.App.PedBehaviorScript).RefreshHandles()
     Friend Shared ActionB As Action(Of Object) = Sub(a) DirectCast(a, Global.Menu.ScriptHost).SaveSelection()
     Friend Shared ActionC As Action(Of Object) = ActionB

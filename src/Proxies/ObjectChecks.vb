@@ -10,13 +10,11 @@ Friend NotInheritable Class ObjectChecks
     Friend Shared HasState As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu.ScriptHost.Incidents).CanDismember()
     Friend Shared IsOpen As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu.ScriptHost).IsMultiSelect
     Friend Shared IsHidden As Func(Of Object, Boolean) = IsOpen
-    ' Target not worked out yet: l own: PedBehaviorScript gate Function (tick ends when False; meaning unknown)
-    Friend Shared Target01 As Func(Of Object, Boolean)
+    Friend Shared Target01 As Func(Of Object, Boolean) = Function(a) GTA.Entity.Exists(GTA.Game.Player.Character)
     Friend Shared Target02 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.HotKey).IsJustPressed()
     Friend Shared Target03 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.HotKey).IsPressed()
     Friend Shared Target04 As Func(Of Object, Boolean) = IsOpen
-    ' Target not worked out yet: l own: PedBehaviorScript Function As Boolean (flag for OverlayHandle2)
-    Friend Shared Target05 As Func(Of Object, Boolean)
+    Friend Shared Target05 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript).IsCooldownElapsed()
     Friend Shared Target06 As Func(Of Object, Boolean) = IsOpen
     Friend Shared ValidOp As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Entity).IsInvincible
     Friend Shared IsHumanCheck As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Ped).IsHuman

@@ -64,10 +64,10 @@ static int key_of(const char *line, const char *key, char *buf, char **value) {
 
 int GetPrivateProfileString(const char *section, const char *key, const char *def, char *ret,
                             int size, const char *file) {
-    static char lines[MAX_LINES][LINE_LEN];
-    char path[LINE_LEN], buf[LINE_LEN], tmp[LINE_LEN], *sec, *value = NULL;
+    char (*lines)[LINE_LEN], path[LINE_LEN], buf[LINE_LEN], tmp[LINE_LEN], *sec, *value = NULL;
     int n, i, in = 0, len;
     if (size <= 0) return 0;
+    lines = malloc(sizeof(char[MAX_LINES][LINE_LEN])); /* per call: the mod calls from several threads */
     unix_path(file, path, sizeof path);
     n = read_lines(path, lines);
     for (i = 0; i < n && !value; i++) {
@@ -89,13 +89,13 @@ int GetPrivateProfileString(const char *section, const char *key, const char *de
     if (len > size - 1) len = size - 1;
     memcpy(ret, value, len);
     ret[len] = 0;
+    free(lines);
     return len;
 }
 
 int WritePrivateProfileString(const char *section, const char *key, const char *value,
                               const char *file) {
-    static char lines[MAX_LINES][LINE_LEN];
-    char path[LINE_LEN], buf[LINE_LEN], tmp[LINE_LEN], *sec, *old;
+    char (*lines)[LINE_LEN] = malloc(sizeof(char[MAX_LINES][LINE_LEN])), path[LINE_LEN], buf[LINE_LEN], tmp[LINE_LEN], *sec, *old;
     int n, i, in = 0, found_sec = -1, last = -1, hit = -1;
     FILE *f;
     unix_path(file, path, sizeof path);
@@ -110,7 +110,10 @@ int WritePrivateProfileString(const char *section, const char *key, const char *
             else if (*trim(strcpy(buf, lines[i]))) last = i;
         }
     }
-    if (!(f = fopen(path, "w"))) return 0;
+    if (!(f = fopen(path, "w"))) {
+        free(lines);
+        return 0;
+    }
     for (i = 0; i < n; i++) {
         if (i == hit) fprintf(f, "%s=%s\r\n", key, value);
         else fprintf(f, "%s\r\n", lines[i]);
@@ -118,5 +121,6 @@ int WritePrivateProfileString(const char *section, const char *key, const char *
     }
     if (found_sec < 0) fprintf(f, "[%s]\r\n%s=%s\r\n", section, key, value);
     fclose(f);
+    free(lines);
     return 1;
 }
