@@ -2,7 +2,14 @@
 Friend NotInheritable Class OptionReader
     Friend Shared Handler As Func(Of Object, String, Boolean) = Function(a, b) CStr(a).Contains(b)
     Friend Shared StartsRule As Func(Of Object, String, Boolean) = Function(a, b) CStr(a).StartsWith(b)
-    Friend Shared irj As Func(Of Object, String, Boolean) = Function(a, b) System.Diagnostics.Process.Start(b) IsNot Nothing
+    ' The overlay's link (its address, or the text it carries): opened with the system's handler; a link that cannot be opened answers False.
+    Friend Shared irj As Func(Of Object, String, Boolean) = Function(a, b)
+                                                                 Try
+                                                                     Return System.Diagnostics.Process.Start(b) IsNot Nothing
+                                                                 Catch
+                                                                     Return False
+                                                                 End Try
+                                                             End Function
     Friend Shared irh As Func(Of Object, String, Boolean) = Function(a, b) CStr(a).EndsWith(b)
     Friend Shared irl As Func(Of Object, String, Boolean) = Function(a, b) CType(a, GTA.Entity).HasBone(b)
     Friend Shared ReadHandler As Func(Of Object, String, Boolean) = irj
