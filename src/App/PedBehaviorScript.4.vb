@@ -185,7 +185,7 @@ Namespace App
             Next
 
             If Not ObjectChecks.Test(MenuHandle2, ObjectChecks.IsHidden) Then
-                MessageSender.Send(HandleResolver.Resolve(CType(ActiveEntry, PedContext).Handle, HandleResolver.ResolveBlip), MessageSender.Show)
+                MessageSender.Send(HandleResolver.Resolve(CType(ActiveEntry, PedContext).ban, HandleResolver.ResolveBlip), MessageSender.Show)
             End If
         End Sub
 #End Region
