@@ -146,7 +146,7 @@ Namespace App
                                 ' The key is recorded before the existence check, so it is added
                                 ' even if the handover then fails. _collectedIds must already
                                 ' exist by this point.
-                                _collectedIds.Add(EntityKeys.GetKey(HeldEntity, EntityKeys.Target))
+                                _collectedIds.Add(EntityKeys.GetKey(HeldEntity, EntityKeys.Handle))
                                 ' The effect is tied to HeldEntity and scheduled with a 5000
                                 ' duration.
                                 EntityTimer.Schedule(EffectSpawner.Spawn(CType(HeldEntity, GTA.Entity), 24817, TextTable.GetText(96586, TextTable.Source), TextTable.GetText(12640, TextTable.Source), New Vector3(0.0F, 0.0F, 0.0F), New Vector3(0.0F, 0.0F, 0.0F), 1.0, 1.0, -1, Nothing, -1.0, -1.0, True, EffectSpawner.Target), CType(HeldEntity, GTA.Entity), 5000, -1.0, -1.0, True, EntityTimer.Target)

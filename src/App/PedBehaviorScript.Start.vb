@@ -6,16 +6,16 @@ Namespace App
 
         ''' <summary>
         ''' The start: the opening sequence (RunSequence2), the mod's ini in the game's folder, the
-        ''' presets below that folder (ModManager's own pattern), the menus and settings tables that
-        ''' the tick draws and the keys drive, the registration overlays, the hot keys and the lists
-        ''' the ticks walk; then the poll interval, the tick and the key handler.
+        ''' presets below that folder (the pattern ScanFolderFiles and SyncFolder search), the menus
+        ''' and settings tables that the tick draws and the keys drive, the registration overlays,
+        ''' the hot keys and the lists the ticks walk; then the poll interval, tick and key handler.
         ''' </summary>
         Public Sub New()
             RunSequence2()
             Dim folder As String = HashBuilder.Build(HashBuilder.SourceB)
             Dim ini As New IniStorage.IniFile("", HashBuilder.Build(HashBuilder.SourceA) & Path.DirectorySeparatorChar)
             Dim presets As New Menu2.ModManager()
-            presets.ScanDirectory(folder, TextTable.Lookup(45410, TextTable.Table), "", True, SearchOption.AllDirectories)
+            presets.ScanDirectory(folder, TextTable.Lookup(418, TextTable.Table), "", True, SearchOption.AllDirectories)
             RootKey = ini
             ConfigStore = presets
             ChannelHandle = New Random()

@@ -5,7 +5,7 @@ Friend NotInheritable Class Converter
     Friend Shared idq As Func(Of Object, String) = Function(a) DirectCast(a, Global.Menu.ScriptHost.MenuItem).Text
     Friend Shared idd As Func(Of Object, String) = Function(a) CStr(a).ToLower()
     Friend Shared ide As Func(Of Object, String) = Function(a) CType(a, IO.FileInfo).FullName
-    Friend Shared Secondary As Func(Of Object, String) = Function(a) CType(a, IO.FileInfo).Name
+    Friend Shared Secondary As Func(Of Object, String) = ide ' the preset's full path, the form ModManager.FindByName matches (FilePath)
     Friend Shared ReaderSlot As Func(Of Object, String) = Function(a) CType(a, IO.StreamReader).ReadLine()
     Friend Shared TextGetter As Func(Of Object, String) = ExceptionText
     Friend Shared idi As Func(Of Object, String) = ExceptionText

@@ -9,7 +9,8 @@ Friend NotInheritable Class EntityFlags
     ' A subject that gives up its target, or a ped about to get a new task, drops the tasks it has.
     Friend Shared Flag As Action(Of GTA.Entity) = Sub(e As GTA.Entity) DirectCast(e, GTA.Ped).Task.ClearAll()
     Friend Shared ApplyRef As Action(Of GTA.Entity) = Flag
-    Friend Shared ing As Action(Of GTA.Entity) = Flag
+    ' Run every tick on a bystander visiting the player (18.vb): no ClearAll there, which would stop its walk and animation each tick.
+    Friend Shared ing As Action(Of GTA.Entity) = Sub(e As GTA.Entity) e.ClearLastWeaponDamage()
     ' Run every tick on a held entity: the hits it takes while held are not kept as its last damage.
     Friend Shared FlagSlot As Action(Of GTA.Entity) = Sub(e As GTA.Entity) e.ClearLastWeaponDamage()
 

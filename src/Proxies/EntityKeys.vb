@@ -17,7 +17,7 @@ Friend NotInheritable Class EntityKeys
     Friend Shared GetHealth As Func(Of Object, Integer) = ValueGetter
     Friend Shared Key As Func(Of Object, Integer) = GetKeyHandler
     Friend Shared Handle As Func(Of Object, Integer) = GetKeyHandler
-    Friend Shared Target As Func(Of Object, Integer) = GetKeyHandler
+    Friend Shared Target As Func(Of Object, Integer) = LevelKey
     Friend Shared ValueOp As Func(Of Object, Integer) = ValueGetter
     Friend Shared KeyGetter As Func(Of Object, Integer) = jca
     Friend Shared KeyOp As Func(Of Object, Integer) = GetKeyHandler

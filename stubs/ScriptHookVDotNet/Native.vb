@@ -586,7 +586,7 @@ Namespace GTA.Native
                     a.Out(3, If(seen, CSng(p.X / UI.WIDTH), -1.0F))
                     a.Out(4, If(seen, CSng(p.Y / UI.HEIGHT), -1.0F))
                     Return seen
-                Case Hash._GET_LAST_INPUT_METHOD : Return True
+                Case Hash._GET_LAST_INPUT_METHOD : Return Not StandIn.LastInputWasPad
                 Case Hash.STAT_SET_INT
                     _stats(a.I(0)) = a.I(1)
                     a.Served = False

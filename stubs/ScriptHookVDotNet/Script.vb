@@ -49,6 +49,7 @@ Namespace GTA
         ''' <summary>Pauses the calling script for the given time while the game goes on.</summary>
         Public Shared Sub Wait(ms As Integer)
             Dim s As Script = _current
+            If s IsNot Nothing AndAlso s._aborted Then Throw New AbortSignal()
             If s Is Nothing Then
                 StandIn.AdvanceTime(System.Math.Max(ms, 0))
                 Return
@@ -72,8 +73,22 @@ Namespace GTA
                 StandIn.Scripts.Remove(Me)
             End SyncLock
             RaiseEvent Aborted(Me, EventArgs.Empty)
-            If _thread IsNot Nothing AndAlso Thread.CurrentThread IsNot _thread Then _resume.Release()
+            If _thread IsNot Nothing AndAlso Thread.CurrentThread IsNot _thread Then
+                ' As the game's host does: the script's thread is aborted (a catch in the script cannot keep it).
+                Try
+                    _thread.Abort()
+                Catch ex As Exception
+                End Try
+                _resume.Release()
+            End If
         End Sub
+
+        ''' <summary>True on the thread of a script that was aborted: what it still does is not shown.</summary>
+        Friend Shared ReadOnly Property CurrentAborted As Boolean
+            Get
+                Return _current IsNot Nothing AndAlso _current._aborted
+            End Get
+        End Property
 
         Friend Sub QueueKey(down As Boolean, e As KeyEventArgs)
             SyncLock _keys
@@ -134,8 +149,8 @@ Namespace GTA
                     End While
                     StandIn.LastException = inner
                     Try
-                        Abort()
                         StandIn.Log("exception", Name & ": " & inner.GetType().Name & ": " & inner.Message & " " & FirstFrame(inner))
+                        Abort()
                     Catch
                     End Try
                 End Try

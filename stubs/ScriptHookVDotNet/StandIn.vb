@@ -119,6 +119,7 @@ Namespace GTA
                 HeldKeys.Clear()
                 _releaseAfterFrame.Clear()
                 HeldControls.Clear()
+                LastInputWasPad = False
                 _lastControls.Clear()
                 KeyboardAnswers.Clear()
                 Lines.Clear()
@@ -137,6 +138,7 @@ Namespace GTA
 
         ''' <summary>Appends a line of what a player would see or hear and raises Logged.</summary>
         Public Shared Sub Log(kind As String, details As String)
+            If Script.CurrentAborted Then Return
             Dim line As String = kind & " " & details
             SyncLock Lines
                 Lines.Add(line)
@@ -192,6 +194,7 @@ Namespace GTA
         End Sub
 
         Public Shared Sub KeyDown(key As Keys)
+            LastInputWasPad = False
             For Each k In KeysOf(key)
                 HeldKeys.Add(k)
             Next
@@ -228,8 +231,15 @@ Namespace GTA
             Return m
         End Function
 
+        ''' <summary>True when the player's last input was a control (a pad) rather than a key.</summary>
+        Public Shared LastInputWasPad As Boolean
+
         Public Shared Sub HoldControl(control As Control, Optional held As Boolean = True)
-            If held Then HeldControls.Add(CInt(control)) Else HeldControls.Remove(CInt(control))
+            If held Then
+                If HeldControls.Add(CInt(control)) Then LastInputWasPad = True
+            Else
+                HeldControls.Remove(CInt(control))
+            End If
         End Sub
 
         Friend Shared Function ControlJustPressed(control As Integer) As Boolean
