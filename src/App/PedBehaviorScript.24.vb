@@ -45,7 +45,7 @@ Namespace App
             ''' </summary>
             Private _blockingFlag As Boolean
             Private Owner As Object
-            Public Data As Object
+            Public Data As Grabbing.GrabController
             Private _attackTask As Object
             ''' <summary>
             ''' TrackEntity adds to this list without duplicates. The list must exist before the
