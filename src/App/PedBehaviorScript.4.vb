@@ -97,7 +97,7 @@ Namespace App
                 HelpMessages.Show(HashLookup.GetText(20366, HashLookup.TextDecoder), 3000, False, HelpMessages.Display)
                 ' CShort throws OverflowException once the count passes 32767.
                 state.ComboCount = CShort(PendingItems.Count)
-                CType(state.Context, PedContext).GroupRole = GroupAssigner.Assign(ActiveModelHandle, CType(CType(state.Context, PedContext).Target, GTA.Ped), GroupAssigner.AsFollower)
+                CType(state.Context, PedContext).CrowdMember = GroupAssigner.Assign(ActiveModelHandle, CType(CType(state.Context, PedContext).Target, GTA.Ped), GroupAssigner.AsFollower)
             ElseIf fromAbove Then
                 CType(state.Context, PedContext).IsAirborne = True
                 ' Only airborne spawns start with this fixed health.
@@ -105,7 +105,7 @@ Namespace App
                 PendingItems.Add(CType(state.Context, PedContext))
                 HelpMessages.Show(HashLookup.GetText(20402, HashLookup.TextDecoder), 3000, False, HelpMessages.Display)
                 state.ComboCount = CShort(CountItems(PendingItems))
-                CType(state.Context, PedContext).GroupRole = GroupAssigner.Assign(ActiveModelHandle, CType(CType(state.Context, PedContext).Target, GTA.Ped), GroupAssigner.AsGuard)
+                CType(state.Context, PedContext).CrowdMember = GroupAssigner.Assign(ActiveModelHandle, CType(CType(state.Context, PedContext).Target, GTA.Ped), GroupAssigner.AsGuard)
             Else
                 ' Only this branch records the player as Source and attaches the context to the
                 ' player. It also uses SpawnedEntities instead of PendingItems.
@@ -115,7 +115,7 @@ Namespace App
                 SpawnedEntities.Add(CType(state.Context, PedContext))
                 HelpMessages.Show(HashLookup.GetText(20440, HashLookup.TextDecoder), 3000, False, HelpMessages.Display)
                 state.ComboCount = CShort(CountItems(SpawnedEntities))
-                CType(state.Context, PedContext).GroupRole = GroupAssigner.Assign(ActiveModelHandle, CType(CType(state.Context, PedContext).Target, GTA.Ped), GroupAssigner.AsAttacker)
+                CType(state.Context, PedContext).CrowdMember = GroupAssigner.Assign(ActiveModelHandle, CType(CType(state.Context, PedContext).Target, GTA.Ped), GroupAssigner.AsAttacker)
             End If
 
             Return CType(state.Context, PedContext)

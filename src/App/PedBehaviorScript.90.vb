@@ -858,7 +858,7 @@ L0:
                         Case 285
                             GoTo L184
                         Case 41
-                            isDone = DirectCast(Context, PedContext).IsDone
+                            isDone = DirectCast(Context, PedContext).IsSpawning
                             state = 40
                             If GetState() Is Nothing Then Continue While
                             GoTo L0

@@ -134,7 +134,6 @@ Namespace App
         Partial Friend Class PedContext
 
             ' --- app1: fields used only in PBS.4, 33, 43 and 47.
-            Public GroupRole As Object
             Public IsAirborne As Boolean
             Friend bel As New List(Of Integer)
             Friend bci As Vector3

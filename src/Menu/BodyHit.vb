@@ -25,18 +25,21 @@ Partial Public Class ScriptHost
                 Public AttachRotation As Vector3
 
                 ''' <summary>
-                ''' A head cut of the ped p: p keeps the head part (Anchor) and a copy of it made
-                ''' in its place is the body (Host). Nothing is attached to the head yet (Attachee,
-                ''' Target). The group's bone-draw call (TryStartReaction) is reached through
-                ''' _hostEntity.
+                ''' A head cut of the ped p: p (Anchor) loses its head; a copy of it made in its
+                ''' place keeps only the head (Host, held by RunStateMachine) and hangs on a carrier
+                ''' (Attachee, made invisible there) that a finisher carries and throws. The cut
+                ''' itself (ApplyBodyReactions) follows 50 ms later, timed from _attachTime. The
+                ''' group's bone-draw call (TryStartReaction) is reached through _hostEntity.
                 ''' </summary>
                 Public Sub New(ByVal p As Ped, ByVal owner As PedEffects)
                     Diagnostics2.iad(Diagnostics2.hzj)
                     Diagnostics2.iad(Diagnostics2.hzk)
                     _hostEntity = owner
                     Anchor = p
-                    Attachee = Nothing
+                    Attachee = World.CreatePed(p.Model, p.Position)
                     Target = Nothing
+                    _isAttached = True
+                    _attachTime = Clock.GetNow(Clock.GetNowCall)
                     Dim body As Ped = World.CreatePed(p.Model, p.Position)
                     If body IsNot Nothing AndAlso body.Exists() Then
                         [Function].Call(Hash.CLONE_PED_TO_TARGET, p, body)

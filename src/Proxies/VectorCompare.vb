@@ -3,7 +3,7 @@ Friend NotInheritable Class VectorCompare
     Friend Shared jfp As Func(Of GTA.Math.Vector3, GTA.Math.Vector3, Boolean) = Function(a As GTA.Math.Vector3, b As GTA.Math.Vector3) a <> b
     Friend Shared jfq As Func(Of GTA.Math.Vector3, GTA.Math.Vector3, Boolean) = Function(a As GTA.Math.Vector3, b As GTA.Math.Vector3) a = b
     Friend Shared VectorEquals As Func(Of GTA.Math.Vector3, GTA.Math.Vector3, Boolean) = jfq
-    Friend Shared EqualOp As Func(Of GTA.Math.Vector3, GTA.Math.Vector3, Boolean) = jfq
+    Friend Shared EqualOp As Func(Of GTA.Math.Vector3, GTA.Math.Vector3, Boolean) = jfp
     Friend Shared EqualsOp As Func(Of GTA.Math.Vector3, GTA.Math.Vector3, Boolean) = jfq
     Friend Shared IsEqual As Func(Of GTA.Math.Vector3, GTA.Math.Vector3, Boolean) = jfq
     Friend Shared Token As Func(Of GTA.Math.Vector3, GTA.Math.Vector3, Boolean) = jfq

@@ -5,7 +5,7 @@ Friend NotInheritable Class Visibility
     Friend Shared Check As Func(Of Object, GTA.Entity, Boolean) = Function(o, e) DirectCast(o, Global.Game.Animation.RagdollData).Update(DirectCast(e, GTA.Ped))
     Friend Shared Field As Func(Of Object, GTA.Entity, Boolean) = Check
     Friend Shared jfz As Func(Of Object, GTA.Entity, Boolean) = Check
-    Friend Shared VisibleOp As Func(Of Object, GTA.Entity, Boolean) = Check
+    Friend Shared VisibleOp As Func(Of Object, GTA.Entity, Boolean) = Function(o, e) DirectCast(o, Global.Menu.ScriptHost.Incidents.PedEffects).IsTracked(DirectCast(e, GTA.Ped))
 
     Friend Shared Function CanSee(o As Object, e As GTA.Entity, slot As Func(Of Object, GTA.Entity, Boolean)) As Boolean
         Return slot(o, e)

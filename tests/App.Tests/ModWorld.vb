@@ -8,7 +8,7 @@ Imports GTA.Math
 ''' The mod in the stand-in's world, for the job tests: a scratch folder as the game's folder, the mod's
 ''' clock on game time, every script created as the host creates it. The jobs that wait behind the
 ''' registration check (becoming a preset's character, spawning it as a fighter) begin behind it:
-''' TakeOn and SpawnFighter do what TryGrabEntity and BuildEntry do once the check has let them on.
+''' TakeOn does what TryGrabEntity does once the check has let it on.
 ''' </summary>
 Friend NotInheritable Class ModWorld
     Implements IDisposable
@@ -33,7 +33,11 @@ Friend NotInheritable Class ModWorld
                 f.SetValue(Nothing, gameClock)
             End If
         Next
-        ' The script's lists are shared: a new game session starts them empty.
+        ClearLists()
+    End Sub
+
+    ''' <summary>The script's lists are shared: a new game session starts them empty, and leaves none behind.</summary>
+    Private Shared Sub ClearLists()
         For Each name As String In {"SpawnedEntities", "PendingItems", "ArchivedItems", "PropTrackers"}
             DirectCast(GetType(App.PedBehaviorScript).GetField(name, Flags).GetValue(Nothing), Collections.IList).Clear()
         Next
@@ -41,6 +45,7 @@ Friend NotInheritable Class ModWorld
 
     Public Sub Dispose() Implements IDisposable.Dispose
         StandIn.Reset()
+        ClearLists()
         For Each slot In clockSlots
             slot.Key.SetValue(Nothing, slot.Value)
         Next

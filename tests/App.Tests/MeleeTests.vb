@@ -1,0 +1,57 @@
+Imports GTA
+Imports GTA.Math
+Imports Xunit
+
+''' <summary>
+''' The powered character's melee jobs, beginning behind the registration check (ModWorld.TakeOn).
+''' While unregistered, OnTick returns at the script's own check (OverlayHandleA) before its sweep
+''' over ArchivedItems, so each frame here also runs that sweep's step on the character
+''' (ScriptCalls.Target07, PedContext.RunStateMachine), as OnTick does once the check lets it on.
+''' </summary>
+<Collection("World")>
+Public Class MeleeTests
+
+    Private Shared Function Begin(w As ModWorld) As App.PedBehaviorScript.PedContext
+        w.WritePreset("s_m_y_ranger_01")
+        w.StartMod()
+        StandIn.RunFrames(5)
+        Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
+        ' No file gives FlightMode's ini key: the constructor bound MaxHealth to 0 and the player
+        ' died; given here as the missing loader would have, and the player stood up again.
+        ctx.Config.FlightMode = 200
+        Dim player As EntityState = StandIn.GetState(GTA.Game.Player.Character.Handle)
+        player.MaxHealth = 200 : player.Health = 200 : player.Dead = False
+        Return ctx
+    End Function
+
+    Private Shared Function Tick(ctx As App.PedBehaviorScript.PedContext, frames As Integer, Optional until As Func(Of Boolean) = Nothing) As Boolean
+        For i As Integer = 1 To frames
+            StandIn.RunFrame()
+            ScriptCalls.Run(ctx, ScriptCalls.Target07)
+            If until IsNot Nothing AndAlso until() Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Grab: the character's pick-up (UpdateTarget, what its melee states ask for through FollowTasks)
+    ''' runs its BehaviorTimer, which hands the downed ped to the grab controller (a standing ped is
+    ''' refused by the controller's probe below the target). Left open: under the character's own tick
+    ''' the controller keeps the target but never carries it (ticked alone, as in GrabTests, it does),
+    ''' so the carry and the throw are not asserted here.
+    ''' </summary>
+    <Fact>
+    Public Sub TheCharacterTakesADownedPedAsItsGrabTarget()
+        Using w As New ModWorld()
+            Dim ctx As App.PedBehaviorScript.PedContext = Begin(w)
+            Dim victim As Ped = ModWorld.Spawn(New Vector3(0, 1.5F, 0))
+            StandIn.Ragdoll(StandIn.GetState(victim.Handle), 5000, 0)
+            Tick(ctx, 5)
+
+            ctx.UpdateTarget(victim, False)
+            Assert.True(Tick(ctx, 30, Function() ctx.Data.Target IsNot Nothing))
+            Assert.Equal(victim.Handle, CType(ctx.Data.Target, Entity).Handle)
+            Assert.Null(StandIn.LastException)
+        End Using
+    End Sub
+End Class
