@@ -242,7 +242,7 @@ Namespace GTA
         End Sub
 
         Public Sub ClearAnimation(animSet As String, animName As String)
-            Dim st = _ped.S()
+            Dim st = StandIn.AnimOf(_ped.S(), animSet, animName)
             If st.AnimDict = animSet AndAlso st.AnimName = animName Then StandIn.StopAnim(st)
         End Sub
 

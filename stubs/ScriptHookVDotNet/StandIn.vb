@@ -34,6 +34,8 @@ Namespace GTA
         Public AnimFlags As Integer
         Public AnimSpeed As Single = 1
         Public AnimPhase As Single
+        ''' <summary>The ped's secondary-task anim (flag 32, e.g. upper body): it plays beside the main one, not over it.</summary>
+        Public Upper As EntityState
         Public Visible As Boolean = True
         Public Alpha As Integer = 255
         Public Frozen As Boolean
@@ -457,6 +459,7 @@ Namespace GTA
 
         Public Shared Sub PlayAnim(e As EntityState, dict As String, name As String, duration As Integer, flags As Integer)
             If e Is Nothing Then Return
+            If (flags And 32) <> 0 AndAlso e.Kind = EntityKind.Ped Then e.Upper = If(e.Upper, New EntityState With {.Kind = e.Kind, .Handle = e.Handle}) : e = e.Upper
             e.AnimDict = dict
             e.AnimName = name
             e.AnimStart = GameTime
@@ -468,6 +471,11 @@ Namespace GTA
             e.MoveTarget = Nothing
             Log("anim", EntityLabel(e.Handle) & " " & dict & " " & name & " duration " & duration & " flags " & flags)
         End Sub
+
+        ''' <summary>Which of the ped's anims (main or secondary) plays dict/name: the secondary one if it does, else the main one.</summary>
+        Public Shared Function AnimOf(e As EntityState, dict As String, name As String) As EntityState
+            Return If(e IsNot Nothing AndAlso IsPlayingAnim(e.Upper, dict, name), e.Upper, e)
+        End Function
 
         Public Shared Sub StopAnim(e As EntityState)
             If e Is Nothing OrElse e.AnimName Is Nothing Then Return
@@ -512,7 +520,7 @@ Namespace GTA
             Dim t As Integer = If(time < 0, 60000, System.Math.Max(time, 500))
             e.RagdollUntil = GameTime + t
             e.GettingUpUntil = e.RagdollUntil + 1000
-            e.AnimName = Nothing : e.AnimDict = Nothing
+            e.AnimName = Nothing : e.AnimDict = Nothing : e.Upper = Nothing
             Log("ragdoll", EntityLabel(e.Handle) & " " & time & " type " & type)
         End Sub
 

@@ -35,13 +35,12 @@ Public Class MeleeTests
 
     ''' <summary>
     ''' Grab: the character's pick-up (UpdateTarget, what its melee states ask for through FollowTasks)
-    ''' runs its BehaviorTimer, which hands the downed ped to the grab controller (a standing ped is
-    ''' refused by the controller's probe below the target). Left open: under the character's own tick
-    ''' the controller keeps the target but never carries it (ticked alone, as in GrabTests, it does),
-    ''' so the carry and the throw are not asserted here.
+    ''' runs its BehaviorTimer, which hands the downed ped to the grab controller; under the
+    ''' character's own tick the controller plays its grab clip, then carries the ped in the hand
+    ''' (attached to the controller's hand prop on the character). Left open: the throw (session2-notes.txt, melee2).
     ''' </summary>
     <Fact>
-    Public Sub TheCharacterTakesADownedPedAsItsGrabTarget()
+    Public Sub TheCharacterPicksUpADownedPedAndCarriesIt()
         Using w As New ModWorld()
             Dim ctx As App.PedBehaviorScript.PedContext = Begin(w)
             Dim victim As Ped = ModWorld.Spawn(New Vector3(0, 1.5F, 0))
@@ -51,6 +50,8 @@ Public Class MeleeTests
             ctx.UpdateTarget(victim, False)
             Assert.True(Tick(ctx, 30, Function() ctx.Data.Target IsNot Nothing))
             Assert.Equal(victim.Handle, CType(ctx.Data.Target, Entity).Handle)
+            Assert.True(Tick(ctx, 60, Function() victim.IsAttached()))
+            Assert.True(victim.GetEntityAttachedTo().IsAttachedTo(GTA.Game.Player.Character))
             Assert.Null(StandIn.LastException)
         End Using
     End Sub
