@@ -21,7 +21,14 @@ Namespace App
             ChannelHandle = New Random()
             SharedBuffer = New Game.Animation.dv()
             ActiveModelHandle = New PedTracking.PedSystem.Crowds(folder)
+            ' The attack panel every character copies (ApplyProfile): the special attacks, each available
+            ' and unbound until a preset's ini says otherwise (BindIni).
             DefaultProfile = New Game.Animation.AttackProfile("")
+            Dim attacks As New Game.Animation.AttackProfile.AttackGroup()
+            For Each attack As TSpecialAttack In [Enum].GetValues(GetType(TSpecialAttack))
+                If attack <> TSpecialAttack.none Then attacks.Entries.Add(New Game.Animation.AttackProfile.AttackEntry With {.AttackId = attack})
+            Next
+            DefaultProfile.Groups.Add(attacks)
             CachedModelRef = New Menu.ScriptHost.Incidents.PedEffects(ini)
             SpawnHandle = New InteractionModes()
 
