@@ -263,7 +263,7 @@ Namespace App
                             ' most once while _isEngaged stays false.
                             If _isEngaged Then
                                 _isEngaged = False
-                                HotkeyBinder.Invoke(Me, 100, HotkeyBinder.Target)
+                                HotkeyBinder.Invoke(Me, 100, HotkeyBinder.iff)
                                 Holder27.Invoke(Me, Holder27.Holder27Slot08)
                             End If
                         End If

@@ -195,7 +195,7 @@ Namespace App
                             Dim power As Double = 1.0
                             Dim paletteIndex As Integer = CType(CType(Context, PedContext).Config, PedSettings).PaletteIndex
                             FollowTasks.Start(Context, CType(HeldEntity, GTA.Entity), Not IsLocked, FollowTasks.StartHandler)
-                            HotkeyBinder.Bind(Me, 200, HotkeyBinder.BindHandler)
+                            HotkeyBinder.Bind(Me, 200, HotkeyBinder.iff)
                             ' The force magnitude is 12 × power × 5, which is 60 while power stays
                             ' 1.0.
                             Holder31.Invoke(Context, CType(HeldEntity, GTA.Entity), direction, 12.0 * power * 5.0, paletteIndex, 1.0, 0.0, 1.0, Holder31.Holder31Slot01)

@@ -91,4 +91,57 @@ Public Class FighterTests
             Assert.Null(StandIn.LastException)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The preset switches two of the character's attack states on for the AI ([label] #96248=True: the
+    ''' upper take-down 203 and the head rip-off 10), so the fighter's attack chooser finds attacks the
+    ''' profile offers. On arrival the fighter's dash (UpdateProximity, UpdateAgent's phase 2) starts its
+    ''' next melee state (Anchor2, the light punch) on the victim. No file ticks a started state
+    ''' (StateBase.UpdateTarget has no caller), so the test ticks that state as the character's tick would,
+    ''' until the punch lands, and stops before its end: its Halt recurses through ReleaseHandles.
+    ''' </summary>
+    <Fact>
+    Public Sub TheFightersAttackHitsItsVictim()
+        Using w As New ModWorld()
+            w.WritePreset("s_m_y_ranger_01", "[#51128]", "#96248=True", "[#51738]", "#96248=True")
+            w.StartMod()
+            StandIn.RunFrames(5)
+            Dim player As Ped = GTA.Game.Player.Character
+            Dim crowds = DirectCast(w.Field("ActiveModelHandle"), PedTracking.PedSystem.Crowds)
+            Dim state As New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), player.Position + New Vector3(30, 0, 50))
+            Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
+            Dim fighter = DirectCast(ctx.Target, Ped)
+            ' As in the tests above (FlightPhase, HitCount); no file gives an ini key to the punch's damage
+            ' (PedSettings.HeadIndex), an AI character's damage scale (AltitudeTarget) or the force roll
+            ' (RollRate ^ charge * HeatLevel) either.
+            ctx.Config.FlightPhase = 1000
+            ctx.Config.HitCount = 200
+            ctx.Config.HeadIndex = 40
+            ctx.Config.AltitudeTarget = 1 : ctx.Config.RollRate = 1 : ctx.Config.HeatLevel = 1
+            fighter.MaxHealth = ctx.Config.FlightPhase
+            [Function].Call(Hash.RESURRECT_PED, fighter)
+            state.LastEntity = player
+            ctx.IsTracking = True
+            DirectCast(w.Field("PendingItems"), List(Of App.PedBehaviorScript.PedContext)).Add(ctx)
+            state.ComboCount = 1
+            ctx.CrowdMember = GroupAssigner.Assign(crowds, fighter, GroupAssigner.AsFollower)
+            Dim other As Ped = ModWorld.Spawn(New Vector3(4, 0, 0))
+            other.Task.FightAgainst(player)
+            Dim anchor2 = GetType(App.PedBehaviorScript.PedContext).GetField("Anchor2", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Dim melee As Func(Of App.PedBehaviorScript.PedContext.StateBase) = Function() DirectCast(anchor2.GetValue(ctx), App.PedBehaviorScript.PedContext.StateBase)
+
+            Assert.True(ctx.GetEntryFlag(203) AndAlso ctx.GetEntryFlag(10), "the preset's states are flagged")
+            Assert.True(ModWorld.RunUntil(295, Function() melee() IsNot Nothing AndAlso melee().Level > 0), "the fighter starts its melee on arrival")
+            Assert.Contains(CType(ctx.SpecialAttack, App.PedBehaviorScript.TSpecialAttack), {App.PedBehaviorScript.TSpecialAttack.melee_upperTakeDown, App.PedBehaviorScript.TSpecialAttack.headRipOff})
+            Assert.Equal(other.Handle, DirectCast(ctx.CachedEntity, Entity).Handle)
+            Dim health As Integer = StandIn.GetState(other.Handle).Health
+            Assert.True(ModWorld.RunUntil(60, Function()
+                                                  If melee().Level > 0 AndAlso melee().Level < 6 Then melee().UpdateTarget()
+                                                  Return StandIn.GetState(other.Handle).Health < health
+                                              End Function), "the victim's health drops")
+            Assert.True(StandIn.GetState(other.Handle).IsRagdoll)
+            Assert.True(ModWorld.Count("ragdoll ped #" & other.Handle) > 0 AndAlso ModWorld.Count("on ped #" & other.Handle & " bone") > 0, "ragdoll and the hit's particles")
+            Assert.Null(StandIn.LastException)
+        End Using
+    End Sub
 End Class

@@ -37,7 +37,7 @@ Public Class MeleeTests
     ''' Grab: the character's pick-up (UpdateTarget, what its melee states ask for through FollowTasks)
     ''' runs its BehaviorTimer, which hands the downed ped to the grab controller; under the
     ''' character's own tick the controller plays its grab clip, then carries the ped in the hand
-    ''' (attached to the controller's hand prop on the character). Left open: the throw (session2-notes.txt, melee2).
+    ''' (attached to the controller's hand prop on the character). Left open: the throw (session2-notes.txt, melee2, throw).
     ''' </summary>
     <Fact>
     Public Sub TheCharacterPicksUpADownedPedAndCarriesIt()

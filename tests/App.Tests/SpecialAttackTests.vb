@@ -1,0 +1,50 @@
+Imports System.Reflection
+Imports GTA
+Imports GTA.Math
+Imports Xunit
+
+''' <summary>
+''' The powered character's special attack (TSpecialAttack.melee_groundPunch, its ActivePedState 207),
+''' beginning behind the registration check (ModWorld.TakeOn). Each frame runs the ArchivedItems
+''' sweep's step on the character (ScriptCalls.Target07), as OnTick does once its check lets it on.
+''' No file has the player's input for it (nothing sets IsEnabled, fills Entities, or ticks a state's
+''' UpdateTarget), so the test starts the state as the character's approach does on arrival
+''' (UpdateAgent, PBS.38: AcquireTarget through zf.krk) and runs the state's own tick each frame.
+''' </summary>
+<Collection("World")>
+Public Class SpecialAttackTests
+
+    <Fact>
+    Public Sub TheCharactersGroundPunchHitsAPedBesideIt()
+        Using w As New ModWorld()
+            w.WritePreset("s_m_y_ranger_01")
+            w.StartMod()
+            StandIn.RunFrames(5)
+            Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
+            ' No file gives these PedSettings an ini key; given here as the missing loader would have:
+            ' MaxHealth (FlightMode, the player stood up again), the blast's damage (OverlayIndex), the
+            ' character's damage scale (Altitude) and the force roll (RollRate ^ charge * HeatLevel).
+            ctx.Config.FlightMode = 200
+            Dim player As EntityState = StandIn.GetState(GTA.Game.Player.Character.Handle)
+            player.MaxHealth = 200 : player.Health = 200 : player.Dead = False
+            ctx.Config.OverlayIndex = 100 : ctx.Config.Altitude = 1 : ctx.Config.RollRate = 1 : ctx.Config.HeatLevel = 1
+            Dim victim As Entity = ModWorld.Spawn(New Vector3(0, 1.5F, 0))
+            Dim punch As App.PedBehaviorScript.PedContext.StateBase = DirectCast(GetType(App.PedBehaviorScript.PedContext).GetField("_groundPunchEffect", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(ctx), App.PedBehaviorScript.PedContext.StateBase)
+
+            zf.krn(punch, victim, New Vector3(), True, zf.krk)
+            Dim hit As Boolean = False
+            For frame As Integer = 1 To 120
+                StandIn.RunFrame()
+                ScriptCalls.Run(ctx, ScriptCalls.Target07)
+                punch.UpdateTarget()
+                If StandIn.GetState(victim.Handle).Health < 200 Then hit = True : Exit For
+            Next
+
+            Assert.Equal(App.PedBehaviorScript.TSpecialAttack.melee_groundPunch, CType(punch.Index, App.PedBehaviorScript.TSpecialAttack))
+            Assert.True(hit, "the ped's health drops")
+            Assert.True(StandIn.GetState(victim.Handle).IsRagdoll)
+            Assert.True(ModWorld.Count("anim ped #" & GTA.Game.Player.Character.Handle & " #13486 #52344") > 0, "the slam clip")
+            Assert.Null(StandIn.LastException)
+        End Using
+    End Sub
+End Class
