@@ -174,6 +174,12 @@ Partial Public Class PedBehaviorScript
                     RemoveBeaconAt(Beacons, index)
                 End Try
             Next
+            ' Each state of the character takes its per-tick step (UpdateTarget; a state at Level 0
+            ' returns at once), and so does the ground slam's hit (ApplyDamage, ApplyHit to StopEffects).
+            For Each state As StateBase In Candidates
+                state.UpdateTarget()
+            Next
+            CType(BankKey, PedDamageHandler).ApplyDamage()
             CameraUtil.kou(Data, CameraUtil.kof)
             CameraUtil.kou(Me, CameraUtil.kog)
             CameraUtil.kou(Me, CameraUtil.koh)

@@ -19,7 +19,7 @@ Friend NotInheritable Class EntityMarker
     Friend Shared SuitChangeAction As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript).UpdateBehavior()
     Friend Shared FlyUpAction As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript).ProcessEncounter()
     Friend Shared Target01 As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript.InteractionModes).RunLoop()
-    Friend Shared ipl As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript.PedContext).ReleaseHandles()
+    Friend Shared ipl As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript.PedContext).Initialize()
     Friend Shared MarkContext As Action(Of Object) = ipl
     Friend Shared MarkOp As Action(Of Object) = ipl
     Friend Shared Target02 As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript.PedContext).CleanUp()

@@ -96,9 +96,8 @@ Public Class FighterTests
     ''' The preset switches two of the character's attack states on for the AI ([label] #96248=True: the
     ''' upper take-down 203 and the head rip-off 10), so the fighter's attack chooser finds attacks the
     ''' profile offers. On arrival the fighter's dash (UpdateProximity, UpdateAgent's phase 2) starts its
-    ''' next melee state (Anchor2, the light punch) on the victim. No file ticks a started state
-    ''' (StateBase.UpdateTarget has no caller), so the test ticks that state as the character's tick would,
-    ''' until the punch lands, and stops before its end: its Halt recurses through ReleaseHandles.
+    ''' next melee state (Anchor2, the light punch) on the victim; the fighter's own tick (RunStateMachine)
+    ''' steps it until the punch lands and on to its end (Level 0).
     ''' </summary>
     <Fact>
     Public Sub TheFightersAttackHitsItsVictim()
@@ -135,12 +134,10 @@ Public Class FighterTests
             Assert.Contains(CType(ctx.SpecialAttack, App.PedBehaviorScript.TSpecialAttack), {App.PedBehaviorScript.TSpecialAttack.melee_upperTakeDown, App.PedBehaviorScript.TSpecialAttack.headRipOff})
             Assert.Equal(other.Handle, DirectCast(ctx.CachedEntity, Entity).Handle)
             Dim health As Integer = StandIn.GetState(other.Handle).Health
-            Assert.True(ModWorld.RunUntil(60, Function()
-                                                  If melee().Level > 0 AndAlso melee().Level < 6 Then melee().UpdateTarget()
-                                                  Return StandIn.GetState(other.Handle).Health < health
-                                              End Function), "the victim's health drops")
+            Assert.True(ModWorld.RunUntil(60, Function() StandIn.GetState(other.Handle).Health < health), "the victim's health drops")
             Assert.True(StandIn.GetState(other.Handle).IsRagdoll)
             Assert.True(ModWorld.Count("ragdoll ped #" & other.Handle) > 0 AndAlso ModWorld.Count("on ped #" & other.Handle & " bone") > 0, "ragdoll and the hit's particles")
+            Assert.True(ModWorld.RunUntil(60, Function() melee().Level = 0), "the punch ends itself")
             Assert.Null(StandIn.LastException)
         End Using
     End Sub

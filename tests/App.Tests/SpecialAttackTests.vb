@@ -7,9 +7,9 @@ Imports Xunit
 ''' The powered character's special attack (TSpecialAttack.melee_groundPunch, its ActivePedState 207),
 ''' beginning behind the registration check (ModWorld.TakeOn). Each frame runs the ArchivedItems
 ''' sweep's step on the character (ScriptCalls.Target07), as OnTick does once its check lets it on.
-''' No file has the player's input for it (nothing sets IsEnabled, fills Entities, or ticks a state's
-''' UpdateTarget), so the test starts the state as the character's approach does on arrival
-''' (UpdateAgent, PBS.38: AcquireTarget through zf.krk) and runs the state's own tick each frame.
+''' No file has the player's input for it (nothing sets IsEnabled or fills Entities), so the test starts
+''' the state as the character's approach does on arrival (UpdateAgent, PBS.38: AcquireTarget through
+''' zf.krk); the character's own tick (RunStateMachine) steps it, to its end.
 ''' </summary>
 <Collection("World")>
 Public Class SpecialAttackTests
@@ -33,15 +33,16 @@ Public Class SpecialAttackTests
 
             zf.krn(punch, victim, New Vector3(), True, zf.krk)
             Dim hit As Boolean = False
-            For frame As Integer = 1 To 120
+            For frame As Integer = 1 To 200
                 StandIn.RunFrame()
                 ScriptCalls.Run(ctx, ScriptCalls.Target07)
-                punch.UpdateTarget()
-                If StandIn.GetState(victim.Handle).Health < 200 Then hit = True : Exit For
+                If StandIn.GetState(victim.Handle).Health < 200 Then hit = True
+                If hit AndAlso punch.Level = 0 Then Exit For
             Next
 
             Assert.Equal(App.PedBehaviorScript.TSpecialAttack.melee_groundPunch, CType(punch.Index, App.PedBehaviorScript.TSpecialAttack))
             Assert.True(hit, "the ped's health drops")
+            Assert.Equal(0, CInt(punch.Level)) ' the move ended itself
             Assert.True(StandIn.GetState(victim.Handle).IsRagdoll)
             Assert.True(ModWorld.Count("anim ped #" & GTA.Game.Player.Character.Handle & " #13486 #52344") > 0, "the slam clip")
             Assert.Null(StandIn.LastException)
