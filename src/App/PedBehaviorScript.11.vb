@@ -117,7 +117,7 @@ Namespace App
                                     End If
 
                                     Dim beam As New PedRecord(member, False)
-                                    beam.Fire(impact, False, isPlayer)
+                                    beam.ApplySweep(impact, False, isPlayer)
                                 End If
                             End If
 

@@ -241,12 +241,22 @@ Namespace App
             Private IsPending As Boolean
             Private Shared _currentSweep As Object
 
-            ''' <summary>A railgun shot of ped; it waits for Fire unless pending is set.</summary>
-            Public Sub New(ped As Ped, pending As Boolean)
+            ''' <summary>
+            ''' A railgun beam of ped: the beam prop (a released one from ObjectRecords, else a new
+            ''' request) at its muzzle point; RunSequence sets it up once it exists and then moves it.
+            ''' </summary>
+            Public Sub New(ped As Ped, placeOnGround As Boolean)
                 Target = ped
                 _cachedProp = ped
-                IsPending = pending
                 [Handles] = New List(Of Integer)
+                Origin = ped.GetBoneCoord(Bone.SKEL_R_Hand, New Vector3(0.7F, 0.02F, 0.08F))
+                If GetEntityCount(ObjectRecords) > 0 Then
+                    PendingRequest = ObjectRecords(0)
+                    RemoveEntityAt(ObjectRecords, 0)
+                Else
+                    PendingRequest = New Global.Game.Animation.EntityHolder(Global.Game.Animation.PropModel, Global.Game.Animation.EntityHolder.TEntType.Props, Origin, Vector3.Zero, placeOnGround)
+                End If
+                IsPending = True
             End Sub
 
             ''' <summary>The beam prop, once the request has spawned it.</summary>
@@ -255,16 +265,6 @@ Namespace App
                     Return ResolveProp()
                 End Get
             End Property
-
-            ''' <summary>
-            ''' Requests the beam prop at the shooter's muzzle point; RunSequence sets it up once it
-            ''' exists and then moves it along the shot.
-            ''' </summary>
-            Public Sub Fire(impact As Vector3, withExplosion As Boolean, isPlayer As Boolean)
-                Origin = DirectCast(Target, Ped).GetBoneCoord(Bone.SKEL_R_Hand, New Vector3(0.7F, 0.02F, 0.08F))
-                PendingRequest = New Global.Game.Animation.EntityHolder(Global.Game.Animation.PropModel, Global.Game.Animation.EntityHolder.TEntType.Props, Origin, Vector3.Zero, False)
-                IsPending = True
-            End Sub
 
             Public Sub Update()
                 RunSequence()

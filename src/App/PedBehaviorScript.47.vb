@@ -30,7 +30,7 @@ Namespace App
                 Dim hit As RaycastResult
                 Dim stalled As Boolean
 
-                If ActionCheck.Invoke(Target, ActionCheck.CheckTarget) Then
+                If ActionCheck.Invoke(Target, ActionCheck.RagdollCheck) Then
                     ControlUtil.Invoke(Me, ControlUtil.Release)
                 End If
 

@@ -178,6 +178,11 @@ Namespace Game
                 Return Nothing
             End Function
 
+            ''' <summary>The entry of attack id in profile; Nothing also while the ped has no profile yet (PedContext.New picks its first move before the profile load).</summary>
+            Public Shared Function Find(profile As AttackProfile, id As Integer) As AttackEntry
+                Return If(profile Is Nothing, Nothing, profile.Find(id))
+            End Function
+
             ''' <summary>One frame: finishes a pending close and draws the panel while it is shown.</summary>
             Public Sub Update()
                 If IsClosing Then

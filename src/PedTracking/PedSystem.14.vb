@@ -125,15 +125,14 @@ Partial Public Class PedSystem
             Friend Shared ScannedEntities As New List(Of Entity)
 
             ''' <summary>
-            ''' Rebuilds ScannedEntities (PedScan): the peds (withPeds) and vehicles (withVehicles)
-            ''' within radius of center, nearest first, at most maxCount of them when maxCount is
+            ''' Rebuilds ScannedEntities (PedScan): the peds (withPeds; the crowd reads every entry as a Ped,
+            ''' so no vehicles: what flag4 chose is not known) within radius of center, nearest first, at most maxCount of them when maxCount is
             ''' positive. A modelHash other than -1 keeps that model only; skipCenter leaves center out.
             ''' </summary>
-            Friend Shared Sub ScanEntities(center As Ped, radius As Integer, withPeds As Boolean, withVehicles As Boolean, maxCount As Integer, modelHash As Integer, skipCenter As Boolean)
+            Friend Shared Sub ScanEntities(center As Ped, radius As Integer, withPeds As Boolean, flag4 As Boolean, maxCount As Integer, modelHash As Integer, skipCenter As Boolean)
                 Dim found As New List(Of Entity)
                 If center IsNot Nothing AndAlso center.Exists() Then
                     If withPeds Then found.AddRange(World.GetNearbyPeds(center.Position, CSng(radius)))
-                    If withVehicles Then found.AddRange(World.GetNearbyVehicles(center.Position, CSng(radius)))
                     found.RemoveAll(Function(e) e Is Nothing OrElse (skipCenter AndAlso e.Handle = center.Handle) OrElse (modelHash <> -1 AndAlso e.Model.Hash <> modelHash))
                     SortByDistance(found, center.Position, True)
                     If maxCount > 0 AndAlso found.Count > maxCount Then found.RemoveRange(maxCount, found.Count - maxCount)

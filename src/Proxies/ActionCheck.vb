@@ -2,6 +2,7 @@
 Friend NotInheritable Class ActionCheck
     Friend Shared CheckCall As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Entity).IsAlive
     Friend Shared PlayerCheck As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Ped).IsRagdoll
+    Friend Shared RagdollCheck As Func(Of Object, Boolean) = PlayerCheck
     Friend Shared jeu As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Grabbing.GrabController).IsEnabled
     Friend Shared jej As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Ped).IsInVehicle()
     Friend Shared jeb As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext).CanRelease()
@@ -58,7 +59,7 @@ Friend NotInheritable Class ActionCheck
     Friend Shared IsActive As Func(Of Object, Boolean) = Key
     Friend Shared jed As Func(Of Object, Boolean) = PlayerCheck
     Friend Shared TestCall As Func(Of Object, Boolean) = CheckCall
-    Friend Shared [Default] As Func(Of Object, Boolean) = Mode1
+    Friend Shared [Default] As Func(Of Object, Boolean) = CheckCall
     Friend Shared Allowed As Func(Of Object, Boolean) = Mode1
     Friend Shared Slot As Func(Of Object, Boolean) = CheckCall
     Friend Shared DefaultKey As Func(Of Object, Boolean) = Mode1

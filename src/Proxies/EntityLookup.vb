@@ -8,7 +8,7 @@ Friend NotInheritable Class EntityLookup
     Friend Shared Driver As Func(Of Object, GTA.Entity) = Vehicle
     Friend Shared jgg As Func(Of Object, GTA.Entity) = Function(o) GTA.Native.Function.Call(Of GTA.Vehicle)(GTA.Native.Hash.GET_VEHICLE_PED_IS_TRYING_TO_ENTER, DirectCast(o, GTA.Ped))
     Friend Shared Owner As Func(Of Object, GTA.Entity) = jgg
-    Friend Shared FindHandle As Func(Of Object, Integer, Global.Game.Animation.AttackProfile.AttackEntry) = Function(p, i) DirectCast(p, Global.Game.Animation.AttackProfile).Find(i)
+    Friend Shared FindHandle As Func(Of Object, Integer, Global.Game.Animation.AttackProfile.AttackEntry) = Function(p, i) Global.Game.Animation.AttackProfile.Find(DirectCast(p, Global.Game.Animation.AttackProfile), i)
     Friend Shared FindOp As Func(Of Object, Integer, Global.Game.Animation.AttackProfile.AttackEntry) = FindHandle
     Friend Shared IndexFinder As Func(Of Object, Integer, Global.Game.Animation.AttackProfile.AttackEntry) = FindHandle
 

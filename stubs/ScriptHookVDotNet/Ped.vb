@@ -126,9 +126,10 @@ Namespace GTA
             End Get
         End Property
 
+        ''' <summary>The player shoots on every frame the Attack control is held with a weapon drawn (other peds don't shoot).</summary>
         Public ReadOnly Property IsShooting As Boolean
             Get
-                Return False
+                Return S().IsPlayer AndAlso S().CurrentWeapon <> CInt(WeaponHash.Unarmed) AndAlso StandIn.HeldControls.Contains(CInt(Control.Attack)) AndAlso Not IsDead
             End Get
         End Property
 
@@ -163,9 +164,11 @@ Namespace GTA
             StandIn.Note("CLEAR_PED_BLOOD_DAMAGE #" & Handle)
         End Sub
 
-        ''' <summary>Where the ped's last shot hit (the stand-in's peds don't shoot: Zero).</summary>
+        ''' <summary>Where the shot of this frame hit: a ray from the right hand straight ahead, 100 m (Zero when the ped did not shoot or hit nothing).</summary>
         Public Function GetLastWeaponImpactPosition() As Vector3
-            Return Vector3.Zero
+            If Not IsShooting Then Return Vector3.Zero
+            Dim r = World.Raycast(GetBoneCoord(Bone.SKEL_R_Hand), ForwardVector, 100, IntersectOptions.Everything, Me)
+            Return If(r.DitHitAnything, r.HitCoords, Vector3.Zero)
         End Function
 
         Public Sub SetDefaultClothes()

@@ -48,6 +48,25 @@ Public Class CharacterTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub APresetWithAStateSwitchedOnIsTakenOn()
+        Using w As New ModWorld()
+            ' The ground punch (label token #51194) offered: its TitleText flag (#73598) on.
+            w.WritePreset("s_m_y_ranger_01", "[#51194]", "#73598=True")
+            w.StartMod()
+            StandIn.RunFrames(5)
+            Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
+            Dim punch = ctx.Candidates.Find(Function(s) CStr(s.Payload) = "#51194")
+            Assert.True(punch.TitleText)
+            ' The constructor's first pick ran before the profile load (no profile: the punch pruned); the
+            ' menu closing after the choice clears the picks (PBS.9:56), and the character's next pick
+            ' (RunStateMachine, PBS.52:84) draws from the states switched on.
+            ScriptCalls.Run(ctx, ScriptCalls.Target06)
+            ScriptBinder.Attach(ctx, ScriptBinder.Attachment)
+            Assert.Contains(punch, DirectCast(GetType(App.PedBehaviorScript.PedContext).GetField("Entries", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ctx), List(Of App.PedBehaviorScript.PedContext.StateBase)))
+        End Using
+    End Sub
+
     ''' <summary>What OnTick does past the overlay's check (PBS.9.vb), without its Try blocks.</summary>
     Private Shared Sub BehindTheCheck(w As ModWorld)
         AnimationPlayer2.Run(w.Script, AnimationPlayer2.Target05)
