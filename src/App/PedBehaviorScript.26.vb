@@ -153,7 +153,7 @@ Namespace App
                 Return 1.0
             End Function
 
-            Private Sub OnIdle()
+            Friend Sub OnIdle()
             End Sub
 
             Public Sub remove(ByVal pDeleteWeapons As Boolean)

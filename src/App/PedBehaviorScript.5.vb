@@ -86,7 +86,7 @@ Partial Public Class PedBehaviorScript
                 AnimationControl.SetEnabled(spawnedPed, False, AnimationControl.SetEnabledHandler)
                 ' The force point is 10 units along ForceDirection from the spawned ped's current
                 ' position.
-                EntityForceUtil.ApplyForce(spawnedPed, VectorOps.Add(EntityPosition.GetPosition(spawnedPed, EntityPosition.GetPositionHandler), FloatMath.Multiply(VectorFactory.Create(VectorFactory.ForceDirection), 10.0F, FloatMath.MultiplyHandler), VectorOps.AddHandler), False, EntityForceUtil.ApplyForceHandler)
+                EntityForceUtil.ApplyForce(spawnedPed, VectorOps.Add(EntityPosition.GetPosition(spawnedPed, EntityPosition.GetPositionHandler), FloatMath.Multiply(VectorFactory.Create(VectorFactory.Up), 10.0F, FloatMath.MultiplyHandler), VectorOps.AddHandler), False, EntityForceUtil.ApplyForceHandler)
             End If
         End If
 

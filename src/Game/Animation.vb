@@ -507,6 +507,11 @@ Namespace Game
         Public Function PlaySoundFile(path As String, position As Vector3, [loop] As Boolean, volume As Double, range As Double, ignoreDistance As Boolean, fadeIn As Boolean, duration As Double) As br
             Return New br(path, Nothing, position, [loop], volume, range, ignoreDistance, fadeIn, duration)
         End Function
+
+        ''' <summary>The per-frame upkeep of a sound slot (br.Update); a slot that holds no sound yet has none. PedContext.RunReaction runs it on every pass, also before its sound is first made.</summary>
+        Public Sub UpdateSound(sound As br)
+            If sound IsNot Nothing Then sound.Update()
+        End Sub
 #End Region
 
 #Region "Per-frame work"

@@ -6,11 +6,11 @@ Friend NotInheritable Class ActionInvoker
     Friend Shared ith As Action(Of Object, Boolean, Boolean) = Sub(a, b, c) DirectCast(a, Global.App.PedBehaviorScript.PedContext).ApplyFlightControls(b, c)
     Friend Shared iti As Action(Of Object, Boolean, Boolean) = Sub(a, b, c) DirectCast(a, Global.App.PedBehaviorScript.PedContext).UpdateTimers(b, c)
     Friend Shared StopAction As Action(Of Object, Boolean, Boolean) = ith
-    Friend Shared ite As Action(Of Object, Boolean, Boolean) = Sub(a, b, c) DirectCast(a, Global.App.PedBehaviorScript.PedContext).RunStateMachine(b, c)
+    Friend Shared ite As Action(Of Object, Boolean, Boolean) = ith
     Friend Shared StopOp As Action(Of Object, Boolean, Boolean) = ith
-    Friend Shared ClearOp As Action(Of Object, Boolean, Boolean) = ite
+    Friend Shared ClearOp As Action(Of Object, Boolean, Boolean) = Sub(a, b, c) DirectCast(a, Global.App.PedBehaviorScript.PedContext).RunStateMachine(b, c)
     Friend Shared ReleaseAction As Action(Of Object, Boolean, Boolean) = Sub(a, b, c) DirectCast(a, Global.Menu2.ModManager.ModEntry).DetachProps(b, c)
-    Friend Shared Handler As Action(Of Object, Boolean, Boolean) = ite
+    Friend Shared Handler As Action(Of Object, Boolean, Boolean) = ClearOp
     Friend Shared PrepareSlot As Action(Of Object, Boolean, Boolean) = ResetTarget
     Friend Shared EndAction As Action(Of Object) = Sub(a) DirectCast(a, Global.Grabbing.GrabController.GrabAnimator).ResetGrab()
     Friend Shared NextAction As Action(Of Object) = Sub(a) DirectCast(a, Global.Grabbing.GrabController.GrabAnimator).UpdateHandPlacement()

@@ -16,7 +16,7 @@ Friend NotInheritable Class CameraUtil
     Friend Shared kon As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).UpdateHandles()
     Friend Shared koo As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).ApplyBoneEffects()
     Friend Shared kop As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).UpdateState2()
-    Friend Shared koq As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).UpdateFlightPose2()
+    Friend Shared koq As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).OnIdle()
     Friend Shared kor As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).RunMainLoop()
     Friend Shared kot As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).Reset()
     Friend Shared ApplyFn As Action(Of Object) = kot

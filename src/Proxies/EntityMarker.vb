@@ -18,7 +18,7 @@ Friend NotInheritable Class EntityMarker
     Friend Shared FadeAction As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript).ProcessIdleState()
     Friend Shared SuitChangeAction As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript).UpdateBehavior()
     Friend Shared FlyUpAction As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript).ProcessEncounter()
-    Friend Shared Target01 As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript.InteractionModes).RunLoop()
+    Friend Shared Target01 As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript.InteractionModes).getKicked()
     Friend Shared ipl As Action(Of Object) = Sub(o As Object) DirectCast(o, App.PedBehaviorScript.PedContext).Initialize()
     Friend Shared MarkContext As Action(Of Object) = ipl
     Friend Shared MarkOp As Action(Of Object) = ipl

@@ -50,7 +50,9 @@ Friend NotInheritable Class NativeLerp
         Return New GTA.Math.Vector3(CSng(pitch), CSng(roll), CSng(yaw))
     End Function
 
-    Friend Shared Function Rotate(direction As GTA.Math.Vector3, roll As Double) As GTA.Math.Vector3
-        Return Op(direction, roll)
+    ''' <summary>The direction turned by angle degrees about the Z axis (PBS.20's beam: "a rotated direction of (0,1,0)" stays a direction).</summary>
+    Friend Shared Function Rotate(direction As GTA.Math.Vector3, angle As Double) As GTA.Math.Vector3
+        Dim r As Double = angle * System.Math.PI / 180.0
+        Return New GTA.Math.Vector3(CSng(direction.X * System.Math.Cos(r) - direction.Y * System.Math.Sin(r)), CSng(direction.X * System.Math.Sin(r) + direction.Y * System.Math.Cos(r)), direction.Z)
     End Function
 End Class

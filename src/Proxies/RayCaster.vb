@@ -1,4 +1,4 @@
-''' <summary>Calls of the form (Entity, Double, IntersectOptions, Double, Boolean) As Boolean: whether something lies within the distance below the entity; (Vector3, Vector3, IntersectOptions, Entity) As RaycastResult: a ray that skips an entity. Raycaster is the same name.</summary>
+''' <summary>Calls of the form (Entity, Double, IntersectOptions, Double, Boolean) As Boolean: whether nothing lies within the distance below the entity (it is in the air); (Vector3, Vector3, IntersectOptions, Entity) As RaycastResult: a ray that skips an entity. Raycaster is the same name.</summary>
 Friend NotInheritable Class RayCaster
     Friend Shared BlockedOp As Func(Of GTA.Entity, Double, GTA.IntersectOptions, Double, Boolean, Boolean) = AddressOf ProbeBelow
     Friend Shared ProbeBelowOp As Func(Of GTA.Entity, Double, GTA.IntersectOptions, Double, Boolean, Boolean) = BlockedOp
@@ -64,7 +64,7 @@ Friend NotInheritable Class RayCaster
         If e Is Nothing OrElse Not e.Exists() Then Return False
         Dim start As GTA.Math.Vector3 = e.Position
         Dim hit As GTA.RaycastResult = GTA.World.RaycastCapsule(start, start - GTA.Math.Vector3.WorldUp * CSng(distance), CSng(radius), options, e)
-        If entitiesOnly Then Return hit.DitHitEntity
-        Return hit.DitHitAnything
+        If entitiesOnly Then Return Not hit.DitHitEntity
+        Return Not hit.DitHitAnything
     End Function
 End Class

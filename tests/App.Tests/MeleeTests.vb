@@ -37,10 +37,11 @@ Public Class MeleeTests
     ''' Grab: the character's pick-up (UpdateTarget, what its melee states ask for through FollowTasks)
     ''' runs its BehaviorTimer, which hands the downed ped to the grab controller; under the
     ''' character's own tick the controller plays its grab clip, then carries the ped in the hand
-    ''' (attached to the controller's hand prop on the character). Left open: the throw (session2-notes.txt, melee2, throw).
+    ''' (attached to the controller's hand prop on the character); then throws it at a point: released
+    ''' with a velocity, it lands far away.
     ''' </summary>
     <Fact>
-    Public Sub TheCharacterPicksUpADownedPedAndCarriesIt()
+    Public Sub TheCharacterPicksUpADownedPedCarriesItAndThrowsIt()
         Using w As New ModWorld()
             Dim ctx As App.PedBehaviorScript.PedContext = Begin(w)
             Dim victim As Ped = ModWorld.Spawn(New Vector3(0, 1.5F, 0))
@@ -52,6 +53,17 @@ Public Class MeleeTests
             Assert.Equal(victim.Handle, CType(ctx.Data.Target, Entity).Handle)
             Assert.True(Tick(ctx, 60, Function() victim.IsAttached()))
             Assert.True(victim.GetEntityAttachedTo().IsAttachedTo(GTA.Game.Player.Character))
+            Assert.Null(StandIn.LastException)
+
+            ' The throw, as AimTask's stage 50 asks it (PBS.69): GoToPoint on the grab controller at 3 x
+            ' Weight. No file gives PedSettings.Weight an ini key: given here as a loader would have.
+            ctx.Config.Weight = 1.5
+            Dim start As Vector3 = GTA.Game.Player.Character.Position
+            MoveTasks.GoToPoint(ctx.Data, start + New Vector3(0, 20, 0), 3.0 * ctx.Config.Weight, False, True, MoveTasks.GoToPointSource)
+            Assert.True(Tick(ctx, 100, Function() Not victim.IsAttached()), "released")
+            Assert.True(victim.Velocity.Length() > 1, "thrown with velocity " & victim.Velocity.ToString())
+            Tick(ctx, 60)
+            Assert.True(victim.Position.DistanceTo(start) > 10 AndAlso victim.HeightAboveGround < 2, "lands away at " & victim.Position.ToString())
             Assert.Null(StandIn.LastException)
         End Using
     End Sub

@@ -113,6 +113,57 @@ Public Class ModActionsTests
         Assert.Equal("#53508", visitor.AnimName)
     End Sub
 
+    ''' <summary>
+    ''' Playing dead while wanted (3 stars): the wanted level drops by one every 5 s; the kick key
+    ''' (StateHandle06) sets the first bystander who sees the player on them; the robber
+    ''' key (StateHandle04) sends the next one, who walks up, plays the robbery, takes money and flees.
+    ''' </summary>
+    <Fact>
+    Public Sub PlayingDeadWhileWantedBystandersBeatAndRobThePlayer()
+        Dim script As App.PedBehaviorScript = StartMod()
+        BindHotKey(script, "StateHandle02", GTA.Control.Talk)
+        BindHotKey(script, "StateHandle04", GTA.Control.Cover)
+        BindHotKey(script, "StateHandle06", GTA.Control.Jump)
+        Global.Game.Animation.SetMoney(1000, -1)
+        GTA.Game.Player.WantedLevel = 3
+        Dim fighter As Ped = Spawn(New Vector3(0, 12, 0))
+        Dim robber As Ped = Spawn(New Vector3(0, -8, 0))
+        StandIn.RunFrames(5)
+
+        Press(GTA.Control.Talk)
+        StandIn.RunFrames(30)
+        Press(GTA.Control.Jump)
+        Assert.Equal("FightAgainst #" & GTA.Game.Player.Character.Handle, StandIn.GetState(fighter.Handle).Task)
+        Press(GTA.Control.Cover)
+        Assert.True(RunUntil(400, Function() StandIn.GetState(robber.Handle).AnimDict = "#95726"), "the robbery")
+        Assert.True(RunUntil(400, Function() StandIn.GetState(robber.Handle).Task.StartsWith("FleeFrom")), "the robber flees")
+        Assert.True(Global.Game.Animation.GetMoney(-1) < 1000, "money taken")
+        Assert.True(RunUntil(600, Function() GTA.Game.Player.WantedLevel = 0), "the wanted level drops")
+    End Sub
+
+    ''' <summary>
+    ''' The developer spawn (its gate, TryStartup, always passes): Ctrl + NumPad0 spawns a ped of the
+    ''' nearby male bystander's model ahead of the player, 10 m up, with a task of its own.
+    ''' </summary>
+    <Fact>
+    Public Sub CtrlNumPad0SpawnsACopyOfABystander()
+        StartMod()
+        Dim bystander As Ped = Spawn(New Vector3(3, 12, 0))
+        StandIn.RunFrames(5)
+        Dim before As Integer = StandIn.AllStates().Count
+        StandIn.KeyDown(Keys.ControlKey)
+        StandIn.KeyDown(Keys.NumPad0)
+        StandIn.RunFrame()
+        StandIn.KeyUp(Keys.NumPad0)
+        StandIn.KeyUp(Keys.ControlKey)
+        StandIn.RunFrames(10)
+        Dim spawned As EntityState = StandIn.AllStates().OrderBy(Function(e) e.Handle).Last()
+        Assert.Equal(before + 1, StandIn.AllStates().Count)
+        Assert.Equal(bystander.Model.Hash, spawned.ModelHash)
+        Assert.True(spawned.Position.Z > GTA.Game.Player.Character.Position.Z + 5, StandIn.Format(spawned.Position))
+        Assert.Contains(spawned.Task, {"Cower", "WanderAround"})
+    End Sub
+
     ''' <summary>A preset below the game's folder, named after the hidden pattern the mod searches (#418): the character of the given model, hot key F5.</summary>
     Private Sub WritePreset(modelName As String)
         Directory.CreateDirectory(Path.Combine(folder, "presets"))

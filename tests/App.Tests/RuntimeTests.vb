@@ -1,5 +1,6 @@
 Imports GTA
 Imports GTA.Math
+Imports GTA.Native
 Imports Xunit
 
 ''' <summary>
@@ -52,6 +53,71 @@ Public Class RuntimeTests
             StandIn.RunFrames(5)
             Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
             ctx.ApplySteering(GTA.Game.Player.Character.Position + New Vector3(5, 0, 0))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A strike's reaction (RunReaction, as ApplyFlightControls runs it) keeps its sound slot up on every
+    ''' pass past its first 200 ms, also before that slot's sound is made (3 s in): it holds no sound then.
+    ''' </summary>
+    <Fact>
+    Public Sub AStrikesReactionRunsBeforeItsSecondSoundIsMade()
+        Using w As New ModWorld()
+            w.WritePreset("s_m_y_ranger_01")
+            w.StartMod()
+            StandIn.RunFrames(5)
+            Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
+            StandIn.RunFrames(40)
+            ctx.RunStateMachine(False) ' the strike starts (Level 1)
+            For frame As Integer = 1 To 30
+                StandIn.RunFrame()
+                ctx.RunReaction()
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A hostile railgunner's beam (PedRecord, as ManagePedGuards records a shooting ped) leaves along the
+    ''' ped's forward plus (-2.8, 0, 3), whatever way the ped faces.
+    ''' </summary>
+    <Fact>
+    Public Sub ARailgunnersBeamLeavesAlongItsFacing()
+        Using w As New ModWorld()
+            w.WritePreset("s_m_y_ranger_01")
+            w.StartMod()
+            StandIn.RunFrames(5)
+            Dim foe As Ped = ModWorld.Spawn(New Vector3(3, 10, 0))
+            foe.Heading = 90
+            Dim beam As New App.PedBehaviorScript.PedRecord(foe, False)
+            Dim field = Function(name As String) GetType(App.PedBehaviorScript.PedRecord).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(beam)
+            Assert.True(ModWorld.RunUntil(60, Function()
+                                                  beam.Update() ' as ManagePedGuards each tick
+                                                  Return Not CBool(field("IsPending"))
+                                              End Function), "the beam's prop is set up")
+            Dim expected As Vector3 = Vector3.Normalize(foe.ForwardVector + New Vector3(-2.8F, 0, 3))
+            Assert.True(DirectCast(field("Offset"), Vector3).DistanceTo(expected) < 0.01F, "along " & expected.ToString() & ", not " & field("Offset").ToString())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A state's "If Parent.IsActive2 Then ite(Parent, False, False)" (the super jump, PBS.58) switches the
+    ''' character's flight off: ite is the flight toggle called on another object (ith on Me).
+    ''' </summary>
+    <Fact>
+    Public Sub AStateSwitchesItsCharactersFlightOff()
+        Using w As New ModWorld()
+            w.WritePreset("s_m_y_ranger_01")
+            w.StartMod()
+            StandIn.RunFrames(5)
+            Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
+            ' As CharacterTests: FlightMode (the player's MaxHealth) has no ini key in any file.
+            ctx.Config.FlightMode = 200
+            GTA.Game.Player.Character.MaxHealth = ctx.Config.FlightMode
+            [Function].Call(Hash.RESURRECT_PED, GTA.Game.Player.Character)
+            StandIn.RunFrames(70)
+            ctx.IsActive2 = True
+            ActionInvoker.itl(ctx, False, False, ActionInvoker.ite)
+            Assert.False(ctx.IsActive2)
         End Using
     End Sub
 End Class
