@@ -110,7 +110,7 @@ Namespace App
                         End If
 
                     ElseIf Me.Level = 5 Then
-                        Dispatcher.Signal(Me, True, Dispatcher.Primary)
+                        Dispatcher.Signal(Me, True, Dispatcher.Reaction)
                         If Not EntityCheck.IsAnimBefore(CType(Me._targetEntity, GTA.Entity), HashLookup.GetString(14876, HashLookup.Key), HashLookup.GetString(96638, HashLookup.Key), 0.257, EntityCheck.Primary) Then
                             Me.Level = 6
                             ' Unlike the other forward speed changes, this 0.15 is not scaled by
@@ -120,7 +120,7 @@ Namespace App
                         End If
 
                     ElseIf Me.Level = 6 Then
-                        Dispatcher.Signal(Me, True, Dispatcher.Primary)
+                        Dispatcher.Signal(Me, True, Dispatcher.Reaction)
                         currentTime = Clock.GetNow(Clock.Key)
                         elapsed = TimeMath.Subtract(currentTime, Me._lastUpdate, TimeMath.Key)
                         If TimeSpanMath.GetMilliseconds(elapsed, TimeSpanMath.Key) > 350.0 Then
@@ -137,7 +137,7 @@ Namespace App
                         End If
 
                     ElseIf Me.Level = 7 Then
-                        Dispatcher.Signal(Me, False, Dispatcher.Primary)
+                        Dispatcher.Signal(Me, False, Dispatcher.Reaction)
                         ' This check and the one in stage 8 use EntityCheck.Secondary, not
                         ' Primary.
                         If Not EntityCheck.IsAnimBefore(CType(Me._targetEntity, GTA.Entity), HashLookup.GetString(14876, HashLookup.Key), HashLookup.GetString(96638, HashLookup.Key), 0.232, EntityCheck.Secondary) Then

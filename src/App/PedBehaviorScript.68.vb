@@ -14,7 +14,7 @@ Namespace App
                 Friend Shared _activeInstance As Object
 
                 <MethodImpl(MethodImplOptions.NoInlining)>
-                Private Sub RunReaction(Optional playReaction As Boolean = True)
+                Friend Sub RunReaction(Optional playReaction As Boolean = True)
                     ' Nothing runs unless the held entity passes the FlagB check, so a held entity
                     ' that fails it gets no pain, effect or pose.
                     Dim isMissing As Boolean = Not EntityChecks.Check(CType(HeldEntity, Entity), EntityChecks.FlagB)
@@ -118,7 +118,7 @@ Namespace App
                 End Sub
 
                 <MethodImpl(MethodImplOptions.NoInlining)>
-                Public Sub ApplyHandPose(releaseTargets As Boolean)
+                Public Overrides Sub Halt(releaseTargets As Boolean)
                     ' Level drops to 0 before any other work. A second call therefore returns at
                     ' once and does not replay the release steps.
                     Dim hasLevel As Boolean = Level > 0

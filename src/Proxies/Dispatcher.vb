@@ -18,6 +18,7 @@ Friend NotInheritable Class Dispatcher
     Friend Shared Target As Action(Of Object, Boolean) = Primary
     Friend Shared ldd As Action(Of Object, Boolean) = Primary
     Friend Shared FinishSource As Action(Of Object, Boolean) = Primary
+    Friend Shared Reaction As Action(Of Object, Boolean) = Sub(a, b) DirectCast(a, Global.App.PedBehaviorScript.PedContext.ChaseBehavior).RunReaction(b)
     Friend Shared PedFlag As Action(Of Object, Boolean) = Sub(a, b) CType(a, GTA.Ped).BlockPermanentEvents = b
 
     Friend Shared Sub Dispatch(a As Object, b As Boolean, slot As Action(Of Object, Boolean))

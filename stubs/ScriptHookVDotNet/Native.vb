@@ -623,7 +623,7 @@ Namespace GTA.Native
                     Return True
                 Case Hash.HAS_MODEL_LOADED, Hash.IS_MODEL_IN_CDIMAGE, Hash.IS_MODEL_VALID : Return a.I(0) <> 0
                 Case Hash.TASK_PLAY_ANIM
-                    StandIn.PlayAnim(e, a.S(1), a.S(2), a.I(5), a.I(6))
+                    StandIn.PlayAnim(e, a.S(1), a.S(2), a.I(5), a.I(6), a.F(3))
                     Return Nothing
                 Case Hash.TASK_PLAY_ANIM_ADVANCED
                     If e IsNot Nothing Then e.Position = a.V(3) : e.Rotation = a.V(6)

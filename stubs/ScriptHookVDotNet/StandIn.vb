@@ -36,6 +36,9 @@ Namespace GTA
         Public AnimPhase As Single
         ''' <summary>The ped's secondary-task anim (flag 32, e.g. upper body): it plays beside the main one, not over it.</summary>
         Public Upper As EntityState
+        ''' <summary>The main anim that a new one replaced: it blends out (still playing) until FadeUntil, as in the game.</summary>
+        Public Fading As EntityState
+        Public FadeUntil As Integer
         Public Visible As Boolean = True
         Public Alpha As Integer = 255
         Public Frozen As Boolean
@@ -457,9 +460,10 @@ Namespace GTA
             e.AttachedTo = 0
         End Sub
 
-        Public Shared Sub PlayAnim(e As EntityState, dict As String, name As String, duration As Integer, flags As Integer)
+        Public Shared Sub PlayAnim(e As EntityState, dict As String, name As String, duration As Integer, flags As Integer, Optional blendIn As Single = 0)
             If e Is Nothing Then Return
             If (flags And 32) <> 0 AndAlso e.Kind = EntityKind.Ped Then e.Upper = If(e.Upper, New EntityState With {.Kind = e.Kind, .Handle = e.Handle}) : e = e.Upper
+            If blendIn > 0 AndAlso IsPlayingAnim(e, e.AnimDict, e.AnimName) AndAlso Not IsPlayingAnim(e, dict, name) Then e.Fading = New EntityState With {.Kind = e.Kind, .Handle = e.Handle, .AnimDict = e.AnimDict, .AnimName = e.AnimName, .AnimStart = e.AnimStart, .AnimDuration = e.AnimDuration, .AnimFlags = e.AnimFlags, .AnimSpeed = e.AnimSpeed, .AnimPhase = e.AnimPhase, .FadeUntil = GameTime + CInt(1000 / blendIn)}
             e.AnimDict = dict
             e.AnimName = name
             e.AnimStart = GameTime
@@ -474,7 +478,7 @@ Namespace GTA
 
         ''' <summary>Which of the ped's anims (main or secondary) plays dict/name: the secondary one if it does, else the main one.</summary>
         Public Shared Function AnimOf(e As EntityState, dict As String, name As String) As EntityState
-            Return If(e IsNot Nothing AndAlso IsPlayingAnim(e.Upper, dict, name), e.Upper, e)
+            Return If(e IsNot Nothing AndAlso IsPlayingAnim(e.Upper, dict, name), e.Upper, If(e IsNot Nothing AndAlso Not IsPlayingAnim(e, dict, name) AndAlso IsPlayingAnim(e.Fading, dict, name), e.Fading, e))
         End Function
 
         Public Shared Sub StopAnim(e As EntityState)
@@ -508,7 +512,7 @@ Namespace GTA
 
         ''' <summary>True while the animation plays: looped (flag 1) or held at the end (flag 2) ones never stop.</summary>
         Public Shared Function IsPlayingAnim(e As EntityState, dict As String, name As String) As Boolean
-            If e Is Nothing OrElse e.AnimName Is Nothing Then Return False
+            If e Is Nothing OrElse e.AnimName Is Nothing OrElse (e.FadeUntil <> 0 AndAlso GameTime >= e.FadeUntil) Then Return False
             If Not String.Equals(e.AnimDict, dict, StringComparison.OrdinalIgnoreCase) OrElse Not String.Equals(e.AnimName, name, StringComparison.OrdinalIgnoreCase) Then Return False
             If (e.AnimFlags And 3) <> 0 Then Return True
             If e.AnimDuration < 0 AndAlso e.AnimSpeed = 0 Then Return True
@@ -520,7 +524,7 @@ Namespace GTA
             Dim t As Integer = If(time < 0, 60000, System.Math.Max(time, 500))
             e.RagdollUntil = GameTime + t
             e.GettingUpUntil = e.RagdollUntil + 1000
-            e.AnimName = Nothing : e.AnimDict = Nothing : e.Upper = Nothing
+            e.AnimName = Nothing : e.AnimDict = Nothing : e.Upper = Nothing : e.Fading = Nothing
             Log("ragdoll", EntityLabel(e.Handle) & " " & time & " type " & type)
         End Sub
 
