@@ -141,4 +141,45 @@ Public Class FighterTests
             Assert.Null(StandIn.LastException)
         End Using
     End Sub
+    ''' <summary>
+    ''' The fighter's death: its tracker's tick (RunBehaviorTick, state 278) calls AttackState.remove, which removes
+    ''' its blip, hands the ped back to the game after 10 s (EntityFader = Game.Animation.DeleteAfter, not deleting) and
+    ''' releases its context; the tick then throws the hidden message OnTick drops the tracker on, silently.
+    ''' </summary>
+    <Fact>
+    Public Sub TheFightersDeathRemovesItsBlipAndFadesItOut()
+        Using w As New ModWorld()
+            w.WritePreset("s_m_y_ranger_01")
+            w.StartMod()
+            StandIn.RunFrames(5)
+            Dim player As Ped = GTA.Game.Player.Character
+            Dim crowds = DirectCast(w.Field("ActiveModelHandle"), PedTracking.PedSystem.Crowds)
+            Dim state As New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), player.Position + New Vector3(30, 0, 50))
+            Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
+            Dim fighter = DirectCast(ctx.Target, Ped)
+            ' As in the first test (FlightPhase); the stand-in does not make a created ped a mission entity as the
+            ' game does, so the test does.
+            ctx.Config.FlightPhase = 1000
+            fighter.MaxHealth = ctx.Config.FlightPhase
+            [Function].Call(Hash.RESURRECT_PED, fighter)
+            fighter.IsPersistent = True
+            state.Source = player
+            DirectCast(w.Field("SpawnedEntities"), List(Of App.PedBehaviorScript.PedContext)).Add(ctx)
+            ctx.CrowdMember = GroupAssigner.Assign(crowds, fighter, GroupAssigner.AsAttacker)
+            Dim trackers = DirectCast(w.Field("PropTrackers"), List(Of App.PedBehaviorScript.AttackState))
+            StandIn.RunFrames(30)
+            Assert.Contains(state, trackers)
+            Dim blip As Integer = DirectCast(state.Anchor, Blip).Handle
+
+            fighter.Kill()
+            Dim died As Integer = StandIn.GameTime
+            Assert.True(ModWorld.RunUntil(10, Function() Not trackers.Contains(state)), "the tracker is dropped")
+            Assert.Equal(1, ModWorld.Count("blip remove #" & blip))
+            Assert.True(fighter.IsPersistent, "still kept")
+            Assert.True(ModWorld.RunUntil(800, Function() Not fighter.IsPersistent), "handed back to the game")
+            Assert.InRange(StandIn.GameTime - died, 10000, 10200)
+            Assert.True(fighter.Exists())
+            Assert.Null(StandIn.LastException)
+        End Using
+    End Sub
 End Class
