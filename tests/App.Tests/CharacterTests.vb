@@ -1,7 +1,6 @@
 Imports System.Collections.Generic
 Imports System.Windows.Forms
 Imports GTA
-Imports GTA.Native
 Imports Xunit
 
 ''' <summary>
@@ -22,12 +21,7 @@ Public Class CharacterTests
             StandIn.RunFrames(5)
             Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
             Dim player As Ped = GTA.Game.Player.Character
-            ' No file gives PedSettings.FlightMode (the player's MaxHealth) an ini key, so the constructor
-            ' set MaxHealth 0 and then Health = MaxHealth killed the player: given here as a loader would
-            ' have, and the player as that constructor would have left it.
-            ctx.Config.FlightMode = 200
-            player.MaxHealth = ctx.Config.FlightMode
-            [Function].Call(Hash.RESURRECT_PED, player)
+            ModWorld.GiveMaxHealth(ctx)
 
             ' The check in force: the refusal (closed with Enter), then the overlay.
             Assert.True(ModWorld.RunUntil(60, Function() ModWorld.Count("""#85934") > 0), "the refusal")

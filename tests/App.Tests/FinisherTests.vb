@@ -26,9 +26,7 @@ Public Class FinisherTests
         ' No file gives these PedSettings an ini key; given as the missing loader would have: MaxHealth
         ' (FlightMode, the player stood up again), the finishers' damage (FlapAmplitude: head, FlapSpeed:
         ' heart), the damage scale (Altitude) and the force roll (RollRate ^ charge * HeatLevel).
-        ctx.Config.FlightMode = 200
-        Dim player As EntityState = StandIn.GetState(GTA.Game.Player.Character.Handle)
-        player.MaxHealth = 200 : player.Health = 200 : player.Dead = False
+        ModWorld.GiveMaxHealth(ctx)
         ctx.Config.FlapAmplitude = 1000 : ctx.Config.FlapSpeed = 1000
         ctx.Config.Altitude = 1 : ctx.Config.RollRate = 1 : ctx.Config.HeatLevel = 1
         Return ctx

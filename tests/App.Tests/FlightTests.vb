@@ -19,11 +19,8 @@ Public Class FlightTests
             w.StartMod()
             StandIn.RunFrames(5)
             Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
-            ' No file gives PedSettings.FlightMode (the player's maximum health) an ini key; given here
-            ' as a loader would have, else the constructor's Health write kills the player.
-            ctx.Config.FlightMode = 200
+            ModWorld.GiveMaxHealth(ctx)
             Dim st As EntityState = StandIn.GetState(GTA.Game.Player.Character.Handle)
-            st.MaxHealth = 200 : st.Health = 200 : st.Dead = False
             Dim tick As Action = Sub()
                                      StandIn.RunFrame()
                                      ScriptCalls.Run(ctx, ScriptCalls.Target07)

@@ -16,11 +16,7 @@ Public Class MeleeTests
         w.StartMod()
         StandIn.RunFrames(5)
         Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
-        ' No file gives FlightMode's ini key: the constructor bound MaxHealth to 0 and the player
-        ' died; given here as the missing loader would have, and the player stood up again.
-        ctx.Config.FlightMode = 200
-        Dim player As EntityState = StandIn.GetState(GTA.Game.Player.Character.Handle)
-        player.MaxHealth = 200 : player.Health = 200 : player.Dead = False
+        ModWorld.GiveMaxHealth(ctx)
         Return ctx
     End Function
 

@@ -1,5 +1,3 @@
-Imports System.Collections.Generic
-Imports System.IO
 Imports System.Windows.Forms
 Imports GTA
 Imports GTA.Math
@@ -14,67 +12,14 @@ Imports Xunit
 Public Class ModActionsTests
     Implements IDisposable
 
-    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
-    Private ReadOnly oldFolder As String = Environment.CurrentDirectory
-    ''' <summary>The mod's clock slots (the wall clock) as they were before the test.</summary>
-    Private ReadOnly clockSlots As New Dictionary(Of Reflection.FieldInfo, Object)
-
     ''' <summary>
-    ''' An empty world and the scratch folder as the game's folder. The stand-in runs frames far
-    ''' faster than real time, so the mod's clock (the Clock slots) reads the game's time meanwhile.
+    ''' An empty world and a scratch folder as the game's folder, the mod's clock on game time
+    ''' (ModWorld).
     ''' </summary>
-    Public Sub New()
-        StandIn.Reset()
-        Directory.CreateDirectory(folder)
-        Environment.CurrentDirectory = folder
-        Global.Game.Animation.IniPath = ""
-        Dim start As Date = Date.Now.AddMilliseconds(-StandIn.GameTime)
-        Dim gameClock As Func(Of Date) = Function() start.AddMilliseconds(StandIn.GameTime)
-        For Each f In GetType(Clock).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
-            If f.FieldType Is GetType(Func(Of Date)) Then
-                clockSlots(f) = f.GetValue(Nothing)
-                f.SetValue(Nothing, gameClock)
-            End If
-        Next
-    End Sub
+    Private ReadOnly w As New ModWorld()
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        StandIn.Reset()
-        For Each slot In clockSlots
-            slot.Key.SetValue(Nothing, slot.Value)
-        Next
-        Environment.CurrentDirectory = oldFolder
-    End Sub
-
-    ''' <summary>Creates every script of the mod as the host does (each GTA.Script with a public parameterless constructor) and returns the mod's own.</summary>
-    Private Shared Function StartMod() As App.PedBehaviorScript
-        Dim main As App.PedBehaviorScript = Nothing
-        For Each t As Type In GetType(App.PedBehaviorScript).Assembly.GetTypes()
-            If Not t.IsSubclassOf(GetType(Script)) OrElse t.IsAbstract OrElse t.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
-            Dim s As Object = Activator.CreateInstance(t)
-            If TypeOf s Is App.PedBehaviorScript Then main = DirectCast(s, App.PedBehaviorScript)
-        Next
-        Return main
-    End Function
-
-    Private Shared Function Spawn(offset As Vector3) As Ped
-        Return World.CreatePed(New Model("a_m_y_hipster_01"), GTA.Game.Player.Character.Position + offset)
-    End Function
-
-    ''' <summary>Runs frames until the condition holds (at most the given number).</summary>
-    Private Shared Function RunUntil(frames As Integer, condition As Func(Of Boolean)) As Boolean
-        For i As Integer = 1 To frames
-            StandIn.RunFrame()
-            If condition() Then Return True
-        Next
-        Return False
-    End Function
-
-    ''' <summary>Holds a control for two frames, as a player's press.</summary>
-    Private Shared Sub Press(control As GTA.Control)
-        StandIn.HoldControl(control)
-        StandIn.RunFrames(2)
-        StandIn.HoldControl(control, False)
+        w.Dispose()
     End Sub
 
     ''' <summary>
@@ -95,20 +40,20 @@ Public Class ModActionsTests
     ''' </summary>
     <Fact>
     Public Sub PlayingDeadBringsABystanderToThePlayer()
-        Dim script As App.PedBehaviorScript = StartMod()
+        Dim script As App.PedBehaviorScript = w.StartMod()
         BindHotKey(script, "StateHandle02", GTA.Control.Talk)
         BindHotKey(script, "StateHandle05", GTA.Control.Cover)
-        Dim bystander As Ped = Spawn(New Vector3(0, 12, 0))
+        Dim bystander As Ped = ModWorld.Spawn(New Vector3(0, 12, 0))
         StandIn.RunFrames(5)
 
-        Press(GTA.Control.Talk)
+        ModWorld.Press(GTA.Control.Talk)
         StandIn.RunFrames(30)
         Dim player As EntityState = StandIn.GetState(GTA.Game.Player.Character.Handle)
         Assert.True(player.IsRagdoll, "the player plays dead")
 
-        Press(GTA.Control.Cover)
+        ModWorld.Press(GTA.Control.Cover)
         Dim visitor As EntityState = StandIn.GetState(bystander.Handle)
-        RunUntil(600, Function() visitor.AnimDict = "#95522")
+        ModWorld.RunUntil(600, Function() visitor.AnimDict = "#95522")
         Assert.True((visitor.Position - player.Position).Length() < 3, "the bystander came to the player: " & StandIn.Format(visitor.Position))
         Assert.Equal("#53508", visitor.AnimName)
     End Sub
@@ -120,25 +65,25 @@ Public Class ModActionsTests
     ''' </summary>
     <Fact>
     Public Sub PlayingDeadWhileWantedBystandersBeatAndRobThePlayer()
-        Dim script As App.PedBehaviorScript = StartMod()
+        Dim script As App.PedBehaviorScript = w.StartMod()
         BindHotKey(script, "StateHandle02", GTA.Control.Talk)
         BindHotKey(script, "StateHandle04", GTA.Control.Cover)
         BindHotKey(script, "StateHandle06", GTA.Control.Jump)
         Global.Game.Animation.SetMoney(1000, -1)
         GTA.Game.Player.WantedLevel = 3
-        Dim fighter As Ped = Spawn(New Vector3(0, 12, 0))
-        Dim robber As Ped = Spawn(New Vector3(0, -8, 0))
+        Dim fighter As Ped = ModWorld.Spawn(New Vector3(0, 12, 0))
+        Dim robber As Ped = ModWorld.Spawn(New Vector3(0, -8, 0))
         StandIn.RunFrames(5)
 
-        Press(GTA.Control.Talk)
+        ModWorld.Press(GTA.Control.Talk)
         StandIn.RunFrames(30)
-        Press(GTA.Control.Jump)
+        ModWorld.Press(GTA.Control.Jump)
         Assert.Equal("FightAgainst #" & GTA.Game.Player.Character.Handle, StandIn.GetState(fighter.Handle).Task)
-        Press(GTA.Control.Cover)
-        Assert.True(RunUntil(400, Function() StandIn.GetState(robber.Handle).AnimDict = "#95726"), "the robbery")
-        Assert.True(RunUntil(400, Function() StandIn.GetState(robber.Handle).Task.StartsWith("FleeFrom")), "the robber flees")
+        ModWorld.Press(GTA.Control.Cover)
+        Assert.True(ModWorld.RunUntil(400, Function() StandIn.GetState(robber.Handle).AnimDict = "#95726"), "the robbery")
+        Assert.True(ModWorld.RunUntil(400, Function() StandIn.GetState(robber.Handle).Task.StartsWith("FleeFrom")), "the robber flees")
         Assert.True(Global.Game.Animation.GetMoney(-1) < 1000, "money taken")
-        Assert.True(RunUntil(600, Function() GTA.Game.Player.WantedLevel = 0), "the wanted level drops")
+        Assert.True(ModWorld.RunUntil(600, Function() GTA.Game.Player.WantedLevel = 0), "the wanted level drops")
     End Sub
 
     ''' <summary>
@@ -147,8 +92,8 @@ Public Class ModActionsTests
     ''' </summary>
     <Fact>
     Public Sub CtrlNumPad0SpawnsACopyOfABystander()
-        StartMod()
-        Dim bystander As Ped = Spawn(New Vector3(3, 12, 0))
+        w.StartMod()
+        Dim bystander As Ped = ModWorld.Spawn(New Vector3(3, 12, 0))
         StandIn.RunFrames(5)
         Dim before As Integer = StandIn.AllStates().Count
         StandIn.KeyDown(Keys.ControlKey)
@@ -164,18 +109,6 @@ Public Class ModActionsTests
         Assert.Contains(spawned.Task, {"Cower", "WanderAround"})
     End Sub
 
-    ''' <summary>A preset below the game's folder, named after the hidden pattern the mod searches (#418): the character of the given model, hot key F5.</summary>
-    Private Sub WritePreset(modelName As String)
-        Directory.CreateDirectory(Path.Combine(folder, "presets"))
-        File.WriteAllLines(Path.Combine(folder, "presets", "#418"), {"[#1266]", "#49338=" & New Model(modelName).Hash, "#49270=Ranger", "#17660=F5"})
-    End Sub
-
-    Private Shared Function Count(text As String) As Integer
-        SyncLock StandIn.Lines
-            Return StandIn.Lines.FindAll(Function(l) l.Contains(text)).Count
-        End SyncLock
-    End Function
-
     ''' <summary>
     ''' Unregistered: taking on a preset's character (Ctrl + its hot key) first asks the registration
     ''' service, whose request goes to loopback only and is refused (failure subtitle #87736, not the
@@ -185,30 +118,30 @@ Public Class ModActionsTests
     ''' </summary>
     <Fact>
     Public Sub TheRegistrationOverlayIsShownAndClosedAndTheModStaysUnregistered()
-        WritePreset("s_m_y_ranger_01")
-        StartMod()
+        w.WritePreset("s_m_y_ranger_01")
+        w.StartMod()
         Dim playerModel As Integer = GTA.Game.Player.Character.Model.Hash
         StandIn.RunFrames(5)
 
         StandIn.PressKey(Keys.Control Or Keys.F5)
-        Assert.True(RunUntil(120, Function() Count("""#85934") > 0), "the refusal's message box")
+        Assert.True(ModWorld.RunUntil(120, Function() ModWorld.Count("""#85934") > 0), "the refusal's message box")
         Assert.Contains("subtitle #87736 (1500 ms)", StandIn.Lines)
         Assert.DoesNotContain("subtitle #87666 (1500 ms)", StandIn.Lines)
         StandIn.PressKey(Keys.Return)
-        Assert.True(RunUntil(120, Function() Count("""#81482""") > 0), "the overlay")
+        Assert.True(ModWorld.RunUntil(120, Function() ModWorld.Count("""#81482""") > 0), "the overlay")
         Assert.Contains(StandIn.Lines, Function(l) l.StartsWith("rect 0.5,0.5 size 0.8,0.8"))
         Assert.Contains(StandIn.Lines, Function(l) l.StartsWith("anim ped #" & GTA.Game.Player.Character.Handle & " #81876 #81906"))
         StandIn.RunFrames(30)
 
         StandIn.PressKey(Keys.Back)
         StandIn.RunFrames(5)
-        Dim shown As Integer = Count("""#81482""")
+        Dim shown As Integer = ModWorld.Count("""#81482""")
         StandIn.RunFrames(60)
-        Assert.Equal(shown, Count("""#81482"""))
+        Assert.Equal(shown, ModWorld.Count("""#81482"""))
         Assert.Equal(playerModel, GTA.Game.Player.Character.Model.Hash)
 
         StandIn.PressKey(Keys.Control Or Keys.F5)
-        Assert.True(RunUntil(60, Function() Count("""#81482""") > shown), "the overlay again")
+        Assert.True(ModWorld.RunUntil(60, Function() ModWorld.Count("""#81482""") > shown), "the overlay again")
         StandIn.RunFrames(30)
         Assert.Equal(playerModel, GTA.Game.Player.Character.Model.Hash)
         Assert.Null(StandIn.LastException)

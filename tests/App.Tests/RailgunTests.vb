@@ -45,10 +45,7 @@ Public Class RailgunTests
             StandIn.RunFrames(5)
             Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
             Dim player As Ped = GTA.Game.Player.Character
-            ' As CharacterTests: FlightMode (the player's MaxHealth) has no ini key in any file.
-            ctx.Config.FlightMode = 200
-            player.MaxHealth = ctx.Config.FlightMode
-            [Function].Call(Hash.RESURRECT_PED, player)
+            ModWorld.GiveMaxHealth(ctx)
             ' The option and its limits have no ini key in any file: given as a loader would have.
             SetField(w, "IsDebugMode", True)
             SetField(w, "PedLimit", 2)

@@ -1,6 +1,5 @@
 Imports GTA
 Imports GTA.Math
-Imports GTA.Native
 Imports Xunit
 
 ''' <summary>
@@ -110,10 +109,7 @@ Public Class RuntimeTests
             w.StartMod()
             StandIn.RunFrames(5)
             Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
-            ' As CharacterTests: FlightMode (the player's MaxHealth) has no ini key in any file.
-            ctx.Config.FlightMode = 200
-            GTA.Game.Player.Character.MaxHealth = ctx.Config.FlightMode
-            [Function].Call(Hash.RESURRECT_PED, GTA.Game.Player.Character)
+            ModWorld.GiveMaxHealth(ctx)
             StandIn.RunFrames(70)
             ctx.IsActive2 = True
             ActionInvoker.itl(ctx, False, False, ActionInvoker.ite)

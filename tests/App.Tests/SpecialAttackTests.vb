@@ -24,9 +24,7 @@ Public Class SpecialAttackTests
             ' No file gives these PedSettings an ini key; given here as the missing loader would have:
             ' MaxHealth (FlightMode, the player stood up again), the blast's damage (OverlayIndex), the
             ' character's damage scale (Altitude) and the force roll (RollRate ^ charge * HeatLevel).
-            ctx.Config.FlightMode = 200
-            Dim player As EntityState = StandIn.GetState(GTA.Game.Player.Character.Handle)
-            player.MaxHealth = 200 : player.Health = 200 : player.Dead = False
+            ModWorld.GiveMaxHealth(ctx)
             ctx.Config.OverlayIndex = 100 : ctx.Config.Altitude = 1 : ctx.Config.RollRate = 1 : ctx.Config.HeatLevel = 1
             Dim victim As Entity = ModWorld.Spawn(New Vector3(0, 1.5F, 0))
             Dim punch As App.PedBehaviorScript.PedContext.StateBase = DirectCast(GetType(App.PedBehaviorScript.PedContext).GetField("_groundPunchEffect", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(ctx), App.PedBehaviorScript.PedContext.StateBase)
