@@ -527,12 +527,16 @@ Namespace GTA.Native
                 Case Hash.IS_ENTITY_AN_OBJECT : Return e IsNot Nothing AndAlso e.Kind = EntityKind.Prop
                 Case Hash.IS_ENTITY_PLAYING_ANIM : Return StandIn.IsPlayingAnim(StandIn.AnimOf(e, a.S(1), a.S(2)), a.S(1), a.S(2))
                 Case Hash.SET_ENTITY_ANIM_SPEED
-                    If StandIn.IsPlayingAnim(StandIn.AnimOf(e, a.S(1), a.S(2)), a.S(1), a.S(2)) Then StandIn.SetAnimSpeed(StandIn.AnimOf(e, a.S(1), a.S(2)), a.F(3))
+                    Dim st = StandIn.AnimOf(e, a.S(1), a.S(2))
+                    If StandIn.IsPlayingAnim(st, a.S(1), a.S(2)) Then StandIn.SetAnimSpeed(st, a.F(3))
                     Return Nothing
                 Case Hash.SET_ENTITY_ANIM_CURRENT_TIME
-                    If StandIn.IsPlayingAnim(StandIn.AnimOf(e, a.S(1), a.S(2)), a.S(1), a.S(2)) Then StandIn.SetAnimPhase(StandIn.AnimOf(e, a.S(1), a.S(2)), a.F(3))
+                    Dim st = StandIn.AnimOf(e, a.S(1), a.S(2))
+                    If StandIn.IsPlayingAnim(st, a.S(1), a.S(2)) Then StandIn.SetAnimPhase(st, a.F(3))
                     Return Nothing
-                Case Hash.GET_ENTITY_ANIM_CURRENT_TIME : Return If(StandIn.IsPlayingAnim(StandIn.AnimOf(e, a.S(1), a.S(2)), a.S(1), a.S(2)), StandIn.AnimPhase(StandIn.AnimOf(e, a.S(1), a.S(2))), 0.0F)
+                Case Hash.GET_ENTITY_ANIM_CURRENT_TIME
+                    Dim st = StandIn.AnimOf(e, a.S(1), a.S(2))
+                    Return If(StandIn.IsPlayingAnim(st, a.S(1), a.S(2)), StandIn.AnimPhase(st), 0.0F)
                 Case Hash.GET_ENTITY_ANIM_TOTAL_TIME : Return CSng(StandIn.AnimLength)
                 Case Hash.REQUEST_ANIM_DICT, Hash.REQUEST_NAMED_PTFX_ASSET
                     _loaded.Add(a.S(0))
@@ -630,7 +634,8 @@ Namespace GTA.Native
                     StandIn.PlayAnim(e, a.S(1), a.S(2), a.I(11), a.I(12))
                     Return Nothing
                 Case Hash.STOP_ANIM_TASK
-                    If StandIn.IsPlayingAnim(StandIn.AnimOf(e, a.S(1), a.S(2)), a.S(1), a.S(2)) Then StandIn.StopAnim(StandIn.AnimOf(e, a.S(1), a.S(2)))
+                    Dim st = StandIn.AnimOf(e, a.S(1), a.S(2))
+                    If StandIn.IsPlayingAnim(st, a.S(1), a.S(2)) Then StandIn.StopAnim(st)
                     Return Nothing
                 Case Hash.CLEAR_PED_TASKS
                     If e IsNot Nothing Then PedOf(e).Task.ClearAll()
