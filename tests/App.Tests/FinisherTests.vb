@@ -36,13 +36,10 @@ Public Class FinisherTests
     Private Shared Function RunToEnd(ctx As App.PedBehaviorScript.PedContext, state As App.PedBehaviorScript.PedContext.StateBase, victim As Entity, level As Integer) As Boolean
         zf.krn(state, victim, New Vector3(), True, zf.krk)
         Dim reached As Boolean = False
-        For frame As Integer = 1 To 200
-            StandIn.RunFrame()
-            ScriptCalls.Run(ctx, ScriptCalls.Target07)
-            If state.Level >= level Then reached = True
-            If reached AndAlso state.Level = 0 Then Return True
-        Next
-        Return False
+        Return ModWorld.RunCharacter(ctx, 200, Function()
+                                                  If state.Level >= level Then reached = True
+                                                  Return reached AndAlso state.Level = 0
+                                              End Function)
     End Function
 
     <Fact>

@@ -21,25 +21,21 @@ Public Class FlightTests
             Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
             ModWorld.GiveMaxHealth(ctx)
             Dim st As EntityState = StandIn.GetState(GTA.Game.Player.Character.Handle)
-            Dim tick As Action = Sub()
-                                     StandIn.RunFrame()
-                                     ScriptCalls.Run(ctx, ScriptCalls.Target07)
-                                 End Sub
-            For f = 1 To 30 : tick() : Next
+            ModWorld.RunCharacter(ctx, 30)
             Assert.False(ctx.IsActive2)
 
             ctx.Initialize()
-            tick()
+            ModWorld.RunCharacter(ctx, 1)
             ' On: the ground-slam take-off (game sound, dust, slow motion, shake) and flight is on.
             Assert.True(ctx.IsActive2)
             Assert.Equal(1, ModWorld.Count("sound #53116 #53144"))
             Assert.Equal(1, ModWorld.Count("timescale 0.5"))
             Assert.Equal(1, ModWorld.Count("shake gameplay MediumExplosion"))
-            For f = 1 To 90 : tick() : Next
+            ModWorld.RunCharacter(ctx, 90)
             Assert.True(ctx.IsActive2)
 
             ctx.ApplyFlightControls()
-            For f = 1 To 30 : tick() : Next
+            ModWorld.RunCharacter(ctx, 30)
             ' Off: it stays off, on the ground, with no second take-off.
             Assert.False(ctx.IsActive2)
             Assert.Equal(1, ModWorld.Count("sound #53116 #53144"))

@@ -20,15 +20,6 @@ Public Class MeleeTests
         Return ctx
     End Function
 
-    Private Shared Function Tick(ctx As App.PedBehaviorScript.PedContext, frames As Integer, Optional until As Func(Of Boolean) = Nothing) As Boolean
-        For i As Integer = 1 To frames
-            StandIn.RunFrame()
-            ScriptCalls.Run(ctx, ScriptCalls.Target07)
-            If until IsNot Nothing AndAlso until() Then Return True
-        Next
-        Return False
-    End Function
-
     ''' <summary>
     ''' Grab: the character's pick-up (UpdateTarget, what its melee states ask for through FollowTasks)
     ''' runs its BehaviorTimer, which hands the downed ped to the grab controller; under the
@@ -42,12 +33,12 @@ Public Class MeleeTests
             Dim ctx As App.PedBehaviorScript.PedContext = Begin(w)
             Dim victim As Ped = ModWorld.Spawn(New Vector3(0, 1.5F, 0))
             StandIn.Ragdoll(StandIn.GetState(victim.Handle), 5000, 0)
-            Tick(ctx, 5)
+            ModWorld.RunCharacter(ctx, 5)
 
             ctx.UpdateTarget(victim, False)
-            Assert.True(Tick(ctx, 30, Function() ctx.Data.Target IsNot Nothing))
+            Assert.True(ModWorld.RunCharacter(ctx, 30, Function() ctx.Data.Target IsNot Nothing))
             Assert.Equal(victim.Handle, CType(ctx.Data.Target, Entity).Handle)
-            Assert.True(Tick(ctx, 60, Function() victim.IsAttached()))
+            Assert.True(ModWorld.RunCharacter(ctx, 60, Function() victim.IsAttached()))
             Assert.True(victim.GetEntityAttachedTo().IsAttachedTo(GTA.Game.Player.Character))
             Assert.Null(StandIn.LastException)
 
@@ -56,9 +47,9 @@ Public Class MeleeTests
             ctx.Config.Weight = 1.5
             Dim start As Vector3 = GTA.Game.Player.Character.Position
             MoveTasks.GoToPoint(ctx.Data, start + New Vector3(0, 20, 0), 3.0 * ctx.Config.Weight, False, True, MoveTasks.GoToPointSource)
-            Assert.True(Tick(ctx, 100, Function() Not victim.IsAttached()), "released")
+            Assert.True(ModWorld.RunCharacter(ctx, 100, Function() Not victim.IsAttached()), "released")
             Assert.True(victim.Velocity.Length() > 1, "thrown with velocity " & victim.Velocity.ToString())
-            Tick(ctx, 60)
+            ModWorld.RunCharacter(ctx, 60)
             Assert.True(victim.Position.DistanceTo(start) > 10 AndAlso victim.HeightAboveGround < 2, "lands away at " & victim.Position.ToString())
             Assert.Null(StandIn.LastException)
         End Using

@@ -114,6 +114,19 @@ Friend NotInheritable Class ModWorld
         Return False
     End Function
 
+    ''' <summary>
+    ''' Runs frames, each followed by the step OnTick runs for the character past the registration
+    ''' check (the sweep's ScriptCalls.Target07), until the condition holds (at most the given number).
+    ''' </summary>
+    Public Shared Function RunCharacter(context As App.PedBehaviorScript.PedContext, frames As Integer, Optional until As Func(Of Boolean) = Nothing) As Boolean
+        For i As Integer = 1 To frames
+            StandIn.RunFrame()
+            ScriptCalls.Run(context, ScriptCalls.Target07)
+            If until IsNot Nothing AndAlso until() Then Return True
+        Next
+        Return False
+    End Function
+
     ''' <summary>Holds a control for two frames, as a player's press.</summary>
     Public Shared Sub Press(control As GTA.Control)
         StandIn.HoldControl(control)

@@ -31,12 +31,10 @@ Public Class SpecialAttackTests
 
             zf.krn(punch, victim, New Vector3(), True, zf.krk)
             Dim hit As Boolean = False
-            For frame As Integer = 1 To 200
-                StandIn.RunFrame()
-                ScriptCalls.Run(ctx, ScriptCalls.Target07)
-                If StandIn.GetState(victim.Handle).Health < 200 Then hit = True
-                If hit AndAlso punch.Level = 0 Then Exit For
-            Next
+            ModWorld.RunCharacter(ctx, 200, Function()
+                                                If StandIn.GetState(victim.Handle).Health < 200 Then hit = True
+                                                Return hit AndAlso punch.Level = 0
+                                            End Function)
 
             Assert.Equal(App.PedBehaviorScript.TSpecialAttack.melee_groundPunch, CType(punch.Index, App.PedBehaviorScript.TSpecialAttack))
             Assert.True(hit, "the ped's health drops")
