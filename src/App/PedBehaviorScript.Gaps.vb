@@ -226,6 +226,37 @@ Namespace App
             ''' </summary>
             Public Sub New(owner As PedContext)
                 Me.Owner = owner
+                ' The values the moves read that no ini key loads. The context's own resets (max
+                ' health, damage scale, vision mode) stand for its character here.
+                FlightMode = owner.MaxHealth
+                FlightPhase = owner.MaxHealth
+                Altitude = owner.DamageScale
+                AltitudeTarget = owner.DamageScale
+                VisionMode = owner.VisionMode
+                ' The AI fighter's far bound to its victim: its tick's other distance bound, 200.
+                HitCount = 200
+                ' Factors of force, lift, dash, energy and launches, and the throw scales: neutral.
+                RollRate = 1.0 : HeatLevel = 1.0 : ClimbRate = 1.0 : GlowIntensity = 1.0 : GlideRate = 1.0
+                ScanRange = 1.0 : ScanStrength = 1.0 : Mass = 1.0 : HoldTime = 1.0 : RecoveryTime = 1.0
+                SprintMultiplier = 1.0 : StunTime = 1.0 : EvadeDistance = 1.0 : KnockbackForce = 1.0 : PushForce = 1.0
+                Weight = 1.0 : Inertia = 1.0
+                ' Speeds: the grab throw's cap 200; flight forward at the steering's top speed 80, to
+                ' the sides and up or down at 20 (UpdateSteering's 2 upward); the jump at a launch's
+                ' 15; a dash's force from 20, as UpdateSteering's sides, not growing (Drag 0).
+                Friction = 200.0
+                Sway = 80.0 : Fade = 20.0 : Blend = 20.0
+                WindResistance = 15.0
+                Lift = 20.0
+                ' Each move's hit: 25, the files' own hit on a ped beside a dash (25 x intensity); a
+                ' finisher's: 200, the files' fixed hit of a blast.
+                HeadIndex = 25 : TorsoIndex = 25 : LegsIndex = 25 : ArmsIndex = 25 : HandsIndex = 25
+                MaskIndex = 25 : PaletteIndex = 25 : TextureIndex = 25 : OverlayIndex = 25
+                AccessoryIndex = 25 : HairIndex = 25 : LayerIndex = 25 : HoverHeight = 25.0
+                FlapSpeed = 200.0 : FlapAmplitude = 200.0
+                ' -1 leaves the outfit as it is; the grab holds with one hand, the animator's own default.
+                HeadDrawable = CType(-1, Game.Animation.pedDrawableID) : ArmsDrawable = HeadDrawable
+                HeadTexture = HeadDrawable : ArmsTexture = HeadDrawable
+                GrabAnimation = Grabbing.GrabController.GrabAnimator.TGrabAnim.oneHand
                 Dim entry As Menu2.ModManager.ModEntry = DirectCast(owner._followTarget, Menu2.ModManager.ModEntry)
                 Dim table As New PedTracking.PedSystem.Entity2(CStr(entry.Title), DirectCast(MenuHandle, Menu.ScriptHost), DirectCast(entry.Config, IniStorage.IniFile))
                 owner.ban = table

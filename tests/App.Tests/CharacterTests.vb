@@ -21,7 +21,6 @@ Public Class CharacterTests
             StandIn.RunFrames(5)
             Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
             Dim player As Ped = GTA.Game.Player.Character
-            ModWorld.GiveMaxHealth(ctx)
 
             ' The check in force: the refusal (closed with Enter), then the overlay.
             Assert.True(ModWorld.RunUntil(60, Function() ModWorld.Count("""#85934") > 0), "the refusal")

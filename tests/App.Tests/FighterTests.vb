@@ -25,12 +25,6 @@ Public Class FighterTests
             Dim state As New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), player.Position + New Vector3(30, 0, 50))
             Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
             Dim fighter = DirectCast(ctx.Target, Ped)
-            ' No file gives PedSettings.FlightPhase (a spawned character's MaxHealth) an ini key, so the
-            ' constructor set MaxHealth 0 and Health = MaxHealth killed the ped: given here as a loader
-            ' would have, and the ped as that constructor would have left it.
-            ctx.Config.FlightPhase = 1000
-            fighter.MaxHealth = ctx.Config.FlightPhase
-            [Function].Call(Hash.RESURRECT_PED, fighter)
             state.Source = player
             NativeCover.Apply(ctx, player, NativeCover.Attach)
             ctx.IsArmed2 = True
@@ -69,12 +63,6 @@ Public Class FighterTests
             Dim state As New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), player.Position + New Vector3(30, 0, 50))
             Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
             Dim fighter = DirectCast(ctx.Target, Ped)
-            ' As in the test above (FlightPhase); and no file gives PedSettings.HitCount (how far the AI may be
-            ' from its victim) an ini key: at 0 every tick takes the far branch, which moves the absent _prop.
-            ctx.Config.FlightPhase = 1000
-            ctx.Config.HitCount = 200
-            fighter.MaxHealth = ctx.Config.FlightPhase
-            [Function].Call(Hash.RESURRECT_PED, fighter)
             state.LastEntity = player
             ctx.IsTracking = True
             DirectCast(w.Field("PendingItems"), List(Of App.PedBehaviorScript.PedContext)).Add(ctx)
@@ -110,15 +98,6 @@ Public Class FighterTests
             Dim state As New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), player.Position + New Vector3(30, 0, 50))
             Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
             Dim fighter = DirectCast(ctx.Target, Ped)
-            ' As in the tests above (FlightPhase, HitCount); no file gives an ini key to the punch's damage
-            ' (PedSettings.HeadIndex), an AI character's damage scale (AltitudeTarget) or the force roll
-            ' (RollRate ^ charge * HeatLevel) either.
-            ctx.Config.FlightPhase = 1000
-            ctx.Config.HitCount = 200
-            ctx.Config.HeadIndex = 40
-            ctx.Config.AltitudeTarget = 1 : ctx.Config.RollRate = 1 : ctx.Config.HeatLevel = 1
-            fighter.MaxHealth = ctx.Config.FlightPhase
-            [Function].Call(Hash.RESURRECT_PED, fighter)
             state.LastEntity = player
             ctx.IsTracking = True
             DirectCast(w.Field("PendingItems"), List(Of App.PedBehaviorScript.PedContext)).Add(ctx)
@@ -136,8 +115,8 @@ Public Class FighterTests
             Dim health As Integer = StandIn.GetState(other.Handle).Health
             Assert.True(ModWorld.RunUntil(60, Function() StandIn.GetState(other.Handle).Health < health), "the victim's health drops")
             Assert.True(StandIn.GetState(other.Handle).IsRagdoll)
-            Assert.True(ModWorld.Count("ragdoll ped #" & other.Handle) > 0 AndAlso ModWorld.Count("on ped #" & other.Handle & " bone") > 0, "ragdoll and the hit's particles")
             Assert.True(ModWorld.RunUntil(60, Function() melee().Level = 0), "the punch ends itself")
+            Assert.True(ModWorld.Count("ragdoll ped #" & other.Handle) > 0 AndAlso ModWorld.Count("on ped #" & other.Handle & " bone") > 0, "ragdoll and the hit's particles")
             Assert.Null(StandIn.LastException)
         End Using
     End Sub
@@ -157,11 +136,7 @@ Public Class FighterTests
             Dim state As New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), player.Position + New Vector3(30, 0, 50))
             Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
             Dim fighter = DirectCast(ctx.Target, Ped)
-            ' As in the first test (FlightPhase); the stand-in does not make a created ped a mission entity as the
-            ' game does, so the test does.
-            ctx.Config.FlightPhase = 1000
-            fighter.MaxHealth = ctx.Config.FlightPhase
-            [Function].Call(Hash.RESURRECT_PED, fighter)
+            ' The stand-in does not make a created ped a mission entity as the game does, so the test does.
             fighter.IsPersistent = True
             state.Source = player
             DirectCast(w.Field("SpawnedEntities"), List(Of App.PedBehaviorScript.PedContext)).Add(ctx)

@@ -22,14 +22,7 @@ Public Class FinisherTests
         IO.File.WriteAllText(IO.Path.Combine(w.Folder, "#98110"), "")
         w.StartMod()
         StandIn.RunFrames(5)
-        Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
-        ' No file gives these PedSettings an ini key; given as the missing loader would have: MaxHealth
-        ' (FlightMode, the player stood up again), the finishers' damage (FlapAmplitude: head, FlapSpeed:
-        ' heart), the damage scale (Altitude) and the force roll (RollRate ^ charge * HeatLevel).
-        ModWorld.GiveMaxHealth(ctx)
-        ctx.Config.FlapAmplitude = 1000 : ctx.Config.FlapSpeed = 1000
-        ctx.Config.Altitude = 1 : ctx.Config.RollRate = 1 : ctx.Config.HeatLevel = 1
-        Return ctx
+        Return w.TakeOn(w.Entry("Ranger"))
     End Function
 
     ''' <summary>Starts the state on the victim and ticks the character until the state has passed the given level and ended.</summary>

@@ -19,7 +19,6 @@ Public Class FlightTests
             w.StartMod()
             StandIn.RunFrames(5)
             Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
-            ModWorld.GiveMaxHealth(ctx)
             Dim st As EntityState = StandIn.GetState(GTA.Game.Player.Character.Handle)
             ModWorld.RunCharacter(ctx, 30)
             Assert.False(ctx.IsActive2)

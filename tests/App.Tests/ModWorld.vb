@@ -94,17 +94,6 @@ Friend NotInheritable Class ModWorld
         Return context
     End Function
 
-    ''' <summary>
-    ''' No file gives PedSettings.FlightMode (the player's MaxHealth) an ini key, so the character's
-    ''' constructor set MaxHealth 0 and then Health = MaxHealth killed the player: given here as a loader
-    ''' would have, and the player as that constructor would have left it.
-    ''' </summary>
-    Public Shared Sub GiveMaxHealth(context As App.PedBehaviorScript.PedContext)
-        context.Config.FlightMode = 200
-        GTA.Game.Player.Character.MaxHealth = context.Config.FlightMode
-        GTA.Native.Function.Call(GTA.Native.Hash.RESURRECT_PED, GTA.Game.Player.Character)
-    End Sub
-
     ''' <summary>Runs frames until the condition holds (at most the given number).</summary>
     Public Shared Function RunUntil(frames As Integer, condition As Func(Of Boolean)) As Boolean
         For i As Integer = 1 To frames

@@ -45,7 +45,6 @@ Public Class RailgunTests
             StandIn.RunFrames(5)
             Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
             Dim player As Ped = GTA.Game.Player.Character
-            ModWorld.GiveMaxHealth(ctx)
             ' The option and its limits have no ini key in any file: given as a loader would have.
             SetField(w, "IsDebugMode", True)
             SetField(w, "PedLimit", 2)

@@ -109,7 +109,6 @@ Public Class RuntimeTests
             w.StartMod()
             StandIn.RunFrames(5)
             Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
-            ModWorld.GiveMaxHealth(ctx)
             StandIn.RunFrames(70)
             ctx.IsActive2 = True
             ActionInvoker.itl(ctx, False, False, ActionInvoker.ite)

@@ -21,11 +21,6 @@ Public Class SpecialAttackTests
             w.StartMod()
             StandIn.RunFrames(5)
             Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
-            ' No file gives these PedSettings an ini key; given here as the missing loader would have:
-            ' MaxHealth (FlightMode, the player stood up again), the blast's damage (OverlayIndex), the
-            ' character's damage scale (Altitude) and the force roll (RollRate ^ charge * HeatLevel).
-            ModWorld.GiveMaxHealth(ctx)
-            ctx.Config.OverlayIndex = 100 : ctx.Config.Altitude = 1 : ctx.Config.RollRate = 1 : ctx.Config.HeatLevel = 1
             Dim victim As Entity = ModWorld.Spawn(New Vector3(0, 1.5F, 0))
             Dim punch As App.PedBehaviorScript.PedContext.StateBase = DirectCast(GetType(App.PedBehaviorScript.PedContext).GetField("_groundPunchEffect", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(ctx), App.PedBehaviorScript.PedContext.StateBase)
 
@@ -39,7 +34,7 @@ Public Class SpecialAttackTests
             Assert.Equal(App.PedBehaviorScript.TSpecialAttack.melee_groundPunch, CType(punch.Index, App.PedBehaviorScript.TSpecialAttack))
             Assert.True(hit, "the ped's health drops")
             Assert.Equal(0, CInt(punch.Level)) ' the move ended itself
-            Assert.True(StandIn.GetState(victim.Handle).IsRagdoll)
+            Assert.True(ModWorld.Count("ragdoll ped #" & victim.Handle) > 0, "knocked down")
             Assert.True(ModWorld.Count("anim ped #" & GTA.Game.Player.Character.Handle & " #13486 #52344") > 0, "the slam clip")
             Assert.Null(StandIn.LastException)
         End Using
