@@ -230,6 +230,93 @@ Partial Public Class PedBehaviorScript
         End Enum
 
 
+        ' The constructor PedContext.New calls (PBS.25:323, Config = New PedSettings(Me)).
+        ''' <summary>
+        ''' Also builds the character's settings table (owner.ban) on the entry's ini, under the
+        ''' main menu: the variables the files reach by key, each loaded into its field (grab
+        ''' animation 22222 and movement mode 22254, written by the grab-style and movement-mode
+        ''' choices; the flight values that SyncFlightState writes back under 55204), and the two
+        ''' rows whose value those choices show (17676, 17722).
+        ''' </summary>
+        Public Sub New(owner As PedContext)
+            Me.Owner = owner
+            ' The values the moves read that no ini key loads. The context's own resets (max
+            ' health, damage scale, vision mode) stand for its character here.
+            FlightMode = owner.MaxHealth
+            FlightPhase = owner.MaxHealth
+            Altitude = owner.DamageScale
+            AltitudeTarget = owner.DamageScale
+            VisionMode = owner.VisionMode
+            ' The AI fighter's far bound to its victim: its tick's other distance bound, 200.
+            HitCount = 200
+            ' Factors of force, lift, dash, energy and launches, and the throw scales: neutral.
+            RollRate = 1.0 : HeatLevel = 1.0 : ClimbRate = 1.0 : GlowIntensity = 1.0 : GlideRate = 1.0
+            ScanRange = 1.0 : ScanStrength = 1.0 : Mass = 1.0 : HoldTime = 1.0 : RecoveryTime = 1.0
+            SprintMultiplier = 1.0 : StunTime = 1.0 : EvadeDistance = 1.0 : KnockbackForce = 1.0 : PushForce = 1.0
+            Weight = 1.0 : Inertia = 1.0
+            ' Speeds: the grab throw's cap 200; flight forward at the steering's top speed 80, to
+            ' the sides and up or down at 20 (UpdateSteering's 2 upward); the jump at a launch's
+            ' 15; a dash's force from 20, as UpdateSteering's sides, not growing (Drag 0).
+            Friction = 200.0
+            Sway = 80.0 : Fade = 20.0 : Blend = 20.0
+            WindResistance = 15.0
+            Lift = 20.0
+            ' Each move's hit: 25, the files' own hit on a ped beside a dash (25 x intensity); a
+            ' finisher's: 200, the files' fixed hit of a blast.
+            HeadIndex = 25 : TorsoIndex = 25 : LegsIndex = 25 : ArmsIndex = 25 : HandsIndex = 25
+            MaskIndex = 25 : PaletteIndex = 25 : TextureIndex = 25 : OverlayIndex = 25
+            AccessoryIndex = 25 : HairIndex = 25 : LayerIndex = 25 : HoverHeight = 25.0
+            FlapSpeed = 200.0 : FlapAmplitude = 200.0
+            ' -1 leaves the outfit as it is; the grab holds with one hand, the animator's own default.
+            HeadDrawable = CType(-1, Game.Animation.pedDrawableID) : ArmsDrawable = HeadDrawable
+            HeadTexture = HeadDrawable : ArmsTexture = HeadDrawable
+            GrabAnimation = Grabbing.GrabController.GrabAnimator.TGrabAnim.oneHand
+            Dim entry As Menu2.ModManager.ModEntry = DirectCast(owner._followTarget, Menu2.ModManager.ModEntry)
+            Dim table As New PedTracking.PedSystem.Entity2(CStr(entry.Title), DirectCast(MenuHandle, Menu.ScriptHost), DirectCast(entry.Config, IniStorage.IniFile))
+            owner.ban = table
+            table.AddVariable(TextTable.iaj(22222, TextTable.iag), "", GrabAnimation, PedTracking.PedSystem.Entity2.TVarType.integerVar, "")
+            table.AddVariable(TextTable.iaj(22254, TextTable.iag), "", MovementMode, PedTracking.PedSystem.Entity2.TVarType.integerVar, "")
+            Dim flight As String = TextTable.iaj(55204, TextTable.iag)
+            table.AddVariable(TextTable.iaj(68128, TextTable.iag), "", ThrustDirection, PedTracking.PedSystem.Entity2.TVarType.vector3Var, flight)
+            table.AddVariable(TextTable.iaj(68174, TextTable.iag), "", Velocity, PedTracking.PedSystem.Entity2.TVarType.vector3Var, flight)
+            table.AddVariable(TextTable.iaj(68222, TextTable.iag), "", TargetPosition, PedTracking.PedSystem.Entity2.TVarType.vector3Var, flight)
+            table.AddVariable(TextTable.iaj(68266, TextTable.iag), "", LandingPoint, PedTracking.PedSystem.Entity2.TVarType.vector3Var, flight)
+            table.AddVariable(TextTable.iaj(61084, TextTable.iag), "", ForwardSpeed, PedTracking.PedSystem.Entity2.TVarType.doubleVar, flight)
+            table.AddVariable(TextTable.iaj(61188, TextTable.iag), "", VerticalSpeed, PedTracking.PedSystem.Entity2.TVarType.doubleVar, flight)
+            table.AddVariable(TextTable.iaj(60988, TextTable.iag), "", Heading, PedTracking.PedSystem.Entity2.TVarType.doubleVar, flight)
+            table.AddVariable(TextTable.iaj(61388, TextTable.iag), "", Throttle, PedTracking.PedSystem.Entity2.TVarType.doubleVar, flight)
+            table.AddVariable(TextTable.iaj(61488, TextTable.iag), "", Elevation, PedTracking.PedSystem.Entity2.TVarType.doubleVar, flight)
+            table.AddVariable(TextTable.iaj(61296, TextTable.iag), "", TiltAngle, PedTracking.PedSystem.Entity2.TVarType.doubleVar, flight)
+            table.GetHost().AddItem(TextTable.iaj(17676, TextTable.iag), TextTable.iaj(17676, TextTable.iag), TextTable.GetText(CInt(GrabAnimation), TextTable.NumberTarget))
+            table.GetHost().AddItem(TextTable.iaj(17722, TextTable.iag), TextTable.iaj(17722, TextTable.iag), TextTable.GetText(CInt(MovementMode), TextTable.NumberTarget))
+        End Sub
+
+        ''' <summary>
+        ''' The way back: each variable of the table is read again from the entry's ini into its
+        ''' field, after a menu choice has saved the table or another context has saved the file.
+        ''' </summary>
+        Friend Sub ReloadTable()
+            Dim table As PedTracking.PedSystem.Entity2 = DirectCast(CType(Owner, PedContext).ban, PedTracking.PedSystem.Entity2)
+            GrabAnimation = CType(ReloadValue(table, 22222, ""), Grabbing.GrabController.GrabAnimator.TGrabAnim)
+            MovementMode = CType(ReloadValue(table, 22254, ""), PedContext.BlipTarget.TMode)
+            ThrustDirection = CType(ReloadValue(table, 68128, TextTable.iaj(55204, TextTable.iag)), Vector3)
+            Velocity = CType(ReloadValue(table, 68174, TextTable.iaj(55204, TextTable.iag)), Vector3)
+            TargetPosition = CType(ReloadValue(table, 68222, TextTable.iaj(55204, TextTable.iag)), Vector3)
+            LandingPoint = CType(ReloadValue(table, 68266, TextTable.iaj(55204, TextTable.iag)), Vector3)
+            ForwardSpeed = CDbl(ReloadValue(table, 61084, TextTable.iaj(55204, TextTable.iag)))
+            VerticalSpeed = CDbl(ReloadValue(table, 61188, TextTable.iaj(55204, TextTable.iag)))
+            Heading = CDbl(ReloadValue(table, 60988, TextTable.iaj(55204, TextTable.iag)))
+            Throttle = CDbl(ReloadValue(table, 61388, TextTable.iaj(55204, TextTable.iag)))
+            Elevation = CDbl(ReloadValue(table, 61488, TextTable.iaj(55204, TextTable.iag)))
+            TiltAngle = CDbl(ReloadValue(table, 61296, TextTable.iaj(55204, TextTable.iag)))
+        End Sub
+
+        Private Shared Function ReloadValue(table As PedTracking.PedSystem.Entity2, key As Integer, category As String) As Object
+            Dim item As PedTracking.PedSystem.Entity2.Element = table.FindVariable(TextTable.iaj(key, TextTable.iag), category, "")
+            item.LoadValue()
+            Return item.Value
+        End Function
+
         ''' <summary>
         ''' Copies the current flight values into the settings file and onto the owning ped's stored
         ''' data. Owner must be a PedContext whose _followTarget is a ModEntry, or the casts throw

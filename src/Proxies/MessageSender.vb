@@ -38,7 +38,7 @@ Friend NotInheritable Class MessageSender
     Friend Shared Refresh As Action(Of Object) = Show
     Friend Shared PedAccessor As Action(Of Object) = SendCall
     Friend Shared SendHandle As Action(Of Object) = SendCall
-    ' Close (SaveSelection) for a menu or for the menu of a settings table (SessionHandle is an Entity2: PBS.vb resolves it before ActionB) - app0
+    ' Close (SaveSelection) for a menu or for the menu of a settings table (SessionHandle is an Entity2: PBS.vb resolves it before ActionB)
     Friend Shared PrimaryRoute As Action(Of Object) = Sub(a)
                                                           If TypeOf a Is Global.PedTracking.PedSystem.Entity2 Then a = DirectCast(a, Global.PedTracking.PedSystem.Entity2).GetHost()
                                                           DirectCast(a, Global.Menu.ScriptHost).SaveSelection()
