@@ -167,8 +167,8 @@ Namespace App
                                 If CType(Context, PedContext).IsGrounded Then
                                     force *= 3.0
                                 End If
-                                ' IsLocked is cleared before the follow call and the launch, in
-                                ' both launch phases. The follow call gets False here and True at
+                                ' IsLocked is cleared before the hit and the launch, in both
+                                ' launch phases. The hit is medium here and strong (True) at
                                 ' Level 11.
                                 IsLocked = False
                                 FollowTasks.Invoke(Context, CType(HeldEntity, GTA.Entity), False, FollowTasks.Slot1)

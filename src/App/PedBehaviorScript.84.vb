@@ -145,8 +145,8 @@ Namespace App
                                 Dim count As Integer = DirectCast(DirectCast(Context, PedContext).Config, PedSettings).ArmsIndex
                                 ' Fleeing triples the force and raises the count by half.
                                 ' ArmsIndex 4 becomes igt(6.0), truncated by Fix. Clearing
-                                ' IsLocked sends fleeing throws to the jhy call instead of a hit
-                                ' sound.
+                                ' IsLocked sends fleeing throws to the jhy call (the strong hit)
+                                ' instead of the basic sound.
                                 If IsFleeing Then
                                     force = 3.0
                                     count = CInt(Fix(MathUtil2.igt(count * 1.5, MathUtil2.ign)))

@@ -145,8 +145,8 @@ Namespace App
                                     damage = CInt(MathUtil2.igt(damage * 1.5, MathUtil2.ign))
                                     IsLocked = False
                                 End If
-                                ' Exactly one of the three branches runs: basic sound, follow
-                                ' task, or medium sound.
+                                ' Exactly one of the three branches runs: basic sound, the hit
+                                ' (effect and strong sound), or medium sound.
                                 If IsLocked Then
                                     ApplyHitSound(Context, PedContext.TPunchHitSound.basic)
                                 ElseIf IsFleeing Then

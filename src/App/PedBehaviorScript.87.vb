@@ -157,7 +157,7 @@ Namespace App
                             End If
 
                             ' Because IsLocked was just cleared when fleeing, a fleeing hit never
-                            ' plays the basic sound; it starts the follow task and plays no sound.
+                            ' plays the basic sound; it plays the hit effect and the strong sound.
                             If IsLocked Then
                                 PlayHitSound(Context, PedContext.TPunchHitSound.basic)
                             ElseIf IsFleeing Then

@@ -117,7 +117,7 @@ Partial Public Class PedBehaviorScript
                                 IsLocked = False
                             End If
                             ' IsLocked was just cleared when fleeing, so a fleeing knockdown
-                            ' always takes the Follow branch and plays no hit sound.
+                            ' always takes the hit branch (effect and strong sound).
                             If IsLocked Then
                                 CType(Context, PedContext).PlayHitSound(TPunchHitSound.basic)
                             ElseIf IsFleeing Then

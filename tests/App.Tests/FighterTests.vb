@@ -137,6 +137,8 @@ Public Class FighterTests
             Assert.True(ModWorld.RunUntil(60, Function() StandIn.GetState(other.Handle).Health < health), "the victim's health drops")
             Assert.True(StandIn.GetState(other.Handle).IsRagdoll)
             Assert.True(ModWorld.Count("ragdoll ped #" & other.Handle) > 0 AndAlso ModWorld.Count("on ped #" & other.Handle & " bone") > 0, "ragdoll and the hit's particles")
+            ' The dash started the punch (IsFleeing, UpdateAgent), so it lands through ApplyPunchHit: the hit's effect on the fighter.
+            Assert.Equal(1, ModWorld.Count("particle looped #20754 #52928 on ped #" & fighter.Handle))
             Assert.True(ModWorld.RunUntil(60, Function() melee().Level = 0), "the punch ends itself")
             Assert.Null(StandIn.LastException)
         End Using
