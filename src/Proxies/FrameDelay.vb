@@ -13,7 +13,7 @@ Friend NotInheritable Class FrameDelay
     Friend Shared WaitHandler As Action(Of Object, Double) = _Wait
     Friend Shared jjr As Action(Of Object, Double) = _Wait
     Friend Shared jkc As Action(Of Object, Double) = _Wait
-    Friend Shared jkd As Action(Of Object, Double) = _Wait
+    Friend Shared jkd As Action(Of Object, Double) = Sub(o, v) DirectCast(o, App.PedBehaviorScript.PedContext).PlayCelebration(v)
 
     Friend Shared Sub Apply(o As Object, value As Double, slot As Action(Of Object, Double))
         slot(o, value)
