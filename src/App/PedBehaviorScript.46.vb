@@ -100,7 +100,7 @@ Partial Public Class PedBehaviorScript
             AnimationPlayer.Stop(DirectCast(Target, Ped), HashLookup.GetString(13424, HashLookup.StringTable), HashLookup.GetString(53800, HashLookup.StringTable), blendSpeed, AnimationPlayer.StopOp)
             ElapsedTime = 0
             IsDone = True
-            FrameDelay.Wait(Me, 8, FrameDelay.WaitOp)
+            FrameDelay.Wait(Me, 8, FrameDelay.PlayIntroAnimationOp)
         End Sub
         Friend Function CanAct() As Boolean
             Return IsGrounded3 And IsPaused

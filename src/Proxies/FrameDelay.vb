@@ -9,7 +9,8 @@ Friend NotInheritable Class FrameDelay
     Friend Shared Function Wait() As Action(Of Object, Double)
         Return _Wait
     End Function
-    Friend Shared WaitOp As Action(Of Object, Double) = _Wait
+    Friend Shared WaitOp As Action(Of Object, Double) = jkb
+    Friend Shared PlayIntroAnimationOp As Action(Of Object, Double) = _Wait
     Friend Shared WaitHandler As Action(Of Object, Double) = _Wait
     Friend Shared jjr As Action(Of Object, Double) = _Wait
     Friend Shared jkc As Action(Of Object, Double) = _Wait
