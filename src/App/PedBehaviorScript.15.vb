@@ -242,7 +242,7 @@ Namespace App
         ''' This returns the unit direction from the camera to OriginPoint, the same value as
         ''' aimDirection.
         ''' </summary>
-        Private Shared Function ComputeGroundPoint() As Vector3
+        Friend Shared Function ComputeGroundPoint() As Vector3
             Return Vector3.Normalize(OriginPoint - GameplayCamera.Position)
         End Function
     End Class

@@ -39,7 +39,7 @@ Friend NotInheritable Class VectorFactory
     Friend Shared ThirdVector As Func(Of GTA.Math.Vector3) = SideOp
     Friend Shared Slot1 As Func(Of GTA.Math.Vector3) = SideOp
     Friend Shared ilu As Func(Of GTA.Math.Vector3) = SideOp
-    Friend Shared ily As Func(Of GTA.Math.Vector3) = SideOp
+    Friend Shared ily As Func(Of GTA.Math.Vector3) = Function() App.PedBehaviorScript.ComputeGroundPoint()
     Friend Shared VecC As Func(Of GTA.Math.Vector3) = SideOp
     Friend Shared Down As Func(Of GTA.Math.Vector3) = Function() GTA.Math.Vector3.WorldDown
     Friend Shared DownOp As Func(Of GTA.Math.Vector3) = Down
