@@ -2,7 +2,7 @@
 Friend NotInheritable Class ObjectChecks
     Friend Shared GetStateCall As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Entity).FreezePosition
     Friend Shared CheckCall As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Entity).IsAlive
-    Friend Shared iof As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu2.ModManager.ModEntry).ShouldRender()
+    Friend Shared iof As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Menu2.ModManager.ModEntry).PollInput()
     Friend Shared Key As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Entity).IsAttached()
     Friend Shared IsVisible As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Entity).IsVisible
     Friend Shared ion As Func(Of Object, Boolean) = Function(a) CType(a, GTA.Camera).IsShaking
