@@ -9,11 +9,12 @@ Friend NotInheritable Class FrameDelay
     Friend Shared Function Wait() As Action(Of Object, Double)
         Return _Wait
     End Function
-    Friend Shared WaitOp As Action(Of Object, Double) = _Wait
+    Friend Shared WaitOp As Action(Of Object, Double) = jkb
+    Friend Shared PlayIntroAnimationOp As Action(Of Object, Double) = _Wait
     Friend Shared WaitHandler As Action(Of Object, Double) = _Wait
     Friend Shared jjr As Action(Of Object, Double) = _Wait
     Friend Shared jkc As Action(Of Object, Double) = _Wait
-    Friend Shared jkd As Action(Of Object, Double) = _Wait
+    Friend Shared jkd As Action(Of Object, Double) = Sub(o, v) DirectCast(o, App.PedBehaviorScript.PedContext).PlayCelebration(v)
 
     Friend Shared Sub Apply(o As Object, value As Double, slot As Action(Of Object, Double))
         slot(o, value)
