@@ -20,8 +20,8 @@ Public Class MeleeTests
 
     ''' <summary>
     ''' Grab: the character's pick-up (its entry UpdateTarget, which nothing in the files calls: the test
-    ''' stands for the missing input; the head rip-off asks the same pick-up itself) runs its BehaviorTimer, which hands the downed ped to the grab controller; under the
-    ''' character's own tick the controller plays its grab clip, then carries the ped in the hand
+    ''' stands for the missing input; the head rip-off asks the same pick-up itself) runs its
+    ''' BehaviorTimer, which hands the downed ped to the grab controller; under the character's own tick the controller plays its grab clip, then carries the ped in the hand
     ''' (attached to the controller's hand prop on the character). Its throw (the controller's move to
     ''' a point, GrabTests) is asked for only by the rip-offs' throws, which nothing in the files starts.
     ''' </summary>
