@@ -17,12 +17,9 @@ Public Class FighterTests
     <Fact>
     Public Sub ThePresetSpawnsAsAFighterThatGoesForThePlayer()
         Using w As New ModWorld()
-            w.WritePreset("s_m_y_ranger_01")
-            w.StartMod()
-            StandIn.RunFrames(5)
+            Dim state As App.PedBehaviorScript.AttackState = NewFighter(w)
             Dim player As Ped = GTA.Game.Player.Character
             Dim crowds = DirectCast(w.Field("ActiveModelHandle"), PedTracking.PedSystem.Crowds)
-            Dim state As New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), player.Position + New Vector3(30, 0, 50))
             Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
             Dim fighter = DirectCast(ctx.Target, Ped)
             state.Source = player
@@ -55,21 +52,10 @@ Public Class FighterTests
     <Fact>
     Public Sub AFollowerFighterTakesAPedNearThePlayerAsItsVictimAndStartsItsAttack()
         Using w As New ModWorld()
-            w.WritePreset("s_m_y_ranger_01")
-            w.StartMod()
-            StandIn.RunFrames(5)
-            Dim player As Ped = GTA.Game.Player.Character
-            Dim crowds = DirectCast(w.Field("ActiveModelHandle"), PedTracking.PedSystem.Crowds)
-            Dim state As New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), player.Position + New Vector3(30, 0, 50))
+            Dim state As App.PedBehaviorScript.AttackState = NewFighter(w)
             Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
             Dim fighter = DirectCast(ctx.Target, Ped)
-            state.LastEntity = player
-            ctx.IsTracking = True
-            DirectCast(w.Field("PendingItems"), List(Of App.PedBehaviorScript.PedContext)).Add(ctx)
-            state.ComboCount = 1
-            ctx.CrowdMember = GroupAssigner.Assign(crowds, fighter, GroupAssigner.AsFollower)
-            Dim other As Ped = ModWorld.Spawn(New Vector3(4, 0, 0))
-            other.Task.FightAgainst(player) ' a ped attacking the player, near it: the ally crowd's pick
+            Dim other As Ped = FollowNearAFoe(w, state)
 
             Dim aim = GetType(App.PedBehaviorScript.AttackState).GetField("Aim", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             Assert.True(ModWorld.RunUntil(295, Function() CByte(aim.GetValue(state)) = 2), "the fighter starts its attack")
@@ -90,21 +76,10 @@ Public Class FighterTests
     <Fact>
     Public Sub TheFightersAttackHitsItsVictim()
         Using w As New ModWorld()
-            w.WritePreset("s_m_y_ranger_01", "[#51128]", "#96248=True", "[#51738]", "#96248=True")
-            w.StartMod()
-            StandIn.RunFrames(5)
-            Dim player As Ped = GTA.Game.Player.Character
-            Dim crowds = DirectCast(w.Field("ActiveModelHandle"), PedTracking.PedSystem.Crowds)
-            Dim state As New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), player.Position + New Vector3(30, 0, 50))
+            Dim state As App.PedBehaviorScript.AttackState = NewFighter(w, "[#51128]", "#96248=True", "[#51738]", "#96248=True")
             Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
             Dim fighter = DirectCast(ctx.Target, Ped)
-            state.LastEntity = player
-            ctx.IsTracking = True
-            DirectCast(w.Field("PendingItems"), List(Of App.PedBehaviorScript.PedContext)).Add(ctx)
-            state.ComboCount = 1
-            ctx.CrowdMember = GroupAssigner.Assign(crowds, fighter, GroupAssigner.AsFollower)
-            Dim other As Ped = ModWorld.Spawn(New Vector3(4, 0, 0))
-            other.Task.FightAgainst(player)
+            Dim other As Ped = FollowNearAFoe(w, state)
             Dim anchor2 = GetType(App.PedBehaviorScript.PedContext).GetField("Anchor2", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             Dim melee As Func(Of App.PedBehaviorScript.PedContext.StateBase) = Function() DirectCast(anchor2.GetValue(ctx), App.PedBehaviorScript.PedContext.StateBase)
 
@@ -130,12 +105,9 @@ Public Class FighterTests
     <Fact>
     Public Sub TheFightersDeathRemovesItsBlipAndFadesItOut()
         Using w As New ModWorld()
-            w.WritePreset("s_m_y_ranger_01")
-            w.StartMod()
-            StandIn.RunFrames(5)
+            Dim state As App.PedBehaviorScript.AttackState = NewFighter(w)
             Dim player As Ped = GTA.Game.Player.Character
             Dim crowds = DirectCast(w.Field("ActiveModelHandle"), PedTracking.PedSystem.Crowds)
-            Dim state As New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), player.Position + New Vector3(30, 0, 50))
             Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
             Dim fighter = DirectCast(ctx.Target, Ped)
             ' The stand-in does not make a created ped a mission entity as the game does, so the test does.
@@ -159,4 +131,30 @@ Public Class FighterTests
             Assert.Null(StandIn.LastException)
         End Using
     End Sub
+
+    ''' <summary>The preset (with the given lines) as a fighter 50 up and 30 away from the player, as BuildEntry builds it.</summary>
+    Private Shared Function NewFighter(w As ModWorld, ParamArray lines As String()) As App.PedBehaviorScript.AttackState
+        w.WritePreset("s_m_y_ranger_01", lines)
+        w.StartMod()
+        StandIn.RunFrames(5)
+        Dim crowds = DirectCast(w.Field("ActiveModelHandle"), PedTracking.PedSystem.Crowds)
+        Return New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), GTA.Game.Player.Character.Position + New Vector3(30, 0, 50))
+    End Function
+
+    ''' <summary>
+    ''' BuildEntry's first branch (a follower: LastEntity the player, PendingItems, the crowds' ally side), and a
+    ''' ped attacking the player near it, the ally crowd's pick, which it returns.
+    ''' </summary>
+    Private Shared Function FollowNearAFoe(w As ModWorld, state As App.PedBehaviorScript.AttackState) As Ped
+        Dim player As Ped = GTA.Game.Player.Character
+        Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
+        state.LastEntity = player
+        ctx.IsTracking = True
+        DirectCast(w.Field("PendingItems"), List(Of App.PedBehaviorScript.PedContext)).Add(ctx)
+        state.ComboCount = 1
+        ctx.CrowdMember = GroupAssigner.Assign(DirectCast(w.Field("ActiveModelHandle"), PedTracking.PedSystem.Crowds), DirectCast(ctx.Target, Ped), GroupAssigner.AsFollower)
+        Dim other As Ped = ModWorld.Spawn(New Vector3(4, 0, 0))
+        other.Task.FightAgainst(player)
+        Return other
+    End Function
 End Class
