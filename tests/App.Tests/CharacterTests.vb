@@ -1,6 +1,7 @@
 Imports System.Collections.Generic
 Imports System.Windows.Forms
 Imports GTA
+Imports GTA.Native
 Imports Xunit
 
 ''' <summary>
@@ -57,6 +58,21 @@ Public Class CharacterTests
             ScriptCalls.Run(ctx, ScriptCalls.Target06)
             ScriptBinder.Attach(ctx, ScriptBinder.Attachment)
             Assert.Contains(punch, DirectCast(GetType(App.PedBehaviorScript.PedContext).GetField("Entries", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ctx), List(Of App.PedBehaviorScript.PedContext.StateBase)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnIdleCharacterHoldsItsPose()
+        Using w As New ModWorld()
+            w.WritePreset("s_m_y_ranger_01")
+            w.StartMod()
+            StandIn.RunFrames(5)
+            Dim ctx As App.PedBehaviorScript.PedContext = w.TakeOn(w.Entry("Ranger"))
+            ModWorld.RunCharacter(ctx, 60)
+            ' The upper-body pose (UpdateFlightPose) starts once, and the timed check that follows it in
+            ' the same tick steps the pose rather than stopping every flight clip.
+            Assert.Equal(1, ModWorld.Count("#13128 #52462 duration"))
+            Assert.True([Function].Call(Of Boolean)(Hash.IS_ENTITY_PLAYING_ANIM, GTA.Game.Player.Character, "#13128", "#52462", 3))
         End Using
     End Sub
 
