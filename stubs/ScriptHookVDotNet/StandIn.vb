@@ -63,10 +63,17 @@ Namespace GTA
         Public Speed As Single
         Public HasCollided As Boolean
         Public IsPlayer As Boolean
-        Public IsMale As Boolean = True
         Public Dimensions As Vector3
         Public MoveTarget As Vector3?
         Public MoveSpeed As Single
+
+        ''' <summary>As the game tells it: the sex in the second part of the ped model's name (a_f_..., mp_f_... female; _m_ male); a model of no known name stands male.</summary>
+        Public ReadOnly Property IsMale As Boolean
+            Get
+                Dim parts As String() = Model.Describe(ModelHash).Split("_"c)
+                Return parts.Length < 2 OrElse Not String.Equals(parts(1), "f", StringComparison.OrdinalIgnoreCase)
+            End Get
+        End Property
 
         Public ReadOnly Property IsRagdoll As Boolean
             Get

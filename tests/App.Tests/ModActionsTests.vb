@@ -88,12 +88,14 @@ Public Class ModActionsTests
 
     ''' <summary>
     ''' The developer spawn (its gate, TryStartup, always passes): Ctrl + NumPad0 spawns a ped of the
-    ''' nearby male bystander's model ahead of the player, 10 m up, with a task of its own.
+    ''' nearby male bystander's model (a nearer female one is passed over) ahead of the player, 10 m
+    ''' up, with a task of its own.
     ''' </summary>
     <Fact>
     Public Sub CtrlNumPad0SpawnsACopyOfABystander()
         w.StartMod()
-        Dim bystander As Ped = ModWorld.Spawn(New Vector3(3, 12, 0))
+        World.CreatePed(New Model("a_f_y_tourist_01"), GTA.Game.Player.Character.Position + New Vector3(3, 4, 0))
+        Dim bystander As Ped = World.CreatePed(New Model("a_m_m_business_01"), GTA.Game.Player.Character.Position + New Vector3(0, 9, 0))
         StandIn.RunFrames(5)
         Dim before As Integer = StandIn.AllStates().Count
         StandIn.KeyDown(Keys.ControlKey)
