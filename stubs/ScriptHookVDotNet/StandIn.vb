@@ -36,7 +36,7 @@ Namespace GTA
         Public AnimPhase As Single
         ''' <summary>The ped's secondary-task anim (flag 32, e.g. upper body): it plays beside the main one, not over it.</summary>
         Public Upper As EntityState
-        ''' <summary>The main anim that a new one replaced: it blends out (still playing) until FadeUntil, as in the game.</summary>
+        ''' <summary>The anim (main or secondary) that a new one replaced: it blends out (still playing) until FadeUntil, as in the game.</summary>
         Public Fading As EntityState
         Public FadeUntil As Integer
         Public Visible As Boolean = True
@@ -483,9 +483,13 @@ Namespace GTA
             Log("anim", EntityLabel(e.Handle) & " " & dict & " " & name & " duration " & duration & " flags " & flags)
         End Sub
 
-        ''' <summary>Which of the ped's anims (main or secondary) plays dict/name: the secondary one if it does, else the main one.</summary>
+        ''' <summary>Which of the ped's anims plays dict/name: the secondary one, the main one, then either one blending out; else the main one.</summary>
         Public Shared Function AnimOf(e As EntityState, dict As String, name As String) As EntityState
-            Return If(e IsNot Nothing AndAlso IsPlayingAnim(e.Upper, dict, name), e.Upper, If(e IsNot Nothing AndAlso Not IsPlayingAnim(e, dict, name) AndAlso IsPlayingAnim(e.Fading, dict, name), e.Fading, e))
+            If e Is Nothing Then Return Nothing
+            For Each s As EntityState In {e.Upper, e, If(e.Upper Is Nothing, Nothing, e.Upper.Fading), e.Fading}
+                If IsPlayingAnim(s, dict, name) Then Return s
+            Next
+            Return e
         End Function
 
         Public Shared Sub StopAnim(e As EntityState)
