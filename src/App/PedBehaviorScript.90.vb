@@ -1714,7 +1714,7 @@ L21:
                     GoTo L242
 L22:
 L23:
-                    propExists = ActionCheck.Check(DirectCast(Context, PedContext)._prop, ActionCheck.ExistsOp)
+                    propExists = ActionCheck.Check(DirectCast(Context, PedContext).Prop, ActionCheck.ExistsOp)
                     state = 304
                     If GetState() Is Nothing Then Continue While
                     GoTo L0
@@ -2238,9 +2238,9 @@ L179:
                     state = 13
                     Continue While
 L180:
-                    propObj = DirectCast(Context, PedContext)._prop
+                    propObj = DirectCast(Context, PedContext).Prop
                     pos = EntityPosition.Get(DirectCast(Context, PedContext).CachedEntity, EntityPosition.PositionOp)
-                    ' Turns the prop using the cached entity's position and the value 25. This is
+                    ' Starts the context's jump to a point 25 around the cached entity. This is
                     ' reached only when the target is far from the cached entity.
                     EntityActions.Apply(propObj, RotationFactory.Around(pos, 25.0F, RotationFactory.AroundOp), EntityActions.RotationOp)
                     state = 223
@@ -2297,7 +2297,7 @@ L194:
                     Continue While
 L195:
 L196:
-                    If ActionCheck.Check(DirectCast(Context, PedContext)._prop, ActionCheck.ExistsOp) Then GoTo L201
+                    If ActionCheck.Check(DirectCast(Context, PedContext).Prop, ActionCheck.ExistsOp) Then GoTo L201
                     state = 365
                     If GetState() Is Nothing Then Continue While
                     GoTo L0
@@ -2326,8 +2326,8 @@ L200:
 ' compute the value themselves jump straight to the second label, so the first label's value must
 ' stay the opposite of the computed test.
 L201:
-                    ' With no prop, or with a cached entity that does not exist, the target is
-                    ' never treated as far away.
+                    ' While a jump is under way, or with a cached entity that does not exist, the
+                    ' target is never treated as far away.
                     farResult = False
 L202:
                     isFarAway = farResult

@@ -66,6 +66,14 @@ Namespace App
             Public IsPrimaryMarker As Boolean
             Public IsSecondaryMarker As Boolean
 
+            ' The fighter's tracker (PBS.90) reads the context's jump to a point (its PedWatcher)
+            ' under this name: whether a jump is under way, and the start of one near its victim.
+            Friend ReadOnly Property Prop As Object
+                Get
+                    Return Watcher
+                End Get
+            End Property
+
             ' Read by the target finder (PBS.15).
             Partial Public Class AimTask
                 Public ReadOnly Property IsHolding As Boolean

@@ -14,7 +14,7 @@ Friend NotInheritable Class ActionCheck
     Friend Shared Target02 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript).HasArchiveHandle()
     Friend Shared MapCheck As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext.AimTask).IsTimerActive()
     Friend Shared DataCheck As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Grabbing.GrabController).IsIdle()
-    Friend Shared ExistsOp As Func(Of Object, Boolean) = Function(a) GTA.Entity.Exists(CType(a, GTA.Entity))
+    Friend Shared ExistsOp As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext.PedWatcher).IsActive()
     Friend Shared ActiveOp As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.App.PedBehaviorScript.PedContext).HasActiveEntry()
     Friend Shared CheckSlot2 As Func(Of Object, Boolean) = Function(a) DirectCast(a, Global.Grabbing.GrabController).IsIdle()
     Friend Shared IsDisabled As Func(Of Object, Boolean) = Function(a) Microsoft.VisualBasic.Information.IsNothing(a)

@@ -10,7 +10,7 @@ Friend NotInheritable Class EntityActions
     Friend Shared AimAtOp As Action(Of Object, GTA.Math.Vector3) = Sub(t As Object, v As GTA.Math.Vector3) DirectCast(t, GTA.Tasks).AimAt(v, -1)
     Friend Shared LookAtOp As Action(Of Object, GTA.Math.Vector3) = Sub(t As Object, v As GTA.Math.Vector3) DirectCast(t, GTA.Tasks).LookAt(v)
     Friend Shared MoveCall As Action(Of Object, GTA.Math.Vector3) = Sub(e As Object, v As GTA.Math.Vector3) DirectCast(e, GTA.Entity).Position = v
-    Friend Shared RotationOp As Action(Of Object, GTA.Math.Vector3) = MoveCall
+    Friend Shared RotationOp As Action(Of Object, GTA.Math.Vector3) = Sub(w As Object, v As GTA.Math.Vector3) DirectCast(w, App.PedBehaviorScript.PedContext.PedWatcher).UpdatePosition(v)
     Friend Shared OpB As Action(Of Object, GTA.Math.Vector3) = izg
     Friend Shared AddForce As Action(Of Object, GTA.Math.Vector3) = izm
     Friend Shared ApplyTarget As Action(Of Object, GTA.Math.Vector3) = izm

@@ -98,6 +98,30 @@ Public Class FighterTests
         End Using
     End Sub
     ''' <summary>
+    ''' A victim farther than HitCount (200) from the fighter: the tracker's far branch starts the context's
+    ''' jump to a point 25 around it (Prop, the context's PedWatcher) and ends each tick while the jump is
+    ''' under way; the jump's first stage runs on to its second (the glow on seven bones), with no notice.
+    ''' </summary>
+    <Fact>
+    Public Sub AFighterWhoseVictimIsFarAwayJumpsTowardIt()
+        Using w As New ModWorld()
+            Dim state As App.PedBehaviorScript.AttackState = NewFighter(w)
+            Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
+            Dim fighter = DirectCast(ctx.Target, Ped)
+            Dim other As Ped = FollowNearAFoe(w, state)
+            Dim aim = GetType(App.PedBehaviorScript.AttackState).GetField("Aim", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Assert.True(ModWorld.RunUntil(295, Function() CByte(aim.GetValue(state)) = 2), "the fighter reaches its victim")
+
+            other.Position = GTA.Game.Player.Character.Position + New Vector3(250, 0, 0)
+            StandIn.RunFrames(60)
+            Assert.True(DirectCast(ctx.Prop, App.PedBehaviorScript.PedContext.PedWatcher).IsActive(), "the jump is under way")
+            Assert.Equal(7, ModWorld.Count("particle looped #12796 #20560 on ped #" & fighter.Handle))
+            Assert.Equal(0, ModWorld.Count("#21038"))
+            Assert.Null(StandIn.LastException)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The fighter's death: its tracker's tick (RunBehaviorTick, state 278) calls AttackState.remove, which removes
     ''' its blip, hands the ped back to the game after 10 s (EntityFader = Game.Animation.DeleteAfter, not deleting) and
     ''' releases its context; the tick then throws the hidden message OnTick drops the tracker on, silently.
