@@ -57,8 +57,7 @@ Public Class FighterTests
             Dim fighter = DirectCast(ctx.Target, Ped)
             Dim other As Ped = FollowNearAFoe(w, state)
 
-            Dim aim = GetType(App.PedBehaviorScript.AttackState).GetField("Aim", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            Assert.True(ModWorld.RunUntil(295, Function() CByte(aim.GetValue(state)) = 2), "the fighter starts its attack")
+            Assert.True(RunToAttack(state), "the fighter starts its attack")
             Assert.Equal(other.Handle, DirectCast(ctx.CachedEntity, Entity).Handle)
             Assert.True(fighter.Position.DistanceTo(other.Position) < 3, "at its victim")
             Assert.Equal(App.PedBehaviorScript.TSpecialAttack.none, CType(ctx.SpecialAttack, App.PedBehaviorScript.TSpecialAttack))
@@ -97,6 +96,7 @@ Public Class FighterTests
             Assert.Null(StandIn.LastException)
         End Using
     End Sub
+
     ''' <summary>
     ''' A victim farther than HitCount (200) from the fighter: the tracker's far branch starts the context's
     ''' jump to a point 25 around it (Prop, the context's PedWatcher) and ends each tick while the jump is
@@ -109,8 +109,7 @@ Public Class FighterTests
             Dim ctx = DirectCast(state.Context, App.PedBehaviorScript.PedContext)
             Dim fighter = DirectCast(ctx.Target, Ped)
             Dim other As Ped = FollowNearAFoe(w, state)
-            Dim aim = GetType(App.PedBehaviorScript.AttackState).GetField("Aim", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            Assert.True(ModWorld.RunUntil(295, Function() CByte(aim.GetValue(state)) = 2), "the fighter reaches its victim")
+            Assert.True(RunToAttack(state), "the fighter reaches its victim")
 
             other.Position = GTA.Game.Player.Character.Position + New Vector3(250, 0, 0)
             StandIn.RunFrames(60)
@@ -163,6 +162,12 @@ Public Class FighterTests
         StandIn.RunFrames(5)
         Dim crowds = DirectCast(w.Field("ActiveModelHandle"), PedTracking.PedSystem.Crowds)
         Return New App.PedBehaviorScript.AttackState(w.Entry("Ranger"), crowds, DirectCast(w.Field("DefaultProfile"), Global.Game.Animation.AttackProfile), GTA.Game.Player.Character.Position + New Vector3(30, 0, 50))
+    End Function
+
+    ''' <summary>Runs frames until the fighter starts its attack on its victim (Aim 2), at most 295.</summary>
+    Private Shared Function RunToAttack(state As App.PedBehaviorScript.AttackState) As Boolean
+        Dim aim = GetType(App.PedBehaviorScript.AttackState).GetField("Aim", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Return ModWorld.RunUntil(295, Function() CByte(aim.GetValue(state)) = 2)
     End Function
 
     ''' <summary>
