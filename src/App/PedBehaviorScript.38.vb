@@ -67,7 +67,7 @@ Partial Public Class PedBehaviorScript
                     If shouldMove Then
                         Offset2 = VectorMath.iyt(VectorOps.isl(waypoint, PositionReader.iib(Target, PositionReader.iht), VectorOps.isk), VectorMath.iyo)
 
-                        If Level = 4 OrElse Level = 6 Then
+                        If Level = 4 OrElse Level = 5 OrElse Level = 6 Then
                             Dim speed As Double = 140
                             If Level = 5 Then
                                 speed = 50
