@@ -59,6 +59,7 @@ Namespace App
                         ' armed. After 1500 ms it is finished.
                         If TimeSpanMath.GetMilliseconds(elapsed, TimeSpanMath.GetMillisecondsHandle) > 1500.0 Then
                             PromptApi.Finish(Me, PromptApi.FinishHandle)
+                            Return
                         End If
                         ' Keeps requesting the fall animation until it is reported as playing, and
                         ' only then advances to stage 2.
