@@ -200,7 +200,10 @@ Namespace App
                 ' The per-tick heading change is amplified and clamped to ±45. For example, a
                 ' change of 5 gives 20, and 15 gives 60, which clamps to 45. Turn then eases 10%
                 ' toward that target.
-                Dim targetTurn As Double = MathUtil.Invoke(-45.0, MathUtil.Invoke(45.0, (LastHeading - heading) * turnGain, MathUtil.Min), MathUtil.Max) * turnScale
+                Dim headingDelta As Double = LastHeading - heading
+                If headingDelta > 180.0 Then headingDelta -= 360.0
+                If headingDelta < -180.0 Then headingDelta += 360.0
+                Dim targetTurn As Double = MathUtil.Invoke(-45.0, MathUtil.Invoke(45.0, headingDelta * turnGain, MathUtil.Min), MathUtil.Max) * turnScale
                 Turn += (targetTurn - Turn) * 0.1
                 flatVelocity.Y = CSng(Turn)
                 ' Stored after use, so the next tick measures only one tick's heading change.
