@@ -34,9 +34,10 @@ Namespace App
                 End If
 
                 If counting Then
-                    ' Counter is a Byte, so at 255 the next CByte(Counter + 1) throws
-                    ' OverflowException.
-                    Counter = CByte(Counter + 1)
+                    ' Counter is a Byte, so it stays at 255 once it gets there.
+                    If Counter < Byte.MaxValue Then
+                        Counter = CByte(Counter + 1)
+                    End If
                     ' From the second consecutive count on, the 500 ms window restarts and
                     ' HasTarget is set. ApplyBehavior plays the sound once for that flag and then
                     ' clears it.
