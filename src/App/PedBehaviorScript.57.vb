@@ -15,7 +15,7 @@ Namespace App
                         If Level <> 0 Then Return
                         If Not VectorCompare.jfr(o, New Vector3(), VectorCompare.jfp) Then Return
                         If GetCurrent() Is Nothing Then Exit Do
-                    Loop
+                    Loop While False
 
                     If ActionCheck.jev(Parent, ActionCheck.jeb) Then Return
 
