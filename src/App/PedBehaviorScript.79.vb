@@ -45,7 +45,7 @@ Namespace App
                         IsFleeing = False
                         IsInterrupted = False
                         HeldEntity = target
-                        Offset = New GTA.Math.Vector3()
+                        Me.Offset = New GTA.Math.Vector3()
                         CType(Context, PedContext).IsStarted = True
                         ' Level 1 resets this again before level 2 begins, so time spent in level
                         ' 1 does not count against the 2000 ms limit.

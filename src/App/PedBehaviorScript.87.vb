@@ -267,7 +267,7 @@ Namespace App
                         HeldEntity = entity
                         IsFleeing = False
                         IsInterrupted = False
-                        Offset = Nothing
+                        Me.Offset = Nothing
                         _hitTime = ClockHelper.GetNow(ClockHelper.GetNowProc)
                     End If
                 End Sub
