@@ -76,6 +76,7 @@ Namespace App
                         ' Ends only once SpecialAttacks holds as many entries as available; a draw
                         ' that hits an entry already taken is simply drawn again, so the result is
                         ' a random ordering of every available attack.
+                        available = New List(Of TSpecialAttack)(New HashSet(Of TSpecialAttack)(available))
                         Do While SpecialAttacks.Count <> available.Count AndAlso available.Count > 0
                             Dim index As Integer = ArrayHelper.NextValue(PedBehaviorScript.ChannelHandle, 0, available.Count, ArrayHelper.Handler)
                             If Not SpecialAttacks.Contains(available(index)) Then
