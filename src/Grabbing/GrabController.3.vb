@@ -26,7 +26,7 @@ Namespace Grabbing
             End If
 
             ' Charges is the stage counter read by UpdateState2. Stage 1 is set before any check
-            ' below, so a later cancel does not undo it.
+            ' below, and a later cancel sets it back to 0.
             Charges = 1
             ControllerSetup.Run(Actor, ControllerSetup.StopTarget)
             AlertSystem.SetEnabled(Handle, True, AlertSystem.SetEnabledTarget)
@@ -54,6 +54,7 @@ Namespace Grabbing
                 ' cannot reuse them.
                 Owner = Nothing
                 Destination = VectorFactory.Zero(VectorFactory.ZeroTarget)
+                Charges = 0
                 Return
             End If
 
