@@ -180,9 +180,9 @@ Namespace IniStorage
 
             If Not TouchedKeys.Contains(key) Then TouchedKeys.Add(key)
 
-            ' With defaultIfNotFound False, a missing key returns False, not the given default.
-            If defaultIfNotFound AndAlso dString = "" Then
-                WriteIniString(key, section, CStr(value))
+            ' A missing key returns the given default; only writing it depends on defaultIfNotFound.
+            If dString = "" Then
+                If defaultIfNotFound Then WriteIniString(key, section, CStr(value))
                 Return value
             End If
 
