@@ -135,7 +135,7 @@ Namespace Menu
             If NativeInput.ibh(message, "", False, NativeInput.ibg) <> 0 Then
                 HelpMessenger.inv(message, HelpMessenger.ino)
             End If
-            Dim input As String = xi.kjy(CType(IntParser.ihq(defaultText, IntParser.iho), GTA.WindowTitle), defaultText, maxLength, xi.kjx)
+            Dim input As String = xj.kka(defaultText, maxLength, xj.kjz)
             Dim result As Integer
             ' Input that does not parse, including an empty or cancelled entry, yields
             ' defaultValue.
