@@ -22,8 +22,8 @@ Partial Public Class PedSystem
     End Sub
 
     ''' <summary>
-    ''' References are cleared before _pendingOwner is released. Because the whole block swallows
-    ''' errors, a failing Release leaves _pendingOwner set and skips the shutdown script.
+    ''' References are cleared before _pendingOwner is released. The whole block swallows errors,
+    ''' but a failing Release still clears _pendingOwner and runs the shutdown script.
     ''' </summary>
     Private Sub ReleaseTargets()
 
@@ -33,10 +33,13 @@ Partial Public Class PedSystem
             ActiveTarget = Nothing
             LastTarget = Nothing
 
-            ObjectReleaser.Release(_pendingOwner, ObjectReleaser.ReleaseSlot)
-            _pendingOwner = Nothing
+            Try
+                ObjectReleaser.Release(_pendingOwner, ObjectReleaser.ReleaseSlot)
+            Finally
+                _pendingOwner = Nothing
 
-            ScriptHelpers.Run(ScriptHelpers.ShutdownSlot)
+                ScriptHelpers.Run(ScriptHelpers.ShutdownSlot)
+            End Try
 
         Catch ex As Exception
 
