@@ -149,6 +149,8 @@ Partial Public Class PedSystem
                     Else
                         _retryCount = 0
                     End If
+                Else
+                    _retryCount = 0
                 End If
             End If
             If finished Then
