@@ -18,6 +18,7 @@ Public Class IniFileTests
         Assert.Equal(7, ini.ReadInt("Count", "Main", 7))
         Assert.Equal("abc", ini.ReadString("Name", "Main", "abc"))
         Assert.True(ini.ReadBool("On", "Main", True))
+        Assert.True(ini.ReadBool("Off", "Main", True, defaultIfNotFound:=False))
         Assert.Equal(Keys.F5, ini.ReadKeys("Key", "Main", Keys.F5))
 
         Dim again = Reopen()
