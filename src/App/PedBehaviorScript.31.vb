@@ -157,9 +157,9 @@ Partial Public Class PedBehaviorScript
                 If IsRunning Then
                     IsRunning = False
                     moment = ClockHelper.GetNow(ClockHelper.GetNowProxy)
-                    ' StartTime2 is moved one hour ahead, so the 500 ms check above sees a
-                    ' negative gap until that hour has passed.
-                    StartTime2 = TimerFactory.AddSpan(moment, New TimeSpan(1, 0, 0), TimerFactory.AddSpanProxy)
+                    ' StartTime2 is moved one hour back, so the 500 ms check above passes on
+                    ' the first call after the effects are ready again.
+                    StartTime2 = TimerFactory.SubtractSpan(moment, New TimeSpan(1, 0, 0), TimerFactory.SubtractSpanProxy)
                     ' This runs only on the first call after the effects stop, because IsRunning
                     ' is cleared before it.
                     If GetIntCount([Handles]) > 0 Then

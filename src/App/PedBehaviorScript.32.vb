@@ -102,8 +102,8 @@ Partial Public Class PedBehaviorScript
                 Else
                     Dim started = ClockHelper.Read(ClockHelper.Source)
                     ' TimeSpan(0, 0, 0, 200) is days, hours, minutes, seconds, so a forced start
-                    ' is scheduled 200 seconds (3 min 20 s) from now.
-                    StartTime3 = TimerFactory.Run(started, New TimeSpan(0, 0, 0, 200), TimerFactory.AddDelegate)
+                    ' is stamped 200 seconds (3 min 20 s) before now.
+                    StartTime3 = TimerFactory.Run(started, New TimeSpan(0, 0, 0, 200), TimerFactory.SubtractDelegate)
                 End If
 
                 ReferenceTime2 = ClockHelper.Read(ClockHelper.Source)
