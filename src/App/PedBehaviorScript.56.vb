@@ -309,7 +309,7 @@ Partial Public Class PedBehaviorScript
                 Stamp = ClockHelper.GetNow(ClockHelper.NowFn)
             End Sub
 
-            Friend Shared Function HasInstance() As Boolean
+            Friend Shared Function HasNoInstance() As Boolean
                 Return Instance Is Nothing
             End Function
 
