@@ -91,8 +91,7 @@ Namespace Game
                     level *= System.Math.Max(0.0, 1.0 - GameNow.Subtract(_fadeOutAt).TotalMilliseconds / _fadeOutMs)
                 End If
                 Volume = System.Math.Max(0.0, System.Math.Min(1.0, level))
-                ' The player's names are swapped: SetPosition sets the volume (0..1).
-                _player.SetPosition(Volume)
+                _player.SetVolume(Volume)
                 If elapsed > 100 AndAlso _player.WaitForPosition(0) Then
                     If [Loop] Then
                         _player.OpenFile(True)

@@ -93,14 +93,14 @@ Partial Public Class PedSystem
         Return position
     End Function
 
-    Public Sub SetVolume(value As Double)
+    Public Sub SetBalance(value As Double)
         Try
             LastTarget.put_Balance(CInt(value * _resolution))
         Catch ex As Exception
         End Try
     End Sub
 
-    Public Sub SetPosition(value As Double)
+    Public Sub SetVolume(value As Double)
         Try
             If Math.Abs(GetVolume() - value) > 0.0001 Then
                 ' This is the inverse of GetVolume. With _resolution 10000, a value of 0.75 writes
