@@ -181,8 +181,8 @@ Partial Public Class GrabController
     End Sub
 
     ''' <summary>
-    ''' Advances the reaction: 1 plays the clip, 2 releases and pushes the target, 3 refreshes until
-    ''' BalanceThreshold is reached.
+    ''' Advances the reaction: 1 plays the clip, 2 releases and pushes the target, 3 refreshes once
+    ''' the clip is past BalanceThreshold.
     ''' </summary>
     Friend Sub UpdateBalance()
 
@@ -190,12 +190,11 @@ Partial Public Class GrabController
 
         If active Then
 
-            ' In states 2 and 3, while CanSeePlayer is set and the clip has not reached its end,
-            ' this only refreshes. The state-specific steps below run only once that no longer
-            ' holds.
-            Dim stillPlaying As Boolean = State > 1 AndAlso CanSeePlayer AndAlso Not EntityCheck.AnimReached(Anchor, CurrentAnimDict, Context, 1, EntityCheck.Token)
+            ' In states 2 and 3, while CanSeePlayer is set and the clip no longer plays, this only
+            ' refreshes. The state-specific steps below run only while that does not hold.
+            Dim clipStopped As Boolean = State > 1 AndAlso CanSeePlayer AndAlso Not EntityCheck.IsPlaying(Anchor, CurrentAnimDict, Context, 1, EntityCheck.Token)
 
-            If stillPlaying Then
+            If clipStopped Then
 
                 ControllerSetup.Apply(Me, ControllerSetup.Refresh)
 
@@ -205,12 +204,12 @@ Partial Public Class GrabController
 
                 If settling Then
 
-                    Dim notDone As Boolean = Not EntityCheck.AnimReached(Anchor, CurrentAnimDict, Context, 1, EntityCheck.Token)
+                    Dim notPlaying As Boolean = Not EntityCheck.IsPlaying(Anchor, CurrentAnimDict, Context, 1, EntityCheck.Token)
 
-                    If notDone Then
+                    If notPlaying Then
 
-                        ' State 1 keeps requesting the clip until it reports its end, then moves
-                        ' to the release stage.
+                        ' State 1 keeps requesting the clip until it reports it playing, then
+                        ' moves to the release stage.
                         PedAnimator.Play(Anchor, CurrentAnimDict, Context, 8, Game.Animation.animFlags.normal, False, 1, BlendWeight, True, "", -8, -1, False, PedAnimator.Token)
 
                     Else
@@ -234,9 +233,9 @@ Partial Public Class GrabController
                     If falling Then
 
                         ' The target is released on the first update in state 2 where the clip has
-                        ' not reached the Accuracy phase. Moving to state 3 first ensures the push
+                        ' passed the Accuracy phase. Moving to state 3 first ensures the push
                         ' below happens only once.
-                        Dim pastAccuracy As Boolean = Not EntityCheck.AnimReached(Anchor, CurrentAnimDict, Context, Accuracy, EntityCheck.Token)
+                        Dim pastAccuracy As Boolean = Not EntityCheck.IsPlaying(Anchor, CurrentAnimDict, Context, Accuracy, EntityCheck.Token)
 
                         If pastAccuracy Then
 
@@ -321,9 +320,9 @@ Partial Public Class GrabController
 
                         If landed Then
 
-                            Dim stillFalling As Boolean = Not EntityCheck.AnimReached(Anchor, CurrentAnimDict, Context, BalanceThreshold, EntityCheck.Token)
+                            Dim pastBalance As Boolean = Not EntityCheck.IsPlaying(Anchor, CurrentAnimDict, Context, BalanceThreshold, EntityCheck.Token)
 
-                            If stillFalling Then
+                            If pastBalance Then
                                 ControllerSetup.Apply(Me, ControllerSetup.Refresh)
                             End If
 

@@ -31,10 +31,6 @@ Friend NotInheritable Class EntityCheck
     Friend Shared AnimCheck2 As Func(Of GTA.Entity, String, String, Double, Boolean) = iyc
     Friend Shared Secondary As Func(Of GTA.Entity, String, String, Double, Boolean) = iyc
 
-    Friend Shared Function AnimReached(e As GTA.Entity, dict As String, clip As String, phase As Double, slot As Func(Of GTA.Entity, String, String, Double, Boolean)) As Boolean
-        Return slot(e, dict, clip, phase)
-    End Function
-
     Friend Shared Function Check(e As GTA.Entity, dict As String, clip As String, phase As Double, slot As Func(Of GTA.Entity, String, String, Double, Boolean)) As Boolean
         Return slot(e, dict, clip, phase)
     End Function
