@@ -150,19 +150,19 @@ Partial Public Class PedBehaviorScript
         End Sub
 
         <MethodImpl(MethodImplOptions.NoInlining)>
-        Friend Sub PlayIdleAnimations()
+        Friend Sub StopPoseAnimations()
             Dim hasAttempts As Boolean, blocked As Boolean
             hasAttempts = Attempts > 0
             If Not hasAttempts Then Return
             ' Attempts is cleared first, so UpdatePose returns early from its next call on.
             Attempts = 0
-            ' These calls play each pose and idle animation that UpdatePose can choose, all with
+            ' These calls stop each pose and idle animation that UpdatePose can choose, all with
             ' the value 1.5.
-            AnimationPlayer.Play(DirectCast(Target, Ped), HashLookup.GetString(52564, HashLookup.GetStringHandler), HashLookup.GetString(52512, HashLookup.GetStringHandler), 1.5, AnimationPlayer.PlayHandler)
-            AnimationPlayer.Play(DirectCast(Target, Ped), HashLookup.GetString(13096, HashLookup.GetStringHandler), HashLookup.GetString(52608, HashLookup.GetStringHandler), 1.5, AnimationPlayer.PlayHandler)
-            AnimationPlayer.Play(DirectCast(Target, Ped), HashLookup.GetString(13096, HashLookup.GetStringHandler), HashLookup.GetString(52666, HashLookup.GetStringHandler), 1.5, AnimationPlayer.PlayHandler)
-            AnimationPlayer.Play(DirectCast(Target, Ped), HashLookup.GetString(13128, HashLookup.GetStringHandler), HashLookup.GetString(52462, HashLookup.GetStringHandler), 1.5, AnimationPlayer.PlayHandler)
-            AnimationPlayer.Play(DirectCast(Target, Ped), HashLookup.GetString(13128, HashLookup.GetStringHandler), HashLookup.GetString(52666, HashLookup.GetStringHandler), 1.5, AnimationPlayer.PlayHandler)
+            AnimationPlayer.Stop(DirectCast(Target, Ped), HashLookup.GetString(52564, HashLookup.GetStringHandler), HashLookup.GetString(52512, HashLookup.GetStringHandler), 1.5, AnimationPlayer.StopHandler)
+            AnimationPlayer.Stop(DirectCast(Target, Ped), HashLookup.GetString(13096, HashLookup.GetStringHandler), HashLookup.GetString(52608, HashLookup.GetStringHandler), 1.5, AnimationPlayer.StopHandler)
+            AnimationPlayer.Stop(DirectCast(Target, Ped), HashLookup.GetString(13096, HashLookup.GetStringHandler), HashLookup.GetString(52666, HashLookup.GetStringHandler), 1.5, AnimationPlayer.StopHandler)
+            AnimationPlayer.Stop(DirectCast(Target, Ped), HashLookup.GetString(13128, HashLookup.GetStringHandler), HashLookup.GetString(52462, HashLookup.GetStringHandler), 1.5, AnimationPlayer.StopHandler)
+            AnimationPlayer.Stop(DirectCast(Target, Ped), HashLookup.GetString(13128, HashLookup.GetStringHandler), HashLookup.GetString(52666, HashLookup.GetStringHandler), 1.5, AnimationPlayer.StopHandler)
             ' The action runs only when IsActive2 is false and the map cast returns true.
             ' UpdatePose clears IsActive2 at launch.
             blocked = Not IsActive2 AndAlso RayCaster.Cast(DirectCast(Target, Entity), 2, IntersectOptions.Map, 0.5, False, RayCaster.CastHandler)

@@ -93,7 +93,7 @@ Namespace App
                 If IsActive Then
                     ControlHelper.Run(False, ControlHelper.Enable)
                 End If
-                AnimationPlayer.Run(CType(Target, Ped), HashLookup.Run(13128, HashLookup.Text), HashLookup.Run(52256, HashLookup.Text), 1.5, AnimationPlayer.Play)
+                AnimationPlayer.Run(CType(Target, Ped), HashLookup.Run(13128, HashLookup.Text), HashLookup.Run(52256, HashLookup.Text), 1.5, AnimationPlayer.StopSlot)
                 ' Zero marks Distance4 as unset, so it starts from Lift and then grows by Drag on
                 ' every call. For example, Lift 2 and Drag 0.5 give 2.5, then 3.0.
                 If Distance4 = 0 Then

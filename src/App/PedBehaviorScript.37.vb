@@ -36,15 +36,15 @@ Namespace App
                 LastStrikeTime = ClockHelper.GetNow(ClockHelper.NowHandle)
 
                 If IsEngineStalled Then
-                    SpeechHelper.Play(DirectCast(Target, Ped), DirectCast(PrimaryText, String), DirectCast(SecondaryText, String), 1.5, SpeechHelper.PlayHandle)
-                    SpeechHelper.Play(DirectCast(Target, Ped), TextTable.Lookup(13128, TextTable.TableKey), TextTable.Lookup(48094, TextTable.TableKey), 1.5, SpeechHelper.PlayHandle)
-                    SpeechHelper.Play(DirectCast(Target, Ped), TextTable.Lookup(13128, TextTable.TableKey), TextTable.Lookup(48034, TextTable.TableKey), 1.5, SpeechHelper.PlayHandle)
-                    SpeechHelper.Play(DirectCast(Target, Ped), TextTable.Lookup(13128, TextTable.TableKey), TextTable.Lookup(52462, TextTable.TableKey), 1.5, SpeechHelper.PlayHandle)
-                    SpeechHelper.Play(DirectCast(Target, Ped), TextTable.Lookup(13128, TextTable.TableKey), TextTable.Lookup(53224, TextTable.TableKey), 1.5, SpeechHelper.PlayHandle)
-                    SpeechHelper.Play(DirectCast(Target, Ped), TextTable.Lookup(53272, TextTable.TableKey), TextTable.Lookup(53344, TextTable.TableKey), 1.5, SpeechHelper.PlayHandle)
-                    SpeechHelper.Play(DirectCast(Target, Ped), TextTable.Lookup(13016, TextTable.TableKey), TextTable.Lookup(20544, TextTable.TableKey), 1.5, SpeechHelper.PlayHandle)
-                    SpeechHelper.Play(DirectCast(Target, Ped), TextTable.Lookup(13398, TextTable.TableKey), TextTable.Lookup(52320, TextTable.TableKey), 1.5, SpeechHelper.PlayHandle)
-                    SpeechHelper.Play(DirectCast(Target, Ped), TextTable.Lookup(13424, TextTable.TableKey), TextTable.Lookup(52344, TextTable.TableKey), 1.5, SpeechHelper.PlayHandle)
+                    SpeechHelper.Stop(DirectCast(Target, Ped), DirectCast(PrimaryText, String), DirectCast(SecondaryText, String), 1.5, SpeechHelper.StopAnimationHandle)
+                    SpeechHelper.Stop(DirectCast(Target, Ped), TextTable.Lookup(13128, TextTable.TableKey), TextTable.Lookup(48094, TextTable.TableKey), 1.5, SpeechHelper.StopAnimationHandle)
+                    SpeechHelper.Stop(DirectCast(Target, Ped), TextTable.Lookup(13128, TextTable.TableKey), TextTable.Lookup(48034, TextTable.TableKey), 1.5, SpeechHelper.StopAnimationHandle)
+                    SpeechHelper.Stop(DirectCast(Target, Ped), TextTable.Lookup(13128, TextTable.TableKey), TextTable.Lookup(52462, TextTable.TableKey), 1.5, SpeechHelper.StopAnimationHandle)
+                    SpeechHelper.Stop(DirectCast(Target, Ped), TextTable.Lookup(13128, TextTable.TableKey), TextTable.Lookup(53224, TextTable.TableKey), 1.5, SpeechHelper.StopAnimationHandle)
+                    SpeechHelper.Stop(DirectCast(Target, Ped), TextTable.Lookup(53272, TextTable.TableKey), TextTable.Lookup(53344, TextTable.TableKey), 1.5, SpeechHelper.StopAnimationHandle)
+                    SpeechHelper.Stop(DirectCast(Target, Ped), TextTable.Lookup(13016, TextTable.TableKey), TextTable.Lookup(20544, TextTable.TableKey), 1.5, SpeechHelper.StopAnimationHandle)
+                    SpeechHelper.Stop(DirectCast(Target, Ped), TextTable.Lookup(13398, TextTable.TableKey), TextTable.Lookup(52320, TextTable.TableKey), 1.5, SpeechHelper.StopAnimationHandle)
+                    SpeechHelper.Stop(DirectCast(Target, Ped), TextTable.Lookup(13424, TextTable.TableKey), TextTable.Lookup(52344, TextTable.TableKey), 1.5, SpeechHelper.StopAnimationHandle)
                     ScriptBinder.Invoke(Me, ScriptBinder.StopHandle)
                 End If
                 IsEngineStalled = False

@@ -156,7 +156,7 @@ L0:
                                 resumeState = 85
                                 GoTo L0
                             Case 9
-                                AnimationPlayer.Play(DirectCast(Target, Ped), DirectCast(AnimDict2, String), DirectCast(AnimDict, String), 1.5, AnimationPlayer.Playback)
+                                AnimationPlayer.Stop(DirectCast(Target, Ped), DirectCast(AnimDict2, String), DirectCast(AnimDict, String), 1.5, AnimationPlayer.StopSlot)
                                 state = 96
                                 If GetCurrent() IsNot Nothing Then
                                     Continue Do

@@ -170,13 +170,13 @@ Namespace App
                 If Not playing Then Return
                 Do
                     _animPlaying = False
-                    AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(50932, HashLookup.Decode), HashLookup.Invoke(50920, HashLookup.Decode), duration, AnimationPlayer.Play)
+                    AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(50932, HashLookup.Decode), HashLookup.Invoke(50920, HashLookup.Decode), duration, AnimationPlayer.StopSlot)
                     ' _animName and _animDict must hold strings, or DirectCast throws here.
-                    AnimationPlayer.Invoke(DirectCast(Target, Ped), DirectCast(_animName, String), DirectCast(_animDict, String), duration, AnimationPlayer.Play)
-                    AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(13158, HashLookup.Decode), HashLookup.Invoke(53508, HashLookup.Decode), 1.5, AnimationPlayer.Play)
+                    AnimationPlayer.Invoke(DirectCast(Target, Ped), DirectCast(_animName, String), DirectCast(_animDict, String), duration, AnimationPlayer.StopSlot)
+                    AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(13158, HashLookup.Decode), HashLookup.Invoke(53508, HashLookup.Decode), 1.5, AnimationPlayer.StopSlot)
                     If HasNoCurrent() Then
-                        AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(16348, HashLookup.Decode), HashLookup.Invoke(53524, HashLookup.Decode), 1.5, AnimationPlayer.Play)
-                        AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(16412, HashLookup.Decode), HashLookup.Invoke(53524, HashLookup.Decode), 1.5, AnimationPlayer.Play)
+                        AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(16348, HashLookup.Decode), HashLookup.Invoke(53524, HashLookup.Decode), 1.5, AnimationPlayer.StopSlot)
+                        AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(16412, HashLookup.Decode), HashLookup.Invoke(53524, HashLookup.Decode), 1.5, AnimationPlayer.StopSlot)
                         If HasNoCurrent() Then Return
                     Else
                         playing = _animPlaying
@@ -188,12 +188,12 @@ Namespace App
             Public Sub PlayCelebration(Optional scale As Double = 1.0)
                 Do
                     ' Every step lasts 1.5 times scale, so scale 2 gives 3.0 per step.
-                    AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(14284, HashLookup.Decode), HashLookup.Invoke(53536, HashLookup.Decode), 1.5 * scale, AnimationPlayer.Play)
-                    AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(14284, HashLookup.Decode), HashLookup.Invoke(53568, HashLookup.Decode), 1.5 * scale, AnimationPlayer.Play)
+                    AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(14284, HashLookup.Decode), HashLookup.Invoke(53536, HashLookup.Decode), 1.5 * scale, AnimationPlayer.StopSlot)
+                    AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(14284, HashLookup.Decode), HashLookup.Invoke(53568, HashLookup.Decode), 1.5 * scale, AnimationPlayer.StopSlot)
                     GetCurrent()
-                    AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(13256, HashLookup.Decode), HashLookup.Invoke(51972, HashLookup.Decode), 1.5 * scale, AnimationPlayer.Play)
+                    AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(13256, HashLookup.Decode), HashLookup.Invoke(51972, HashLookup.Decode), 1.5 * scale, AnimationPlayer.StopSlot)
                     If HasNoCurrent() Then
-                        AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(13540, HashLookup.Decode), HashLookup.Invoke(20670, HashLookup.Decode), 1.5 * scale, AnimationPlayer.Play)
+                        AnimationPlayer.Invoke(DirectCast(Target, Ped), HashLookup.Invoke(13540, HashLookup.Decode), HashLookup.Invoke(20670, HashLookup.Decode), 1.5 * scale, AnimationPlayer.StopSlot)
                         If GetCurrent() Is Nothing Then
                             ' The final wait is 2.0 times scale, so scale 1.5 waits 3.0.
                             FrameDelay.Invoke(Me, 2.0 * scale, FrameDelay.Wait)

@@ -216,7 +216,7 @@ Partial Public Class PedBehaviorScript
         ''' _startDict and _startClip here are whatever UpdateFlightPose2 chose last. The sequence
         ''' ends with the same 2.0 delay used for a skipped tick.
         ''' </summary>
-        Friend Sub PlayFlightAnims()
+        Friend Sub StopFlightAnims()
             Cooldown = 1.0
             SpeechHelper.izt(DirectCast(Target, Ped), TextTable.iaj(53682, TextTable.iag), TextTable.iaj(53568, TextTable.iag), 10.0, SpeechHelper.izs)
             SpeechHelper.izt(DirectCast(Target, Ped), TextTable.iaj(14284, TextTable.iag), TextTable.iaj(53536, TextTable.iag), 10.0, SpeechHelper.izs)

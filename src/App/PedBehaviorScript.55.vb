@@ -78,9 +78,9 @@ Partial Public Class PedBehaviorScript
             End If
         End Sub
 
-        Friend Sub PlayStageAnimation()
+        Friend Sub StopStageAnimation()
             If Stage > 0 Then
-                ' Stage is reset before the animation plays, so RunCombatLogic stops acting on
+                ' Stage is reset before the animation stops, so RunCombatLogic stops acting on
                 ' later calls.
                 Stage = 0
                 AnimationPlayer.izt(DirectCast(Target, Ped), HashLookup.iaj(13044, HashLookup.iag), HashLookup.iaj(54738, HashLookup.iag), 1.0, AnimationPlayer.izs)

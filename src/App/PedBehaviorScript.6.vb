@@ -174,7 +174,7 @@ Namespace App
                     ' it.
                     EntityForceUtil.SetPosition(ped, VectorOps.Apply(BasePosition, FloatMath.Scale(VectorFactory.Create(VectorFactory.VerticalAccessor), 0.5F, FloatMath.ScaleAccessor), VectorOps.AddAccessor), False, EntityForceUtil.PositionAccessor)
                     EntityAnimator.ApplyAnimation(ped, TextTable.GetText(13016, TextTable.TextAccessor), TextTable.GetText(20544, TextTable.TextAccessor), 1.0, EntityAnimator.AnimationAccessor)
-                    SpeechHelper.Play(ped, TextTable.GetText(13016, TextTable.TextAccessor), TextTable.GetText(20544, TextTable.TextAccessor), 3.0, SpeechHelper.PlayAccessor)
+                    SpeechHelper.Stop(ped, TextTable.GetText(13016, TextTable.TextAccessor), TextTable.GetText(20544, TextTable.TextAccessor), 3.0, SpeechHelper.StopAnimProc)
                 End If
                 Return
             ElseIf ModeIndex = 5 Then

@@ -142,7 +142,7 @@ Namespace App
                         ' Primary.
                         If Not EntityCheck.IsAnimBefore(CType(Me._targetEntity, GTA.Entity), HashLookup.GetString(14876, HashLookup.Key), HashLookup.GetString(96638, HashLookup.Key), 0.232, EntityCheck.Secondary) Then
                             Me.Level = 8
-                            AnimationPlayer.Play(CType(Me.HeldEntity, GTA.Ped), HashLookup.GetString(13486, HashLookup.Key), HashLookup.GetString(96744, HashLookup.Key), 1.0, AnimationPlayer.Key)
+                            AnimationPlayer.Stop(CType(Me.HeldEntity, GTA.Ped), HashLookup.GetString(13486, HashLookup.Key), HashLookup.GetString(96744, HashLookup.Key), 1.0, AnimationPlayer.Key)
                             BlipApi.Play(BlipFactory.Create(HashBuilder.GetDefault(HashBuilder.Key), HashLookup.GetString(96522, HashLookup.Key), BlipFactory.Key), CType(Me.HeldEntity, GTA.Entity), False, 1.0, 150.0, False, False, 0.0, BlipApi.Key)
                             EffectSpawner2.Spawn(CType(Me.HeldEntity, GTA.Entity), 57005, HashLookup.GetString(54614, HashLookup.Key), HashLookup.GetString(20754, HashLookup.Key), New GTA.Math.Vector3(0.05F, 0.05F, 0.0F), New GTA.Math.Vector3(90.0F, 0.0F, 0.0F), 1.0, 1.0, EffectSpawner2.Key)
                             EffectSpawner2.Spawn(CType(Me.HeldEntity, GTA.Entity), 57005, HashLookup.GetString(54614, HashLookup.Key), HashLookup.GetString(20754, HashLookup.Key), New GTA.Math.Vector3(0.05F, 0.05F, 0.0F), New GTA.Math.Vector3(-90.0F, 0.0F, 0.0F), 1.0, 1.0, EffectSpawner2.Key)

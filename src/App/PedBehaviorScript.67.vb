@@ -132,7 +132,7 @@ Namespace App
                         Dim finished As Boolean = Not EntityCheck.Check(CType(_targetEntity, GTA.Entity), TextTable.GetText(13486, TextTable.Source), TextTable.GetText(52344, TextTable.Source), 0.326047511577606, EntityCheck.TargetB)
                         If finished Then
                             Level = 8
-                            SpeechHelper.Play(CType(HeldEntity, GTA.Ped), TextTable.GetText(13486, TextTable.Source), TextTable.GetText(96744, TextTable.Source), 1.0, SpeechHelper.Target)
+                            SpeechHelper.Stop(CType(HeldEntity, GTA.Ped), TextTable.GetText(13486, TextTable.Source), TextTable.GetText(96744, TextTable.Source), 1.0, SpeechHelper.Target)
                             BlipApi.Show(BlipFactory.Create(HashBuilder.Create(HashBuilder.Factory), TextTable.GetText(96522, TextTable.Source), BlipFactory.Target), CType(HeldEntity, GTA.Entity), False, 1.0, 150.0, False, False, 0.0, BlipApi.Target)
                             EffectSpawner2.Spawn(CType(HeldEntity, GTA.Entity), 57005, TextTable.GetText(54614, TextTable.Source), TextTable.GetText(20754, TextTable.Source), New Vector3(0.05F, 0.05F, 0.0F), New Vector3(90.0F, 0.0F, 0.0F), 1.0, 1.0, EffectSpawner2.Target)
                             EffectSpawner2.Spawn(CType(HeldEntity, GTA.Entity), 57005, TextTable.GetText(54614, TextTable.Source), TextTable.GetText(20754, TextTable.Source), New Vector3(0.05F, 0.05F, 0.0F), New Vector3(-90.0F, 0.0F, 0.0F), 1.0, 1.0, EffectSpawner2.Target)

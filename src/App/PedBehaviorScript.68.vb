@@ -139,20 +139,20 @@ Namespace App
                     Holder12.Invoke(Context, Holder12.Holder12Slot07)
                     Holder27.Invoke(Context, Holder27.Holder27Slot01)
 
-                    AnimationPlayer.Play(CType(_targetEntity, Ped), HashLookup.Lookup(14876, HashLookup.Token), HashLookup.Lookup(96638, HashLookup.Token), 1.5, AnimationPlayer.Token)
-                    AnimationPlayer.Play(CType(_targetEntity, Ped), HashLookup.Lookup(13486, HashLookup.Token), HashLookup.Lookup(52344, HashLookup.Token), 1.5, AnimationPlayer.Token)
-                    AnimationPlayer.Play(CType(_targetEntity, Ped), HashLookup.Lookup(14694, HashLookup.Token), HashLookup.Lookup(96300, HashLookup.Token), 1.5, AnimationPlayer.Token)
+                    AnimationPlayer.Stop(CType(_targetEntity, Ped), HashLookup.Lookup(14876, HashLookup.Token), HashLookup.Lookup(96638, HashLookup.Token), 1.5, AnimationPlayer.Token)
+                    AnimationPlayer.Stop(CType(_targetEntity, Ped), HashLookup.Lookup(13486, HashLookup.Token), HashLookup.Lookup(52344, HashLookup.Token), 1.5, AnimationPlayer.Token)
+                    AnimationPlayer.Stop(CType(_targetEntity, Ped), HashLookup.Lookup(14694, HashLookup.Token), HashLookup.Lookup(96300, HashLookup.Token), 1.5, AnimationPlayer.Token)
 
                     ' These two clips are played on the target only when the context's IsActive2
                     ' is False.
                     Dim isInactive As Boolean = Not DirectCast(Context, PedContext).IsActive2
                     If isInactive Then
-                        AnimationPlayer.Play(CType(_targetEntity, Ped), HashLookup.Lookup(14074, HashLookup.Token), HashLookup.Lookup(96444, HashLookup.Token), 1.5, AnimationPlayer.Token)
-                        AnimationPlayer.Play(CType(_targetEntity, Ped), HashLookup.Lookup(14824, HashLookup.Token), HashLookup.Lookup(96564, HashLookup.Token), 1.5, AnimationPlayer.Token)
+                        AnimationPlayer.Stop(CType(_targetEntity, Ped), HashLookup.Lookup(14074, HashLookup.Token), HashLookup.Lookup(96444, HashLookup.Token), 1.5, AnimationPlayer.Token)
+                        AnimationPlayer.Stop(CType(_targetEntity, Ped), HashLookup.Lookup(14824, HashLookup.Token), HashLookup.Lookup(96564, HashLookup.Token), 1.5, AnimationPlayer.Token)
                     End If
 
-                    AnimationPlayer.Play(CType(_targetEntity, Ped), HashLookup.Lookup(14764, HashLookup.Token), HashLookup.Lookup(50920, HashLookup.Token), 1.5, AnimationPlayer.Token)
-                    AnimationPlayer.Play(CType(_targetEntity, Ped), HashLookup.Lookup(96346, HashLookup.Token), HashLookup.Lookup(96406, HashLookup.Token), 1.5, AnimationPlayer.Token)
+                    AnimationPlayer.Stop(CType(_targetEntity, Ped), HashLookup.Lookup(14764, HashLookup.Token), HashLookup.Lookup(50920, HashLookup.Token), 1.5, AnimationPlayer.Token)
+                    AnimationPlayer.Stop(CType(_targetEntity, Ped), HashLookup.Lookup(96346, HashLookup.Token), HashLookup.Lookup(96406, HashLookup.Token), 1.5, AnimationPlayer.Token)
 
                     ' The held entity is removed only if it passes FlagA. The FlagB check runs
                     ' after removal and gates the final clip.
@@ -168,9 +168,9 @@ Namespace App
                         Return
                     End If
 
-                    ' This is the same clip pair as the non-stumbled pose in RunReaction, played
-                    ' at rate 1.0.
-                    AnimationPlayer.Play(CType(HeldEntity, Ped), HashLookup.Lookup(13486, HashLookup.Token), HashLookup.Lookup(96744, HashLookup.Token), 1.0, AnimationPlayer.Token)
+                    ' This is the same clip pair as the non-stumbled pose in RunReaction, stopped
+                    ' with 1.0.
+                    AnimationPlayer.Stop(CType(HeldEntity, Ped), HashLookup.Lookup(13486, HashLookup.Token), HashLookup.Lookup(96744, HashLookup.Token), 1.0, AnimationPlayer.Token)
                 End Sub
 
                 <MethodImpl(MethodImplOptions.NoInlining)>

@@ -40,11 +40,11 @@ Namespace App
                 ''' must hold a Ped, or CType throws InvalidCastException.
                 ''' </summary>
                 Friend Sub ShowEmote()
-                    AnimationPlayer.Play(CType(_ownerPed, Ped), HashLookup.GetText(14876, HashLookup.TextTable), HashLookup.GetText(96638, HashLookup.TextTable), 1.5, AnimationPlayer.PlayCall)
-                    AnimationPlayer.Play(CType(_ownerPed, Ped), HashLookup.GetText(13334, HashLookup.TextTable), HashLookup.GetText(97244, HashLookup.TextTable), 1.5, AnimationPlayer.PlayCall)
-                    AnimationPlayer.Play(CType(_ownerPed, Ped), HashLookup.GetText(14464, HashLookup.TextTable), HashLookup.GetText(52344, HashLookup.TextTable), 1.5, AnimationPlayer.PlayCall)
-                    AnimationPlayer.Play(CType(_ownerPed, Ped), HashLookup.GetText(13916, HashLookup.TextTable), HashLookup.GetText(97372, HashLookup.TextTable), 1.5, AnimationPlayer.PlayCall)
-                    AnimationPlayer.Play(CType(_ownerPed, Ped), HashLookup.GetText(14284, HashLookup.TextTable), HashLookup.GetText(53536, HashLookup.TextTable), 1.5, AnimationPlayer.PlayCall)
+                    AnimationPlayer.Stop(CType(_ownerPed, Ped), HashLookup.GetText(14876, HashLookup.TextTable), HashLookup.GetText(96638, HashLookup.TextTable), 1.5, AnimationPlayer.StopOp)
+                    AnimationPlayer.Stop(CType(_ownerPed, Ped), HashLookup.GetText(13334, HashLookup.TextTable), HashLookup.GetText(97244, HashLookup.TextTable), 1.5, AnimationPlayer.StopOp)
+                    AnimationPlayer.Stop(CType(_ownerPed, Ped), HashLookup.GetText(14464, HashLookup.TextTable), HashLookup.GetText(52344, HashLookup.TextTable), 1.5, AnimationPlayer.StopOp)
+                    AnimationPlayer.Stop(CType(_ownerPed, Ped), HashLookup.GetText(13916, HashLookup.TextTable), HashLookup.GetText(97372, HashLookup.TextTable), 1.5, AnimationPlayer.StopOp)
+                    AnimationPlayer.Stop(CType(_ownerPed, Ped), HashLookup.GetText(14284, HashLookup.TextTable), HashLookup.GetText(53536, HashLookup.TextTable), 1.5, AnimationPlayer.StopOp)
                 End Sub
 
                 ''' <summary>

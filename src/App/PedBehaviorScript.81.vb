@@ -25,7 +25,7 @@ Partial Public Class PedBehaviorScript
                     Level = 0
                     Holder12.InvokeSlot07(Context, Holder12.Holder12Slot07)
                     Holder27.InvokeSlot01(Context, Holder27.Holder27Slot01)
-                    SpeechHelper.Play(CType(_target, Ped), TextTable.GetText(&H3880, TextTable.TextSlot), TextTable.GetText(&HCC78, TextTable.TextSlot), 1.5, SpeechHelper.PlaySlot)
+                    SpeechHelper.Stop(CType(_target, Ped), TextTable.GetText(&H3880, TextTable.TextSlot), TextTable.GetText(&HCC78, TextTable.TextSlot), 1.5, SpeechHelper.StopSlot)
                 End If
             End Sub
 

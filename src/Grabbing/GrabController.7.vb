@@ -180,7 +180,7 @@ Partial Public Class GrabController
     End Sub
 
     Friend Sub PlayPedAnimation()
-        AnimationPlayer.Play(CType(Anchor, GTA.Ped), DirectCast(AnimName3, String), DirectCast(AnimDictionary, String), 1.5, AnimationPlayer.PlayHandler)
+        AnimationPlayer.Stop(CType(Anchor, GTA.Ped), DirectCast(AnimName3, String), DirectCast(AnimDictionary, String), 1.5, AnimationPlayer.StopHandler)
     End Sub
 
 End Class

@@ -3,13 +3,6 @@ Friend NotInheritable Class AnimationPlayer
     Friend Shared FromPed As Action(Of GTA.Ped, String, String, Double) = Sub(p, d, c, s) Global.Game.Animation.StopAnim(p, d, c, s)
     Friend Shared Key As Action(Of GTA.Ped, String, String, Double) = FromPed
     Friend Shared Op As Action(Of GTA.Ped, String, String, Double) = FromPed
-    Private Shared _Play As Action(Of GTA.Ped, String, String, Double) = FromPed
-    Friend Shared Function Play() As Action(Of GTA.Ped, String, String, Double)
-        Return _Play
-    End Function
-    Friend Shared PlayCall As Action(Of GTA.Ped, String, String, Double) = FromPed
-    Friend Shared PlayHandler As Action(Of GTA.Ped, String, String, Double) = FromPed
-    Friend Shared Playback As Action(Of GTA.Ped, String, String, Double) = FromPed
     Friend Shared RunCall As Action(Of GTA.Ped, String, String, Double) = FromPed
     Friend Shared StopHandler As Action(Of GTA.Ped, String, String, Double) = FromPed
     Friend Shared StopOp As Action(Of GTA.Ped, String, String, Double) = FromPed
@@ -17,9 +10,6 @@ Friend NotInheritable Class AnimationPlayer
     Friend Shared StopTarget As Action(Of GTA.Ped, String, String, Double) = FromPed
     Friend Shared Token As Action(Of GTA.Ped, String, String, Double) = FromPed
     Friend Shared izs As Action(Of GTA.Ped, String, String, Double) = FromPed
-    Friend Shared PlayAccessor As Action(Of GTA.Ped, String, String, Double) = FromPed
-    Friend Shared PlayHandle As Action(Of GTA.Ped, String, String, Double) = FromPed
-    Friend Shared PlaySlot As Action(Of GTA.Ped, String, String, Double) = FromPed
     Friend Shared StopAnimProc As Action(Of GTA.Ped, String, String, Double) = FromPed
     Friend Shared StopAnimProxy As Action(Of GTA.Ped, String, String, Double) = FromPed
     Friend Shared StopAnimationHandle As Action(Of GTA.Ped, String, String, Double) = FromPed
@@ -27,10 +17,6 @@ Friend NotInheritable Class AnimationPlayer
     Friend Shared Target As Action(Of GTA.Ped, String, String, Double) = FromPed
 
     Friend Shared Sub Invoke(ped As GTA.Ped, dict As String, clip As String, blendOut As Double, slot As Action(Of GTA.Ped, String, String, Double))
-        slot(ped, dict, clip, blendOut)
-    End Sub
-
-    Friend Shared Sub Play(ped As GTA.Ped, dict As String, clip As String, blendOut As Double, slot As Action(Of GTA.Ped, String, String, Double))
         slot(ped, dict, clip, blendOut)
     End Sub
 

@@ -22,7 +22,7 @@ Friend NotInheritable Class ControlUtil
     Friend Shared kmd As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedRecord2).SpawnSplatter()
     Friend Shared RecordHandle As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedRecord2).Start()
     Friend Shared ParticleHandle As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedRecord2.InstanceHolder).UpdateParticle()
-    Friend Shared ActionA As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).PlayFlightAnims()
+    Friend Shared ActionA As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).StopFlightAnims()
     Friend Shared Update As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).StampUpdate()
     Friend Shared Reset As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).ResetPedTask()
 

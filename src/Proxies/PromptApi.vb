@@ -11,7 +11,7 @@ Friend NotInheritable Class PromptApi
     Friend Shared ResetCall As Action(Of Object) = SelectPrompt
     Friend Shared ActionA As Action(Of Object) = Sub(c As Object) DirectCast(c, App.PedBehaviorScript.PedContext).UpdateState3()
     Friend Shared ActionD As Action(Of Object) = ActionA
-    Friend Shared ActionB As Action(Of Object) = Sub(c As Object) DirectCast(c, App.PedBehaviorScript.PedContext).PlayStageAnimation()
+    Friend Shared ActionB As Action(Of Object) = Sub(c As Object) DirectCast(c, App.PedBehaviorScript.PedContext).StopStageAnimation()
     Friend Shared ksg As Action(Of Object) = ActionB
     Friend Shared ActionC As Action(Of Object) = Sub(c As Object) DirectCast(c, App.PedBehaviorScript.PedContext).CleanUp()
     Friend Shared ksf As Action(Of Object) = Sub(c As Object) DirectCast(c, App.PedBehaviorScript.PedContext).PlayIdleAnimation()

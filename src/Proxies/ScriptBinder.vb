@@ -26,10 +26,10 @@ Friend NotInheritable Class ScriptBinder
     Friend Shared kpp As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).UpdateState3()
     Friend Shared kpq As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).ProcessNearbyPeds()
     Friend Shared kpr As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).UpdateFlightPose2()
-    Friend Shared kps As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).PlayFlightAnims()
+    Friend Shared kps As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).StopFlightAnims()
     Friend Shared Yield As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).ResetAnimation()
     Friend Shared Attachment As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).RefreshEntries()
-    Friend Shared EndHandler As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).PlayIdleAnimations()
+    Friend Shared EndHandler As Action(Of Object) = Sub(c) DirectCast(c, App.PedBehaviorScript.PedContext).StopPoseAnimations()
 
     Friend Shared Sub Invoke(target As Object, slot As Action(Of Object))
         slot(target)
