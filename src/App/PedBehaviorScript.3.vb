@@ -68,10 +68,12 @@ Namespace App
             Dim model As GTA.Model = Bones.GetModel(entry, 0, Bones.ModelAction)
             ModelUnloader.Release(model, ModelUnloader.ReleaseAction)
             ' For an entry failing this check, a True prompt result cancels the grab; either way
-            ' the event timestamp is refreshed.
+            ' the event timestamp is refreshed. A cancel fades the screen back in, as a replace
+            ' may have faded it out for the release.
             If Not ObjectChecks.Check(entry, ObjectChecks.EntryCheck) Then
                 If BoolHelper.ToBool(TextStyle.Apply(Logger.Prompt(MessageFormatter.Compose(HashLookup.GetText(19616, HashLookup.TextTable), entry.Title, HashLookup.GetText(19670, HashLookup.TextTable), MessageFormatter.ComposeAction), LookupHashOne, True, HashLookup.GetText(19844, HashLookup.TextTable), True, 0.3, 0, 80, HashLookup.GetText(19852, HashLookup.TextTable), 0, Logger.PromptAction), TextStyle.ApplyAction), BoolHelper.ConvertAction) Then
                     DefaultEvent.CreatedAt = Clock.GetTime(Clock.TimeAction)
+                    ScreenFade.Fade(False, 1000, ScreenFade.FadeAction)
                     Exit Sub
                 End If
                 DefaultEvent.CreatedAt = Clock.GetTime(Clock.TimeAction)
